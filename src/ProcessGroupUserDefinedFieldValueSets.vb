@@ -1,0 +1,30 @@
+Imports UniverseCollector
+
+
+''' <summary>
+''' Field sets for the Process Groups sheet. Every item is tied to the single ProcessGroup key set
+''' for the sheet.
+''' </summary>
+Friend Class ProcessGroupUserDefinedFieldValueSets
+	Inherits UserDefinedFieldValueSetsBase
+
+	''' <summary>
+	''' Always throws, because items need the global field instance.
+	''' </summary>
+	Protected Overrides Function createNewItem(startingIndex As Integer, parent As IProcessImportValueSet) As ImportCellValueSetMultipleOccuranceItem
+		Throw New NotImplementedException("This method is not implemented because the item class needs the globalUserDefinedField instance.")
+	End Function
+	Protected Overrides Function createNewItem(nextIndex As Integer, parent As IProcessImportValueSet, globalUserDefinedField As BPMN.udf.userDefiniedField) As Object
+		Dim newValueObject As ImportObjectValue
+		Dim newValueSetInstance As ProcessGroupUserDefinedFieldsValueSet = Nothing
+
+		newValueObject = createUserDefinedFieldValueObject(nextIndex)
+		' The parent passed in is the ProcessGroup key set handed to the base constructor.
+		newValueSetInstance = New ProcessGroupUserDefinedFieldsValueSet(parent, newValueObject, globalUserDefinedField)
+
+		Return newValueSetInstance
+	End Function
+	Public Sub New(universe As Universe, startingIndex As Integer, parent As ProcessGroup)
+		MyBase.New(startingIndex, universe.availableUserDefinedFields.udfProcessGroup, parent)
+	End Sub
+End Class

@@ -24,9 +24,9 @@ Friend MustInherit Class ImportDetailValueSetBase
 #End Region
 
 #Region "Properties"
-    Public ReadOnly Property Parent() As IProcessImportValueSet
+    Public ReadOnly Property Parent() As IImportProcessValueSet
         Get
-            Return CType(internalParent, IProcessImportValueSet)
+            Return CType(internalParent, IImportProcessValueSet)
         End Get
     End Property
 

@@ -38,6 +38,23 @@ Class SoftwareMapping
         MyBase.New(softwareMappingToCopy)
     End Sub
 
+    ''' <summary>
+    ''' Reads the package (the key) and its six details from the columns starting at
+    ''' detailStartColumn, in DetailColumns order, for the task or gateway of the parent's row.
+    ''' </summary>
+    Public Sub New(ByVal detailStartColumn As Integer, ByVal parent As TaskSubProcesses)
+        MyBase.New(parent, _
+                   New ImportObjectValueSetKey(detailStartColumn + DetailColumns.SoftwarePackage, GetType(softwareSupportItemClass).GetProperty("softwareProgramName")), _
+                   New ImportObjectValue(detailStartColumn + DetailColumns.Description, GetType(softwareSupportItemClass).GetProperty("description")), _
+                   NUMBEROFDETAILCOLUMNS)
+        add(New ImportObjectValue(detailStartColumn + DetailColumns.Solution, Nothing))
+        add(New ImportObjectValue(detailStartColumn + DetailColumns.Application, Nothing))
+        add(New ImportHyperlinkObjectValue(detailStartColumn + DetailColumns.Hyperlink, GetType(softwareSupportItemClass)))
+        add(New ImportObjectValue(detailStartColumn + DetailColumns.CommandLine, GetType(softwareSupportItemClass).GetProperty("commandLine")))
+        add(New ImportObjectValue(detailStartColumn + DetailColumns.SystemComponents, GetType(softwareSupportItemClass).GetProperty("systemComponents")))
+        add(New ImportObjectValue(detailStartColumn + DetailColumns.CustomizationLevel, GetType(softwareSupportItemClass).GetProperty("customizationLevel")))
+    End Sub
+
 #Region "Protected Functions"
 
     ''' <summary>

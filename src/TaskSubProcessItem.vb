@@ -103,9 +103,6 @@ Partial Friend Class TaskSubProcessItem
         End Property
 
         Public Sub New(ByVal taskSubProcessType As String)
-            ' Resetting Me first gives every delegate field Nothing and IsInititialized False
-            ' before the values below are set.
-            Me = New TaskSubProcessEventHandlerByType
             ' Only the five type constants are accepted. The check runs in debug builds only, so
             ' release builds store any string.
             Debug.Assert(taskSubProcessType = TASKTYPE Or taskSubProcessType = SUBPROCESSTYPE Or taskSubProcessType = GATEWAYTYPE Or _
@@ -119,7 +116,6 @@ Partial Friend Class TaskSubProcessItem
         ''' if the source was not.
         ''' </summary>
         Public Sub New(ByVal copyValues As TaskSubProcessEventHandlerByType)
-            Me = New TaskSubProcessEventHandlerByType
             Me.type_ = copyValues.type_
             Me.AddDelegate = copyValues.AddDelegate
             Me.UpdateDelegate = copyValues.UpdateDelegate
@@ -881,7 +877,7 @@ Partial Friend Class TaskSubProcessItem
     ''' processWithoutSubProcessClass. It returns Nothing for a null parent, for a parent with no
     ''' cached instance, or when the next parent up is a ProcessGroup.
     ''' </summary>
-    Private Function _findInTaskSubProcessParentList(ByVal currentParent As IProcessImportValueSet) As processWithoutSubProcessClass
+    Private Function _findInTaskSubProcessParentList(ByVal currentParent As IImportProcessValueSet) As processWithoutSubProcessClass
         _findInTaskSubProcessParentList = Nothing
 
         If Not currentParent Is Nothing Then

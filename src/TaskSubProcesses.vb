@@ -107,7 +107,7 @@ Partial Friend Class TaskSubProcesses
         End Get
     End Property
 
-    ReadOnly Property NumberOfColumnsInValueSet() As Integer Implements Excel_Interface.IImportProcessValueSet.NumberOfColumnsInValueSet
+    ReadOnly Property NumberOfColumnsInValueSet() As Integer
         Get
             Return Me.numberOfColumnsInValueSet_
         End Get

@@ -52,7 +52,7 @@ Friend MustInherit Class UserDefinedFieldValueSetsBase
         Return rb
     End Function
 
-    Protected MustOverride Function createNewItem(ByVal nextIndex As Integer, ByVal parent As IProcessImportValueSet, ByVal globalUserDefinedField As userDefiniedField) As Object
+    Protected Overloads MustOverride Function createNewItem(ByVal nextIndex As Integer, ByVal parent As IProcessImportValueSet, ByVal globalUserDefinedField As userDefiniedField) As Object
 
     Public Sub New(ByVal startingIndex As Integer, ByVal globalCollectionClassToBuildList As userDefinedFieldCollection, ByVal assignedParent As IProcessImportValueSet)
         ' A Nothing collection throws NullReferenceException here.

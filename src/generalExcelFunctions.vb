@@ -4,7 +4,7 @@ Imports System.IO.Path
 Imports System.IO
 
 Public Module generalExcelFunctions
-    Public CancelButtonTest As Boolean = False
+    Public Property CancelButtonTest As Boolean = False
     ''' <summary>
     ''' Sets landscape, one page wide by up to 999 pages tall, with row 1 repeated on every printed
     ''' page. Margins are in points (72 per inch), so 54 is 0.75 inch and 36 is 0.5 inch.

@@ -78,14 +78,14 @@ Friend MustInherit Class ImportCellKeyValueSetBase
     End Function
 
     ''' <summary>
-    ''' Reads the key and name of this value set. Returns False without raising any event when
+    ''' Reads the key and name of the parsed row. Returns False without raising any event when
     ''' the key is empty or no name value is configured. Only a blank name with a present key
     ''' raises a ValidationError, reported at the key's column.
     ''' </summary>
     Protected Overridable Function isValidInput(ByVal row As Integer, ByVal parsedRow As ImportCellKeyValueSetBase) As Boolean
-        If Me.internalKey.Value <> String.Empty Then
-            If Not (Me.internalName Is Nothing) Then
-                If CType(Me.internalName.Value, String) <> String.Empty Then
+        If parsedRow.internalKey.Value <> String.Empty Then
+            If Not (parsedRow.internalName Is Nothing) Then
+                If CType(parsedRow.internalName.Value, String) <> String.Empty Then
                     Return True
                 Else
                     raiseValidationError(row, Me.internalKey.ColumnIndex, String.Format("Name cannot be blank for a {0} ValueSet.", Me.GetType.FullName))
@@ -127,10 +127,13 @@ Friend MustInherit Class ImportCellKeyValueSetBase
     End Function
     ''' <summary>
     ''' Called from _processRow only when areImportValuesDifferent reports a difference and
-    ''' canUpdate is set.
+    ''' canUpdate is set. Updates through internalUpdateCachedInstance when _isDirty finds a change.
     ''' </summary>
     Protected Overridable Sub updateCachedInstanceObject(ByVal row As Integer, ByVal parsedRow As ImportCellKeyValueSetBase)
-        Debug.Assert(False, "This method should be overridden by one of the classes in the class relationship.")
+        If _isDirty(row, parsedRow) Then
+            internalUpdateCachedInstance(row, parsedRow)
+            RaiseEvent ObjectUpdated(row, parsedRow, Me.cachedInstanceObject_, False, True, False)
+        End If
     End Sub
     Protected Overridable Sub internalUpdateCachedInstance(ByVal rowNumber As Integer, ByVal parsedRow As ImportCellKeyValueSetBase)
     End Sub
@@ -196,7 +199,7 @@ Friend MustInherit Class ImportCellKeyValueSetBase
             rc = Me.Description.IsValueDifferent(cachedInstanceObject)
         End If
 
-        rc = isKeyDifferent
+        rc = rc Or isKeyDifferent
         Return rc
     End Function
 #End Region
@@ -216,7 +219,7 @@ Friend MustInherit Class ImportCellKeyValueSetBase
                 ' Nothing from the cache means no instance exists for this key yet.
                 If Me.cachedInstanceObject_ Is Nothing Then
                     If Me.canAdd Then
-                        Me.cachedInstanceObject_ = Me.createNewCachedInstance(row, parsedRow)
+                        Me._createNewCachedInstance(row, parsedRow)
                         If Me.cachedInstanceObject_ Is Nothing Then
                             Throw New Excel_Interface.Exceptions.ImportExcelFileException(String.Format("Failed to create a new cached instance object for {0}.", Me.GetType.ReflectedType.Name), row, -1)
                         End If
@@ -237,9 +240,13 @@ Friend MustInherit Class ImportCellKeyValueSetBase
             End If
 
             ' Check if the parsedRow values are different from the cachedInstanceObject's values.
-            If areImportValuesDifferent(parsedRow, Me.cachedInstanceObject_) Then
-                ' Finally, update the cached instance object.
-                If canUpdate Then updateCachedInstanceObject(row, parsedRow)
+            If Not Me.cachedInstanceObject_ Is Nothing AndAlso areImportValuesDifferent(parsedRow, Me.cachedInstanceObject_) Then
+                ' Finally, update the cached instance object; without canUpdate the difference is reported.
+                If canUpdate Then
+                    updateCachedInstanceObject(row, parsedRow)
+                Else
+                    RaiseEvent ObjectNameMismatch(row, parsedRow, Me.cachedInstanceObject_, Me.GetType, "ImportCellKeyValueSetBase._processRow")
+                End If
             End If   ' End of If areImportValuesDifferent(parsedRow, Me.cachedInstanceObject_).
         End If   ' End of If parsedRow.internalKey.IsValid.
     End Sub

@@ -116,6 +116,7 @@ Class DataElement
 
       ' there is data in the data element row build it
       _createDataElementInParent(newDataElement, parsedDataElementRow)
+      newData = newDataElement
     End If
 
     Return newData

@@ -95,7 +95,7 @@ Friend MustInherit Class ImportDetailKeyValueSetBase
 #Region "Methods"
     ''' <summary>
     ''' Returns the freshly parsed row, not Me. Me is also parsed from the same row in _processRow,
-    ''' after the cache has been decided.
+    ''' before the cache step.
     ''' </summary>
     Public Overridable Function LoadFromImportRow(ByVal row As Integer, ByVal range As Microsoft.Office.Interop.Excel.Range) As Object Implements IProcessImportValueSet.LoadFromImportRow
 
@@ -132,15 +132,15 @@ Friend MustInherit Class ImportDetailKeyValueSetBase
 
         Dim shouldGetNewCachedUniverseHierarchyInstance As Boolean = _shouldGetNewCachedUniverseHierarchyInstance(parsedRow)
 
+        ' Me is parsed before the cache step, so the values it writes to the cached object come
+        ' from the current row.
+        _parseFromImportRow(row, range)
+
         If shouldGetNewCachedUniverseHierarchyInstance Then
 
             _getNewCachedUniverseHierarchyInstance(row, parsedRow)
 
         End If
-
-        ' Me is parsed only after the cache step, so its values always come from the current row,
-        ' whatever the cache step loaded.
-        _parseFromImportRow(row, range)
 
 
     End Sub

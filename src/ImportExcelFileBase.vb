@@ -201,17 +201,16 @@ Public MustInherit Class ImportExcelFileBase
                                 ' can name the sheet being read.
                                 currentSheetName = xlSheet.Name ' used in Custom Printing methods
 
+                                ' Created lazily so a derived getStatisticsTracking
+                                ' override decides the configuration. The same tracker is
+                                ' kept for later sheets and later calls, so counts add up
+                                ' across files until GenerateStatisticsReport resets them.
+                                If statisticsTracker_ Is Nothing Then
+                                    statisticsTracker_ = getStatisticsTracking()
+                                    _addDebugStatisticsTrackingOutput()
+                                End If
+
                                 If _isValidWorksheetName(currentSheetName) = True Then
-                                    ' Created lazily so a derived getStatisticsTracking
-                                    ' override decides the configuration. The same tracker is
-                                    ' kept for later sheets and later calls, so counts add up
-                                    ' across files until GenerateStatisticsReport resets them.
-                                    If statisticsTracker_ Is Nothing Then
-                                        statisticsTracker_ = getStatisticsTracking()
-                                        _addDebugStatisticsTrackingOutput()
-
-                                    End If
-
                                     ' The function classes are fetched again for each sheet.
                                     ' An override can vary them by universe, but receives
                                     ' nothing that identifies the sheet.

@@ -84,6 +84,7 @@ Friend Class Role
                 ' The role is added to the functional group item before the master list is
                 ' checked, so the Clone below already contains it.
                 .addNewRole(uniRole)
+                result = uniRole
 
                 Dim thisBPMNDiagram As BPMN.BPMNDiagram
                 Dim masterRolesFG As bpmn.additionalInfo.functionalGroupItemClass

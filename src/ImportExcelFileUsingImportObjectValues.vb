@@ -52,17 +52,12 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
     ''' order returned by buildValueSetsForSheet therefore decides which sets are skipped.
     ''' </summary>
     Private Sub ExecuteRow(ByVal row As Int32, ByVal range As Microsoft.Office.Interop.Excel.Range, ByVal valueSets As IProcessImportValueSet())
-        Dim executeColumn As ExecuteColumnHandler = New ExecuteColumnHandler(AddressOf Me.ExecuteColumn)
         Dim valueSet As IProcessImportValueSet
 
         For Each valueSet In importValueSets_
             If Not valueSet Is Nothing Then
                 'load value sets
                 valueSet.LoadFromImportRow(row, range)
-
-                ' The delegate itself is passed as the async state, so ColumnCallback can
-                ' recover it and call EndInvoke.
-                executeColumn.BeginInvoke(row, range, valueSet, AddressOf ColumnCallback, executeColumn)
 
                 'if we are exiting on invalid keys then check to see if we should exit on this value set and if it is the case
                 '   then exit the loop and control will continue after it
@@ -130,7 +125,7 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
             'Loop through each row in the worksheet
             currentRowNumber = 2
 
-            'This handler is used to spawn a thread that handles out processing
+            'This handler runs the value sets of each row
             Dim executeValueSet As ExecuteRowHandler = New ExecuteRowHandler(AddressOf ExecuteRow)
 
             ' The loop ends before the row count is reached, or earlier at the first empty
@@ -149,9 +144,8 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
                         Exit While
                     End If
 
-                    ' ExecuteRow runs asynchronously and the loop does not wait for it. The
-                    ' rows counter and the ImportRow timer reflect dispatch, not completion.
-                    executeValueSet.BeginInvoke(currentRowNumber, tempRange, importValueSets_, AddressOf RowCallback, executeValueSet)
+                    ' Each row is complete before the next one is read.
+                    executeValueSet.Invoke(currentRowNumber, tempRange, importValueSets_)
 
                     Me.incrementRowsProcessed()
 

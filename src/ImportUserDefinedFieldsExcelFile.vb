@@ -13,7 +13,7 @@ Public Class ImportUserDefinedFieldsExcelFile
 	Private NotInheritable Class ValidSheetNames
 		Public Const PROCESSGROUPS As String = "Process Groups"
 		Public Const PROCESSES As String = "Processes"
-		Public Const TASKS As String = "Tasks"
+		Public Const TASKS As String = "Tasks and Subprocesses"
 		Public Const GATEWAYS As String = "Gateways"
 		Public Const EVENTS As String = "Events"
 		Public Const DATAOBJECTS As String = "Data Objects"

@@ -156,7 +156,7 @@ Friend Class Process
         keyDiffer = Me.internalKey.IsValueDifferent(Me.CachedUniverseHierarchyInstance)
         If (Not valuesDiffer And Not Me.internalName Is Nothing) Then valuesDiffer = Me.internalName.IsValueDifferent(Me.CachedUniverseHierarchyInstance.diagram)
         If (Not valuesDiffer And Not Me.Description Is Nothing) Then valuesDiffer = Me.Description.IsValueDifferent(Me.CachedUniverseHierarchyInstance.diagram)
-        valuesDiffer = keyDiffer
+        valuesDiffer = valuesDiffer Or keyDiffer
         Return valuesDiffer
 
     End Function

@@ -294,7 +294,7 @@ Partial Friend Class TaskSubProcessItem
 
         If Not bDifferent And Not Description Is Nothing Then bDifferent = Description.IsValueDifferent(tempGraphicalObject)
 
-        Return runningTasksIPCodeIsDifferent
+        Return runningTasksIPCodeIsDifferent Or bDifferent
     End Function
 #End Region
 

@@ -122,4 +122,23 @@ Friend Module TestUniverse
         Return rows
     End Function
 
+    ''' <summary>
+    ''' Writes rows of text into a new .xlsx workbook with one sheet, as a user's edited workbook.
+    ''' </summary>
+    Friend Function WriteSheet(name As String, sheetName As String, ParamArray rows As String()()) As String
+        Dim file As String = NewFile(name)
+        Dim book As New NPOI.XSSF.UserModel.XSSFWorkbook
+        Dim sheet As NPOI.SS.UserModel.ISheet = book.CreateSheet(sheetName)
+        For r As Integer = 0 To rows.Length - 1
+            Dim row As NPOI.SS.UserModel.IRow = sheet.CreateRow(r)
+            For c As Integer = 0 To rows(r).Length - 1
+                If rows(r)(c) <> "" Then row.CreateCell(c).SetCellValue(rows(r)(c))
+            Next
+        Next
+        Using stream As New FileStream(file, FileMode.Create)
+            book.Write(stream)
+        End Using
+        Return file
+    End Function
+
 End Module

@@ -12,6 +12,10 @@ Public Class ModelTests
         Return u.getProcessFromExactIPCode("SAL-01").diagram
     End Function
 
+    ''' <summary>
+    ''' Depth counts nesting, not subprocesses: sibling subprocesses give 1, a subprocess inside
+    ''' one gives 2; the universe adds the group and process levels.
+    ''' </summary>
     <Fact>
     Public Sub HierarchyDepthCountsNestedSubprocesses()
         Dim u As Universe = TestUniverse.Build()

@@ -152,4 +152,29 @@ Public Class ImportTests
         Assert.Equal("3", Activity(u, "2-1").userDefinedFields.retrieveFromId("U1").propertyValue)
     End Sub
 
+    <Fact>
+    Public Sub ImportErrorPathsAreRecordedInTheReport()
+        Dim header As String() = PathHeader.Concat({"Functional Group", "Role", "RACI Property"}).ToArray
+        Dim unknownProcess As String = TestUniverse.WriteSheet("Roles.xlsx", "Roles", header,
+            {"SAL", "Sales", "SAL-99", "Nowhere", "1", "Receive order", "", "", "Sales", "Clerk", "Accountable"})
+        Dim importer As New Excel_Interface.ImportRolesExcelFiles()
+        importer.ParseFile(unknownProcess, TestUniverse.Build())
+        Dim report As String = importer.GenerateStatisticsReport().ToString()
+        Assert.Matches("NonExistentProcessErrorStatistics\r?\n.*\r?\n-+\r?\nMessage: SAL-99 Nowhere was not found", report)
+        Assert.Contains("Sheet [Row,Column]: [2,3]", report)
+        Assert.Matches("Application Errors\r?\n.*\r?\nError Count: 0", report)
+
+        Dim wrongSheet As String = TestUniverse.WriteSheet("Roles.xlsx", "Rollen", header, Row(Receive, "Sales", "Clerk", "Accountable"))
+        importer.ParseFile(wrongSheet, TestUniverse.Build())
+        Assert.Contains("Worksheet name ""Rollen"" is invalid", importer.GenerateStatisticsReport().ToString())
+    End Sub
+
+    <Fact>
+    Public Sub ImportRefusesAMissingFileBeforeOpeningIt()
+        Dim importer As New Excel_Interface.ImportRolesExcelFiles()
+        Assert.Throws(Of ArgumentException)(Sub() importer.ParseFile("", TestUniverse.Build()))
+        Assert.Throws(Of ArgumentException)(Sub() importer.ParseFile(Nothing, TestUniverse.Build()))
+        Assert.Throws(Of ArgumentException)(Sub() importer.ParseFile(TestUniverse.NewFile("Missing.xlsx"), TestUniverse.Build()))
+    End Sub
+
 End Class

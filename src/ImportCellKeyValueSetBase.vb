@@ -219,10 +219,11 @@ Friend MustInherit Class ImportCellKeyValueSetBase
                 ' Nothing from the cache means no instance exists for this key yet.
                 If Me.cachedInstanceObject_ Is Nothing Then
                     If Me.canAdd Then
-                        Me._createNewCachedInstance(row, parsedRow)
+                        Me.cachedInstanceObject_ = Me.createNewCachedInstance(row, parsedRow)
                         If Me.cachedInstanceObject_ Is Nothing Then
-                            Throw New Excel_Interface.Exceptions.ImportExcelFileException(String.Format("Failed to create a new cached instance object for {0}.", Me.GetType.ReflectedType.Name), row, -1)
+                            Throw New Excel_Interface.Exceptions.ImportExcelFileException(String.Format("Failed to create a new cached instance object for {0}.", Me.GetType.Name), row, -1)
                         End If
+                        RaiseEvent ObjectAdded(row, parsedRow, Me.cachedInstanceObject_, True, False, False)
 
                     Else
                         ' No instance is held after this, so the next row always goes back to
@@ -353,8 +354,7 @@ Friend MustInherit Class ImportCellKeyValueSetBase
     End Function
 
     ''' <summary>
-    ''' Unlike the creation path in _processRow, this path raises ObjectAdded after creating the
-    ''' instance.
+    ''' Raises ObjectAdded after creating the instance, as the creation path in _processRow does.
     ''' </summary>
     Private Sub _createNewCachedInstance(ByVal row As Integer, ByVal parsedRow As ImportCellKeyValueSetBase)
         Me.cachedInstanceObject_ = Me.createNewCachedInstance(row, parsedRow)

@@ -242,6 +242,8 @@ Friend MustInherit Class ImportDetailKeyValueSetBase
     Private Sub _createNewCachedInstance(ByVal row As Integer, ByVal parsedRow As ImportDetailKeyValueSetBase)
 
         cachedInstanceObject_ = createNewCachedInstance(parsedRow)
+        ' A subclass that adds nothing for this row (Nothing) leaves nothing to load or report.
+        If Me.cachedInstanceObject_ Is Nothing Then Exit Sub
 
         internalLoadFromCachedInstanceObject(Me.cachedInstanceObject_)
         RaiseEvent ObjectAdded(row, parsedRow, Me.cachedInstanceObject_, True, False, False)

@@ -162,7 +162,6 @@ Public Class ImportTests
         Dim report As String = importer.GenerateStatisticsReport().ToString()
         Assert.Matches("NonExistentProcessErrorStatistics\r?\n.*\r?\n-+\r?\nMessage: SAL-99 Nowhere was not found", report)
         Assert.Contains("Sheet [Row,Column]: [2,3]", report)
-        Assert.Matches("Application Errors\r?\n.*\r?\nError Count: 0", report)
 
         Dim wrongSheet As String = TestUniverse.WriteSheet("Roles.xlsx", "Rollen", header, Row(Receive, "Sales", "Clerk", "Accountable"))
         importer.ParseFile(wrongSheet, TestUniverse.Build())

@@ -406,9 +406,10 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
         Dim linkContainsError As Boolean = False
 
-        ' In process mode the depth comes from the diagram being visited. In universe mode it
-        ' keeps the universe-wide value from visitUniverse, so all rows share one layout.
-        If isUniverse = False Then _maxHierarchyDepth = bpmndiag.getMaxHierarchyDepth
+        ' In process mode the depth comes from the diagram being visited, counted like the
+        ' universe's (2 + nesting). In universe mode it keeps the universe-wide value from
+        ' visitUniverse, so all rows share one layout.
+        If isUniverse = False Then _maxHierarchyDepth = 2 + bpmndiag.getMaxHierarchyDepth
 
         ' _diagram is the only scope the process-mode reciprocity search in
         ' addRowsForSubProcess and VisitSubProcItem looks into.
@@ -480,8 +481,10 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                     End If
 
                     ' Only events whose trigger is exactly "Link" become rows. Any other
-                    ' intermediate event produces no row and no progress tick.
-                    If intEvent.trigger = "Link" Then
+                    ' intermediate event produces no row and no progress tick. The diagram's
+                    ' list holds all levels; an event inside a subprocess gets its row from
+                    ' VisitSubProcItem.
+                    If intEvent.trigger = "Link" And BPMNObject.isContainedInSubProcess Is Nothing Then
 
                         ' Subprocess pairs start right after the mainObject columns, at index
                         ' 2 for the process code and name.

@@ -8,8 +8,9 @@ Imports UniverseCollector
 ''' Builds the small universe the job tests run on, and reads the workbooks the jobs write.
 ''' Group SAL (Operations) holds process SAL-01: lanes Sales and Warehouse, task 1 "Receive order"
 ''' with all details, task 2 converted to the subprocess "Ship" with task 2-1 "Pack" inside, gateway
-''' "Paid?", start, end and link events and data object "Invoice". Group IT (Infrastructure) holds
-''' process IT-01 with task 1 "Install".
+''' "Paid?", start and end events, link event "To install" (after task 1) and, inside "Ship", link
+''' event "Ask IT", both to IT-01, and data object "Invoice". Group IT (Infrastructure) holds
+''' process IT-01 with task 1 "Install" and link event "From sales" back to SAL-01.
 ''' </summary>
 Friend Module TestUniverse
 
@@ -46,17 +47,22 @@ Friend Module TestUniverse
         Dim pack As New BPMNTask With {.IPCode = "2-1", .name = "Pack", .middlePoint = New Point(60, 40), .size = BPMNSettings.defaultTaskSize,
                                        .BPMNDiagram = d, .isContainedInSubProcess = ship, .isContainedInPool = ship.isContainedInPool, .isContainedInLaneOfPool = ship.isContainedInLaneOfPool}
         ship.graphicalObjects.Add(pack)
+        ship.graphicalObjects.Add(New BPMNIntermediateEvent With {.name = "Ask IT", .IPCode = "IT-01", .trigger = "Link", .middlePoint = New Point(200, 40), .BPMNDiagram = d, .isContainedInSubProcess = ship})
 
         Dim paid As New BPMNGateway With {.name = "Paid?", .middlePoint = New Point(200, 100), .size = BPMNSettings.defaultGateWaySize}
         paid.setDataBasedXOR()
         Place(d, paid)
         Place(d, New BPMNStartEvent With {.name = "Order in", .middlePoint = New Point(20, 100)})
         Place(d, New BPMNEndEvent With {.name = "Done", .middlePoint = New Point(500, 100)})
-        Place(d, New BPMNIntermediateEvent With {.name = "To install", .IPCode = "IT-01", .trigger = "Link", .middlePoint = New Point(400, 100)})
+        Dim toInstall As New BPMNIntermediateEvent With {.name = "To install", .IPCode = "IT-01", .trigger = "Link", .middlePoint = New Point(400, 100)}
+        toInstall.preSetConnectedBySequenceFlows.Add(receive)
+        Place(d, toInstall)
         Place(d, New BPMNDataobject With {.name = "Invoice", .middlePoint = New Point(300, 150)})
 
         Dim it As functionClass = AddGroup(u, u.valueChain.infrastructureFunctions, "IT", "IT", "Infrastructure")
-        AddTask(AddProcess(it, "IT-01", "Install"), "1", "Install", New Point(60, 100))
+        Dim install As BPMNDiagram = AddProcess(it, "IT-01", "Install")
+        AddTask(install, "1", "Install", New Point(60, 100))
+        Place(install, New BPMNIntermediateEvent With {.name = "From sales", .IPCode = "SAL-01", .trigger = "Link", .middlePoint = New Point(200, 100)})
         Return u
     End Function
 

@@ -3,6 +3,10 @@ Imports System.IO
 Imports BPMN
 Imports BPMN.additionalInfo
 Imports UniverseCollector
+Imports Xunit
+
+' The library keeps one cancel flag and shares statistics between importers, so tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Builds the small universe the job tests run on, and reads the workbooks the jobs write.

@@ -55,7 +55,8 @@ Partial Friend Class TaskSubProcesses
     End Function
 
     ''' <summary>
-    ''' Loads each occurrence in enumeration order, all at the same currentPoint_. Loading stops
+    ''' Loads each occurrence in enumeration order; a shape one of them creates moves currentPoint_
+    ''' on for the next. Loading stops
     ''' after the first occurrence with an invalid key, so later occurrences on that row are not
     ''' loaded.
     ''' </summary>
@@ -73,6 +74,7 @@ Partial Friend Class TaskSubProcesses
             mci = CType(de.Value, TaskSubProcessItem)
             mci.CurrentPoint = currentPoint_
             loadFromImportRowResult = mci.LoadFromImportRow(row, range)
+            currentPoint_ = mci.CurrentPoint
 
             'Cache hte last successful item processed based on whether or not it succeeded and if the object exists in the universe
             'or was successfully added in.

@@ -171,7 +171,9 @@ Friend MustInherit Class ImportCellKeyValueSetBase
 
         If Not (parsedRow.internalKey Is Nothing) Then
             If parsedRow.internalKey.IsValid And Not (Me.cachedInstanceObject_ Is Nothing) Then
-                If parsedRow.internalKey.Value = CStr(parsedRow.internalKey.GetValue(Me.cachedInstanceObject_)) Then
+                ' The same key under another parent (a task "1" of the next process, the same role of
+                ' the next task) is another object, so the held one must also be what the cache gives.
+                If parsedRow.internalKey.Value = CStr(parsedRow.internalKey.GetValue(Me.cachedInstanceObject_)) AndAlso Me.getNewInstanceForCache(parsedRow) Is Me.cachedInstanceObject_ Then
                     rc = True
                 End If
 

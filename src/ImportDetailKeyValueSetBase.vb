@@ -149,7 +149,7 @@ Friend MustInherit Class ImportDetailKeyValueSetBase
 #Region " _shouldGetNewCachedUniverseHierarchyInstance "
     ''' <summary>
     ''' True when nothing is cached yet, or when the row key is valid and differs from the cached
-    ''' object's key. If the key is not valid and an object is cached, the cache is kept, so such
+    ''' object's key or the cache gives another object for it. If the key is not valid and an object is cached, the cache is kept, so such
     ''' rows stay attached to the last object.
     ''' </summary>
     Private Function _shouldGetNewCachedUniverseHierarchyInstance(ByVal parsedRow As ImportDetailKeyValueSetBase) As Boolean
@@ -161,7 +161,8 @@ Friend MustInherit Class ImportDetailKeyValueSetBase
                 ' The comparison goes through CStr and string equality, so the key on the cached
                 ' object must be a string. The assert flags any other type in debug builds.
                 Debug.Assert(TypeOf ((internalKey.GetValue(keyValueObjectInstance(Me.cachedInstanceObject_)))) Is String, "Assumed ipCode and Abbreviation to be of type string")
-                If CStr((internalKey.GetValue(keyValueObjectInstance(Me.cachedInstanceObject_)))) = parsedRow.internalKey.Value Then
+                ' The same key under another parent is another object, so the cache must give this one.
+                If CStr((internalKey.GetValue(keyValueObjectInstance(Me.cachedInstanceObject_)))) = parsedRow.internalKey.Value AndAlso getNewInstanceForCache(parsedRow) Is Me.cachedInstanceObject_ Then
                     returnValue = False
                 End If
 

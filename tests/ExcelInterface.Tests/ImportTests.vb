@@ -78,6 +78,7 @@ Public Class ImportTests
         Dim header As String() = PathHeader.Concat({"Functional Group", "Role", "RACI Property", "Swimlane", "IP ID"}).ToArray
         Dim file As String = TestUniverse.WriteSheet("Roles.xlsx", "Roles", header,
             Row(Receive, "Sales", "Clerk", "Responsible Accountable"),
+            Row(Pack, "Sales", "Clerk", "Accountable"),
             Row(Receive, "Sales", "Manager", "Consulting"),
             Row(Pack, "Warehouse", "Packer", "Responsible"))
         Dim u As Universe = TestUniverse.Build()
@@ -90,6 +91,8 @@ Public Class ImportTests
         Assert.False(clerk.information)
         Assert.True(sales.retrieveRoleFromName("Manager").consulting)
         Assert.True(Activity(u, "2-1").roles.getFunctionalGroupItem("Warehouse", "").retrieveRoleFromName("Packer").responsible)
+        Dim packClerk As functionalGroupItemClass.roleItemClass = Activity(u, "2-1").roles.getFunctionalGroupItem("Sales", "").retrieveRoleFromName("Clerk")
+        Assert.True(packClerk.accountable And Not packClerk.responsible)
     End Sub
 
     <Fact>
@@ -144,6 +147,7 @@ Public Class ImportTests
             "Task/Subprocess IP Code", "Task/Subprocess Name", "Task/Subprocess IP Code", "Task/Subprocess Name", "Cost", "IP ID"}
         Dim file As String = TestUniverse.WriteSheet("UserDefinedFields.xlsx", "Tasks and Subprocesses", header,
             {"SAL", "Sales", "SAL-01", "Order to cash", "1", "Receive order", "", "", "15"},
+            {"IT", "IT", "IT-01", "Install", "1", "Install", "", "", "7"},
             {"SAL", "Sales", "SAL-01", "Order to cash", "2", "Ship", "2-1", "Pack", "3"})
         Dim u As Universe = TestUniverse.Build()
 
@@ -151,6 +155,8 @@ Public Class ImportTests
 
         Assert.Equal("15", Activity(u, "1").userDefinedFields.retrieveFromId("U1").propertyValue)
         Assert.Equal("3", Activity(u, "2-1").userDefinedFields.retrieveFromId("U1").propertyValue)
+        Dim install As BPMNActivityObject = u.valueChain.getFunctionFromName("IT").processes.item(0).diagram.getAllTasksAndSubprocessesInDiagram().getFromIPCode("1")
+        Assert.Equal("7", install.userDefinedFields.retrieveFromId("U1").propertyValue)
     End Sub
 
     <Fact>

@@ -163,12 +163,14 @@ Public Class ImportTests
     Public Sub ImportErrorPathsAreRecordedInTheReport()
         Dim header As String() = PathHeader.Concat({"Functional Group", "Role", "RACI Property"}).ToArray
         Dim unknownProcess As String = TestUniverse.WriteSheet("Roles.xlsx", "Roles", header,
-            {"SAL", "Sales", "SAL-99", "Nowhere", "1", "Receive order", "", "", "Sales", "Clerk", "Accountable"})
+            {"SAL", "Sales", "SAL-99", "Nowhere", "1", "Receive order", "", "", "Sales", "Clerk", "Accountable"},
+            {"SAL", "Sales", "SAL-01", "Order to kash", "1", "Receive order", "", "", "Sales", "Clerk", "Responsible"})
         Dim importer As New Excel_Interface.ImportRolesExcelFiles()
         importer.ParseFile(unknownProcess, TestUniverse.Build())
         Dim report As String = importer.GenerateStatisticsReport().ToString()
         Assert.Matches("NonExistentProcessErrorStatistics\r?\n.*\r?\n-+\r?\nMessage: SAL-99 Nowhere was not found", report)
         Assert.Contains("Sheet [Row,Column]: [2,3]", report)
+        Assert.Matches("ProcessObjectNameMismatchProcessErrorStatistics\r?\n.*\r?\n-+\r?\nMessage: SAL-01 has a different name", report)
 
         Dim wrongSheet As String = TestUniverse.WriteSheet("Roles.xlsx", "Rollen", header, Row(Receive, "Sales", "Clerk", "Accountable"))
         importer.ParseFile(wrongSheet, TestUniverse.Build())

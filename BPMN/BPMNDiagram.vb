@@ -95,7 +95,7 @@ Public Class BPMNDiagram
     End Function
 
     Public Function getTaskFromIPCode(ByVal ipCode As String) As BPMNTask
-        Return _allObjects.OfType(Of BPMNTask).FirstOrDefault(Function(t) t.IPCode = ipCode)
+        Return _allObjects.OfType(Of BPMNTask).FirstOrDefault(Function(t) t.isTask And t.IPCode = ipCode)
     End Function
 
     Public Function getSubProcessesFromIPCode(ByVal ipCode As String) As BPMNSubProcess

@@ -43,7 +43,7 @@ Public MustInherit Class BPMNGraphicalObject
 
     Public ReadOnly Property isTask As Boolean
         Get
-            Return TypeOf Me Is BPMNTask
+            Return Me.GetType Is GetType(BPMNTask)
         End Get
     End Property
     Public ReadOnly Property isSubProcess As Boolean
@@ -135,10 +135,18 @@ Public MustInherit Class BPMNActivityObject
 End Class
 
 ''' <summary>
-''' An atomic activity.
+''' An atomic activity, and the base of the subprocess it can become: a subprocess carries a
+''' task's details. isTask is True for a plain task only.
 ''' </summary>
 Public Class BPMNTask
     Inherits BPMNActivityObject
+
+    Public Sub New()
+    End Sub
+
+    Protected Sub New(ByVal source As BPMNTask)
+        MyBase.New(source)
+    End Sub
 
     ''' <summary>
     ''' Replaces this task, in place, by a subprocess with the same id, code, name, position,
@@ -162,7 +170,7 @@ End Class
 ''' its shapes are placed in.
 ''' </summary>
 Public Class BPMNSubProcess
-    Inherits BPMNActivityObject
+    Inherits BPMNTask
 
     Public ReadOnly Property graphicalObjects As New Collections.BPMNGraphicalObjects
     Public ReadOnly Property pool As New BPMNPool

@@ -80,7 +80,8 @@ Public Class ImportTests
             Row(Receive, "Sales", "Clerk", "Responsible Accountable"),
             Row(Pack, "Sales", "Clerk", "Accountable"),
             Row(Receive, "Sales", "Manager", "Consulting"),
-            Row(Pack, "Warehouse", "Packer", "Responsible"))
+            Row(Pack, "Warehouse", "Packer", "Responsible"),
+            Row({"SAL", "Sales", "SAL-01", "Order to cash", "2", "Ship", "", ""}, "Transport", "Driver", "Responsible"))
         Dim u As Universe = TestUniverse.Build()
 
         Call New Excel_Interface.ImportRolesExcelFiles().ParseFile(file, u)
@@ -93,6 +94,7 @@ Public Class ImportTests
         Assert.True(Activity(u, "2-1").roles.getFunctionalGroupItem("Warehouse", "").retrieveRoleFromName("Packer").responsible)
         Dim packClerk As functionalGroupItemClass.roleItemClass = Activity(u, "2-1").roles.getFunctionalGroupItem("Sales", "").retrieveRoleFromName("Clerk")
         Assert.True(packClerk.accountable And Not packClerk.responsible)
+        Assert.True(Activity(u, "2").roles.getFunctionalGroupItem("Transport", "").retrieveRoleFromName("Driver").responsible)
     End Sub
 
     <Fact>

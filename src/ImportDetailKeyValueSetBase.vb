@@ -149,8 +149,8 @@ Friend MustInherit Class ImportDetailKeyValueSetBase
 #Region " _shouldGetNewCachedUniverseHierarchyInstance "
     ''' <summary>
     ''' True when nothing is cached yet, or when the row key is valid and differs from the cached
-    ''' object's key or the cache gives another object for it. If the key is not valid and an object is cached, the cache is kept, so such
-    ''' rows stay attached to the last object.
+    ''' object's key or the cache gives another object for it. If the key is not valid and an
+    ''' object is cached, the cache is kept, so such rows stay attached to the last object.
     ''' </summary>
     Private Function _shouldGetNewCachedUniverseHierarchyInstance(ByVal parsedRow As ImportDetailKeyValueSetBase) As Boolean
         Dim returnValue As Boolean = True

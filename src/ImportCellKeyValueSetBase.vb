@@ -12,8 +12,8 @@ Friend MustInherit Class ImportCellKeyValueSetBase
 
 #Region "Private Members"
     ''' <summary>
-    ''' The instance resolved for the last processed row. It is kept across rows, so consecutive
-    ''' rows with the same key reuse it instead of querying the cache again.
+    ''' The instance resolved for the last processed row. It is kept across rows, and a row with
+    ''' the same key reuses it only when the lookup under the current parent returns it.
     ''' </summary>
     Private cachedInstanceObject_ As Object = Nothing
     Private exitOnInvalidKey_ As Boolean = False

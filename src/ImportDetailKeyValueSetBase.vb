@@ -6,7 +6,7 @@ Imports Microsoft.Office.Interop
 
 ''' <summary>
 ''' Base for value sets where many rows share one cached object. The object is kept across rows and
-''' is only looked up again when a row has a valid key that differs from the cached object's key.
+''' is reused only when the lookup under the current parent returns it.
 ''' </summary>
 Friend MustInherit Class ImportDetailKeyValueSetBase
     Inherits ImportObjectValueSetWithKeyBase

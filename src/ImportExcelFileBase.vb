@@ -264,8 +264,8 @@ Public MustInherit Class ImportExcelFileBase
 
     ''' <summary>
     ''' Builds the report text from the current statistics and then resets them, so a second
-    ''' call without a new import reports empty counts. At least one allowed sheet must have
-    ''' been parsed so that a tracker exists.
+    ''' call without a new import reports empty counts. At least one sheet must have been read
+    ''' so that a tracker exists.
     ''' </summary>
     Public Function GenerateStatisticsReport() As StringBuilder
         Dim writer As StatisticsReportOutput

@@ -23,8 +23,7 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
     Private lastRowIndexUsedForAddUpdate_ As Int32 = -1
 
     ''' <summary>
-    ''' These signatures match ExecuteRow and ExecuteColumn, so the work can be started with
-    ''' BeginInvoke.
+    ''' These signatures match ExecuteRow and ExecuteColumn. Each row is run through Invoke.
     ''' </summary>
     Public Delegate Sub ExecuteRowHandler(ByVal row As Int32, ByVal range As Microsoft.Office.Interop.Excel.Range, ByVal valueSets As IProcessImportValueSet())
     Public Delegate Sub ExecuteColumnHandler(ByVal row As Int32, ByVal range As Microsoft.Office.Interop.Excel.Range, ByVal valueSet As IProcessImportValueSet)

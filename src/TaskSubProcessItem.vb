@@ -286,8 +286,8 @@ Partial Friend Class TaskSubProcessItem
 
         Dim tempGraphicalObject As BPMN.BPMNGraphicalObject = CType(cachedInstanceObject, BPMN.BPMNGraphicalObject)
 
-        ' Only tasks and subprocesses compare IPCode. For gateways, events and data objects this
-        ' method returns False.
+        ' Only tasks and subprocesses compare IPCode. For gateways, events and data objects only
+        ' the name and description are compared.
         If taskSubProcessType_ = TaskSubProcessTypes.Task Or taskSubProcessType_ = TaskSubProcessTypes.SubProcess Then runningTasksIPCodeIsDifferent = internalKey.IsValueDifferent(CType(cachedInstanceObject, BPMN.BPMNActivityObject))
 
         If Not bDifferent And Not internalName Is Nothing Then bDifferent = internalName.IsValueDifferent(tempGraphicalObject)

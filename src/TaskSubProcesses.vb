@@ -56,9 +56,8 @@ Partial Friend Class TaskSubProcesses
 
     ''' <summary>
     ''' Loads each occurrence in enumeration order; a shape one of them creates moves currentPoint_
-    ''' on for the next. Loading stops
-    ''' after the first occurrence with an invalid key, so later occurrences on that row are not
-    ''' loaded.
+    ''' on for the next. Loading stops after the first occurrence with an invalid key, so later
+    ''' occurrences on that row are not loaded.
     ''' </summary>
     Public Overrides Function LoadFromImportRow(ByVal row As Integer, ByVal range As Microsoft.Office.Interop.Excel.Range) As Object
         Dim mciEnum As IEnumerator = Me.GetEnumerator()

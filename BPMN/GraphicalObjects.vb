@@ -94,19 +94,13 @@ Public MustInherit Class BPMNFlowObject
     End Sub
 
     ''' <summary>
-    ''' Takes the place of source: its code, its flows, and its entry in each neighbour's flows.
+    ''' Takes the place of source: its code and its flows.
     ''' </summary>
     Protected Sub New(ByVal source As BPMNFlowObject)
         MyBase.New(source)
         IPCode = source.IPCode
         preSetConnectedBySequenceFlows = source.preSetConnectedBySequenceFlows
         postSetConnectedBySequenceFlows = source.postSetConnectedBySequenceFlows
-        For Each n As BPMNFlowObject In preSetConnectedBySequenceFlows
-            n.postSetConnectedBySequenceFlows(n.postSetConnectedBySequenceFlows.IndexOf(source)) = Me
-        Next
-        For Each n As BPMNFlowObject In postSetConnectedBySequenceFlows
-            n.preSetConnectedBySequenceFlows(n.preSetConnectedBySequenceFlows.IndexOf(source)) = Me
-        Next
     End Sub
 End Class
 

@@ -3,7 +3,6 @@
 ' and saved through NPOI (.xls as HSSF, any other extension as XSSF).
 Imports System.IO
 Imports System.Reflection
-Imports System.Threading
 Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 Imports NPOI.SS.Util
@@ -108,12 +107,10 @@ Namespace Microsoft.Office.Interop.Excel
 
     ''' <summary>
     ''' Sheets in tab order plus the active one. Grid size is Excel's: 1,048,576 x 16,384, or
-    ''' 65,536 x 256 when loaded from an .xls file. All cell access goes through lock, because
-    ''' import rows are read from several threads at once.
+    ''' 65,536 x 256 when loaded from an .xls file.
     ''' </summary>
     Public Class Workbook
         Friend ReadOnly app As Application
-        Friend ReadOnly lock As New Object
         Friend ReadOnly list As New List(Of Worksheet)
         Friend active As Integer
         Friend sheetsMade As Integer
@@ -153,31 +150,29 @@ Namespace Microsoft.Office.Interop.Excel
         Public Sub SaveCopyAs(Filename As Object)
             Dim file As String = CStr(Filename)
             Dim x As IWorkbook
-            SyncLock lock
-                If Path.GetExtension(file).Equals(".xls", StringComparison.OrdinalIgnoreCase) Then x = New HSSFWorkbook() Else x = New XSSFWorkbook()
-                xw = x
-                styles = New Dictionary(Of String, ICellStyle)
-                nextColor = &H3F
-                For Each ws As Worksheet In list
-                    ws.WriteTo(x.CreateSheet(ws.Name))
-                Next
-                For i As Integer = 0 To list.Count - 1
-                    x.GetSheetAt(i).IsSelected = (i = active)
-                Next
-                x.SetActiveSheet(active)
-                xw = Nothing
-                styles = Nothing
-            End SyncLock
+            If Path.GetExtension(file).Equals(".xls", StringComparison.OrdinalIgnoreCase) Then x = New HSSFWorkbook() Else x = New XSSFWorkbook()
+            xw = x
+            styles = New Dictionary(Of String, ICellStyle)
+            nextColor = &H3F
+            For Each ws As Worksheet In list
+                ws.WriteTo(x.CreateSheet(ws.Name))
+            Next
+            For i As Integer = 0 To list.Count - 1
+                x.GetSheetAt(i).IsSelected = (i = active)
+            Next
+            x.SetActiveSheet(active)
+            xw = Nothing
+            styles = Nothing
             Using stream As New FileStream(file, FileMode.Create, FileAccess.Write)
                 x.Write(stream, False)
             End Using
         End Sub
 
         ''' <summary>
-        ''' One NPOI style per distinct format; dateFormat is set for Date values.
+        ''' One NPOI style per distinct format.
         ''' </summary>
-        Friend Function StyleOf(f As Dictionary(Of String, Object), dateFormat As String) As ICellStyle
-            Dim id As String = String.Join("|", f.OrderBy(Function(p) p.Key).Select(Function(p) p.Key & "=" & CStr(p.Value))) & "|" & dateFormat
+        Friend Function StyleOf(f As Dictionary(Of String, Object)) As ICellStyle
+            Dim id As String = String.Join("|", f.OrderBy(Function(p) p.Key).Select(Function(p) p.Key & "=" & CStr(p.Value)))
             Dim s As ICellStyle = Nothing
             If styles.TryGetValue(id, s) Then Return s
             s = xw.CreateCellStyle()
@@ -210,7 +205,6 @@ Namespace Microsoft.Office.Interop.Excel
                     DirectCast(s, XSSFCellStyle).SetFillForegroundColor(New XSSFColor(New Byte() {rgb(0), rgb(1), rgb(2)}))
                 End If
             End If
-            If dateFormat IsNot Nothing Then s.DataFormat = xw.CreateDataFormat().GetFormat(dateFormat)
             Return s
         End Function
 
@@ -282,31 +276,16 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
 
         ''' <summary>
-        ''' Inserts Count new sheets (Missing means 1) after After, else before Before, else
-        ''' before the active sheet. They are named SheetN; the last one added becomes active
-        ''' and is returned.
+        ''' Inserts one new sheet after After, else before the active sheet. It is named SheetN,
+        ''' becomes active and is returned.
         ''' </summary>
         Public Function Add(Optional Before As Object = Nothing, Optional After As Object = Nothing, Optional Count As Object = Nothing, Optional [Type] As Object = Nothing) As Object
-            SyncLock book.lock
-                Dim at As Integer = book.active
-                If TypeOf After Is Worksheet Then
-                    at = book.list.IndexOf(DirectCast(After, Worksheet)) + 1
-                ElseIf TypeOf Before Is Worksheet Then
-                    at = book.list.IndexOf(DirectCast(Before, Worksheet))
-                End If
-                Dim n As Integer = If(Count Is Nothing OrElse TypeOf Count Is Missing, 1, CInt(Count))
-                For i As Integer = 1 To n
-                    Dim name As String
-                    Do
-                        book.sheetsMade += 1
-                        name = "Sheet" & book.sheetsMade
-                    Loop While book.list.Exists(Function(s) s.Name.Equals(name, StringComparison.OrdinalIgnoreCase))
-                    book.list.Insert(at, New Worksheet(book, name))
-                    book.active = at
-                    at += 1
-                Next
-                Return book.list(book.active)
-            End SyncLock
+            Dim at As Integer = book.active
+            If TypeOf After Is Worksheet Then at = book.list.IndexOf(DirectCast(After, Worksheet)) + 1
+            book.sheetsMade += 1
+            book.list.Insert(at, New Worksheet(book, "Sheet" & book.sheetsMade))
+            book.active = at
+            Return book.list(at)
         End Function
     End Class
 
@@ -319,30 +298,13 @@ Namespace Microsoft.Office.Interop.Excel
         Friend ReadOnly values As New Dictionary(Of Long, Object)
         Friend ReadOnly formats As New Dictionary(Of Long, Layer)
         Friend ReadOnly widths As New Dictionary(Of Integer, Double)
-        Private name_ As String
+        Public Property Name As String
         Public ReadOnly Property PageSetup As New PageSetup
 
         Friend Sub New(owner As Workbook, name As String)
             book = owner
-            name_ = name
+            Me.Name = name
         End Sub
-
-        ''' <summary>
-        ''' Throws, as Excel does, for a name that is empty, too long, has a character not
-        ''' allowed, or is already used by another sheet of the workbook.
-        ''' </summary>
-        Public Property Name As String
-            Get
-                Return name_
-            End Get
-            Set(value As String)
-                WorkbookUtil.ValidateSheetName(value)
-                If book.list.Exists(Function(s) s IsNot Me AndAlso s.name_.Equals(value, StringComparison.OrdinalIgnoreCase)) Then
-                    Throw New ArgumentException("A sheet named '" & value & "' already exists.")
-                End If
-                name_ = value
-            End Set
-        End Property
 
         Public ReadOnly Property Cells As Range
             Get
@@ -392,13 +354,13 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>
         ''' Stores what Excel keeps for a value: Nothing and "" clear the cell, a leading
         ''' apostrophe marks text and is dropped, other text stays text (at most 32,767
-        ''' characters), numbers become Double; Boolean and Date are kept.
+        ''' characters), numbers become Double; Boolean is kept.
         ''' </summary>
         Friend Sub SetValue(r As Integer, c As Integer, v As Object)
             Select Case Convert.GetTypeCode(v)
                 Case TypeCode.Empty, TypeCode.DBNull
                     v = Nothing
-                Case TypeCode.Boolean, TypeCode.DateTime
+                Case TypeCode.Boolean
                 Case TypeCode.String, TypeCode.Char, TypeCode.Object
                     Dim s As String = v.ToString()
                     If s.StartsWith("'") Then s = s.Substring(1)
@@ -418,7 +380,7 @@ Namespace Microsoft.Office.Interop.Excel
             Next
             For c As Integer = 1 To lastCol
                 Dim f As Dictionary(Of String, Object) = FormatAt(0, c)
-                If f.Count > 0 Then sh.SetDefaultColumnStyle(c - 1, book.StyleOf(f, Nothing))
+                If f.Count > 0 Then sh.SetDefaultColumnStyle(c - 1, book.StyleOf(f))
             Next
             For Each w In widths
                 sh.SetColumnWidth(w.Key - 1, CInt(w.Value * 256))
@@ -426,8 +388,8 @@ Namespace Microsoft.Office.Interop.Excel
             For Each k As Long In values.Keys.Union(formats.Keys).Where(Function(x) x >= 32768).OrderBy(Function(x) x)
                 Dim r As Integer = CInt(k \ 32768), c As Integer = CInt(k Mod 32768)
                 Dim row As IRow = If(sh.GetRow(r - 1), sh.CreateRow(r - 1))
-                If c = 0 Then row.RowStyle = book.StyleOf(FormatAt(r, 0), Nothing) : Continue For
-                Dim cell As ICell = row.CreateCell(c - 1), v As Object = Nothing, dateFormat As String = Nothing
+                If c = 0 Then row.RowStyle = book.StyleOf(FormatAt(r, 0)) : Continue For
+                Dim cell As ICell = row.CreateCell(c - 1), v As Object = Nothing
                 values.TryGetValue(k, v)
                 If TypeOf v Is String Then
                     cell.SetCellValue(CStr(v))
@@ -435,12 +397,9 @@ Namespace Microsoft.Office.Interop.Excel
                     cell.SetCellValue(CDbl(v))
                 ElseIf TypeOf v Is Boolean Then
                     cell.SetCellValue(CBool(v))
-                ElseIf TypeOf v Is Date Then
-                    cell.SetCellValue(CDate(v))
-                    dateFormat = If(CDate(v).TimeOfDay.Ticks = 0, "m/d/yyyy", "m/d/yyyy h:mm")
                 End If
                 Dim cf As Dictionary(Of String, Object) = FormatAt(r, c)
-                If cf.Count > 0 OrElse dateFormat IsNot Nothing Then cell.CellStyle = book.StyleOf(cf, dateFormat)
+                If cf.Count > 0 Then cell.CellStyle = book.StyleOf(cf)
             Next
             PageSetup.WriteTo(sh)
         End Sub
@@ -465,16 +424,15 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>
         ''' Two indices give one cell. One index (ColumnIndex omitted, Nothing or Missing) gives
-        ''' the nth row of a rows view or the nth column of a columns view (in the same view), or
-        ''' the nth cell counted across the rows of a cells view. Setting it sets that Value.
+        ''' the nth row of a rows view, else the nth column, in a columns view. Setting it sets
+        ''' that Value.
         ''' </summary>
         Default Public Property Item(RowIndex As Object, Optional ColumnIndex As Object = Nothing) As Object
             Get
                 Dim n As Integer = CInt(RowIndex) - 1
                 If ColumnIndex IsNot Nothing AndAlso Not TypeOf ColumnIndex Is Missing Then Return New Range(ws, r1 + n, c1 + CInt(ColumnIndex) - 1, 1, 1)
                 If view = RowsView Then Return New Range(ws, r1 + n, c1, 1, w, RowsView)
-                If view = ColumnsView Then Return New Range(ws, r1, c1 + n, h, 1, ColumnsView)
-                Return New Range(ws, r1 + n \ w, c1 + n Mod w, 1, 1)
+                Return New Range(ws, r1, c1 + n, h, 1, ColumnsView)
             End Get
             Set(value As Object)
                 DirectCast(Item(RowIndex, ColumnIndex), Range).Value = value
@@ -482,40 +440,23 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
 
         ''' <summary>
-        ''' One cell gives its value (Nothing when empty); more cells give a 1-based 2-D array.
-        ''' Setting a 2-D array writes it from the top-left cell; a 1-D array is written as a row
-        ''' into every row of the range; a single value goes into every cell.
+        ''' The value of the top-left cell (Nothing when empty). Setting a 1-D array writes it as a
+        ''' row into every row of the range; a single value goes into every cell.
         ''' </summary>
         Public Property Value(Optional RangeValueDataType As Object = Nothing) As Object
             Get
-                SyncLock ws.book.lock
-                    Dim v As Object = Nothing
-                    If h = 1 AndAlso w = 1 Then ws.values.TryGetValue(Key(r1, c1), v) : Return v
-                    Dim a As Array = Array.CreateInstance(GetType(Object), {h, w}, {1, 1})
-                    For i As Integer = 0 To h - 1
-                        For j As Integer = 0 To w - 1
-                            v = Nothing
-                            ws.values.TryGetValue(Key(r1 + i, c1 + j), v)
-                            a.SetValue(v, i + 1, j + 1)
-                        Next
-                    Next
-                    Return a
-                End SyncLock
+                Dim v As Object = Nothing
+                ws.values.TryGetValue(Key(r1, c1), v)
+                Return v
             End Get
             Set(v As Object)
-                SyncLock ws.book.lock
-                    Dim a As Array = If(TypeOf v Is String, Nothing, TryCast(v, Array))
-                    Dim height As Integer = If(a Is Nothing OrElse a.Rank = 1, h, Math.Min(h, a.GetLength(0)))
-                    Dim width As Integer = If(a Is Nothing, w, Math.Min(w, a.GetLength(a.Rank - 1)))
-                    For i As Integer = 0 To height - 1
-                        For j As Integer = 0 To width - 1
-                            Dim x As Object = v
-                            If a IsNot Nothing AndAlso a.Rank = 1 Then x = a.GetValue(a.GetLowerBound(0) + j)
-                            If a IsNot Nothing AndAlso a.Rank = 2 Then x = a.GetValue(a.GetLowerBound(0) + i, a.GetLowerBound(1) + j)
-                            ws.SetValue(r1 + i, c1 + j, x)
-                        Next
+                Dim a As Array = If(TypeOf v Is String, Nothing, TryCast(v, Array))
+                Dim width As Integer = If(a Is Nothing, w, Math.Min(w, a.Length))
+                For i As Integer = 0 To h - 1
+                    For j As Integer = 0 To width - 1
+                        ws.SetValue(r1 + i, c1 + j, If(a Is Nothing, v, a.GetValue(a.GetLowerBound(0) + j)))
                     Next
-                End SyncLock
+                Next
             End Set
         End Property
 
@@ -612,24 +553,18 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property ColumnWidth As Object
             Get
                 Dim width As Double
-                SyncLock ws.book.lock
-                    Return If(ws.widths.TryGetValue(c1, width), width, 8.43)
-                End SyncLock
+                Return If(ws.widths.TryGetValue(c1, width), width, 8.43)
             End Get
             Set(value As Object)
-                SyncLock ws.book.lock
-                    For c As Integer = c1 To c1 + w - 1
-                        ws.widths(c) = CDbl(value)
-                    Next
-                End SyncLock
+                For c As Integer = c1 To c1 + w - 1
+                    ws.widths(c) = CDbl(value)
+                Next
             End Set
         End Property
 
         Friend Function GetFmt(name As String, unset As Object) As Object
             Dim v As Object = Nothing
-            SyncLock ws.book.lock
-                Return If(ws.FormatAt(r1, c1).TryGetValue(name, v), v, unset)
-            End SyncLock
+            Return If(ws.FormatAt(r1, c1).TryGetValue(name, v), v, unset)
         End Function
 
         ''' <summary>
@@ -637,20 +572,19 @@ Namespace Microsoft.Office.Interop.Excel
         ''' columns, whole rows, or each cell.
         ''' </summary>
         Friend Sub SetFmt(name As String, v As Object)
-            Dim stamp As New KeyValuePair(Of Long, Object)(Interlocked.Increment(stamps), v)
+            stamps += 1
+            Dim stamp As New KeyValuePair(Of Long, Object)(stamps, v)
             Dim allRows As Boolean = (h = ws.book.maxRows), allCols As Boolean = (w = ws.book.maxCols)
-            SyncLock ws.book.lock
-                For r As Integer = If(allRows, 0, r1) To If(allRows, 0, r1 + h - 1)
-                    For c As Integer = If(allCols, 0, c1) To If(allCols, 0, c1 + w - 1)
-                        Dim l As Layer = Nothing
-                        If Not ws.formats.TryGetValue(Key(r, c), l) Then
-                            l = New Layer
-                            ws.formats(Key(r, c)) = l
-                        End If
-                        l(name) = stamp
-                    Next
+            For r As Integer = If(allRows, 0, r1) To If(allRows, 0, r1 + h - 1)
+                For c As Integer = If(allCols, 0, c1) To If(allCols, 0, c1 + w - 1)
+                    Dim l As Layer = Nothing
+                    If Not ws.formats.TryGetValue(Key(r, c), l) Then
+                        l = New Layer
+                        ws.formats(Key(r, c)) = l
+                    End If
+                    l(name) = stamp
                 Next
-            End SyncLock
+            Next
         End Sub
     End Class
 

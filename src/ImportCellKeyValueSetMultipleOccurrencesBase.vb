@@ -374,7 +374,7 @@ Friend MustInherit Class ImportCellKeyValueSetMultipleOccurrencesBase
 
             If Not Me.isDisposed_ Then
                 _cleanupInstance()
-                Me.isDisposed_ = False
+                Me.isDisposed_ = True
             End If
 
             GC.SuppressFinalize(Me)

@@ -123,10 +123,10 @@ Friend MustInherit Class ImportCellValueSetMultipleOccurrencesBase
         Dim startingIndex As Integer = initializationValuesForList_.StartingIndex
         Dim currentParent As IProcessImportValueSet = parent_
         numberOfOccurrences_ = 0
-        ' The bound is inclusive, so NumberOfItemsToCreate + 1 items are built. With
-        ' StartingIndex 10, 4 columns and NumberOfItemsToCreate 2, items start at columns 10,
-        ' 14 and 18, and NumberOfOccurrences ends at 3.
-        For i As Integer = 0 To initializationValuesForList_.NumberOfItemsToCreate
+        ' NumberOfItemsToCreate items are built. With StartingIndex 10, 4 columns and
+        ' NumberOfItemsToCreate 2, items start at columns 10 and 14, and NumberOfOccurrences
+        ' ends at 2.
+        For i As Integer = 0 To initializationValuesForList_.NumberOfItemsToCreate - 1
             lastCellValueSet = createNewItem(startingIndex, currentParent)
             ' ListDictionary.Add throws ArgumentException on a duplicate key.
             items_.Add(lastCellValueSet.OccuranceId, lastCellValueSet)

@@ -267,7 +267,7 @@ Class DataElement
           _setCRUDFlag(raciFlag)
         Next
       Else
-        _setCRUDFlag(valueFromRow)
+        _setCRUDFlag(valueFromRow.Trim)
       End If
     End If
   End Sub

@@ -198,7 +198,7 @@ Friend MustInherit Class ImportDetailKeyValueSetBase
                         _createNewCachedInstance(row, parsedRow)
 
                         If Not Me.cachedInstanceObject_ Is Nothing Then
-                            RaiseEvent ObjectAdded(row, parsedRow, Me.cachedInstanceObject_, True, False, False)
+                            ' _createNewCachedInstance has already raised ObjectAdded.
                             RaiseEvent CreatedCachedUniverseHierarchyInstance(Me, Me.cachedInstanceObject_)
                         Else
                             Debug.Assert(False, "Failed to create CachedUniverseHierarchyInstance.")

@@ -1465,12 +1465,10 @@ Public MustInherit Class ImportExcelFileBase
         End Property
 
         ''' <summary>
-        ''' Invokes the setter on objectContainingValue with two arguments (objectWithSetMethod,
-        ''' value). The property must therefore take one index parameter besides the value, and
-        ''' the unit's object becomes that index, not the target.
+        ''' Invokes the setter on the unit's object, objectWithSetMethod, with the value.
         ''' </summary>
         Friend Sub HandleSetWithPropertyInfo(ByVal objectWithSetMethod As Object, ByVal value As Object, ByVal setPropertyInfo As PropertyInfo)
-            setValue(setPropertyInfo.GetSetMethod, New Object() {objectWithSetMethod, value})
+            setPropertyInfo.GetSetMethod.Invoke(objectWithSetMethod, New Object() {value})
         End Sub
 
         Private Sub _validGetOperationMethods()

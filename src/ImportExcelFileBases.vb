@@ -207,7 +207,7 @@ Friend Class Role
                 Next
 
             Else
-                _setRACIFlag(valueFromRow)
+                _setRACIFlag(valueFromRow.Trim)
 
             End If
         End If

@@ -140,8 +140,10 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
                     'Since we are using a named range to get the entire spreadsheet, excel will return the full size of the spreadsheet,
                     'this check is to see if that has been reached, or if there are any blank cells in the spreadsheet.
                     If currentCell.Value Is Nothing Then
+                        generalExcelFunctions.NAR(currentCell)
                         Exit While
                     End If
+                    generalExcelFunctions.NAR(currentCell)
 
                     ' Each row is complete before the next one is read.
                     executeValueSet.Invoke(currentRowNumber, tempRange, importValueSets_)

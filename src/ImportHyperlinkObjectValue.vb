@@ -86,7 +86,8 @@ Public Class ImportHyperlinkObjectValue
     End Function 'GetValue
 
     ''' <summary>
-    ''' Compares the parts stored in the given value with those on the object. It stops at the first
+    ''' Compares the parts stored in the given value with those on the object. A plain value is
+    ''' first split into parts on a copy of this instance, as in SetValue. It stops at the first
     ''' part that differs, in the order link, port, server.
     ''' </summary>
     Public Overrides Function IsDirty(ByVal objectValueToCompare As Excel_Interface.ImportObjectValue, ByVal objectThatHasPropertyToGetValueFrom As Object) As Boolean
@@ -98,6 +99,7 @@ Public Class ImportHyperlinkObjectValue
         Else
             ' Force the object to have all the properties
             hyperlinkToCompare = New ImportHyperlinkObjectValue(Me)
+            hyperlinkToCompare._parseFromFullHyperlinkImportObjectValue(objectValueToCompare)
         End If
 
         Dim hyperlinkValue As String  = hyperlinkToCompare.hyperlink_.Value
@@ -180,7 +182,7 @@ Public Class ImportHyperlinkObjectValue
     Private Sub _parseFromFullHyperlinkImportObjectValue(ByVal fullHyperlink As ImportObjectValue)
 
 
-        If fullHyperlink.Value IsNot Nothing Or CStr(fullHyperlink.Value) <> string.Empty Then
+        If fullHyperlink.Value IsNot Nothing AndAlso CStr(fullHyperlink.Value) <> string.Empty Then
 
             Dim parser As New ImportExcelFileBase.ExcelSpreadsheetColumnsBase.HyperlinkParser(fullHyperlink.Value)
             parser.Parse()

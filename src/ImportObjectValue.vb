@@ -183,7 +183,7 @@ Public Class ImportObjectValue
     If Not objectThatHasProperty Is Nothing And Not propertyInfo_ Is Nothing Then
       propInfo = objectThatHasProperty.GetType.GetProperty(propertyInfo_.Name)
       If Not propInfo Is Nothing Then
-        ReDim indexArray(0)
+        ReDim indexArray(-1)
         propInfo.SetValue(objectThatHasProperty, val, indexArray)
       End If
     End If

@@ -122,8 +122,9 @@ Friend Class ProcessGroup
         newInstance.setScope_Undefined()
 
         ' A function can be created only when the function type column holds exactly one of
-        ' the three constants below; otherwise the list is Nothing and the add call fails.
+        ' the three constants below; otherwise nothing is created and the row fails.
         Dim parentFunctionList As UniverseCollector.functionsClass = _determineParentFunctionListForNewFunctionClass()
+        If parentFunctionList Is Nothing Then Return Nothing
         newInstance.parentFunctionList = parentFunctionList
         parentFunctionList.add(newInstance)
 

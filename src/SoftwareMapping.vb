@@ -106,7 +106,7 @@ Class SoftwareMapping
 
         If rb Then
             If parsed.Application.HasValue Then
-                If CType(parsed.Application.Value, String).Length > 0 And CType(parsed.Solution.Value, String).Length = 0 Then
+                If Len(CType(parsed.Application.Value, String)) > 0 And Len(CType(parsed.Solution.Value, String)) = 0 Then
                     rb = False
                     raiseValidationError(row, parsed.Application.ColumnIndex, "Application may not be specified without a Solution being specified.")
                 End If

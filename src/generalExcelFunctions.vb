@@ -47,7 +47,7 @@ Public Module generalExcelFunctions
         ' A failure here is ignored so that shutdown still goes ahead.
         Try : app.Application.IgnoreRemoteRequests = False : Catch ex As Exception : End Try
         NAR(sheet)
-        book.Close(False)
+        If Not book Is Nothing Then book.Close(False)
         NAR(book)
         NAR(books)
         app.Quit()

@@ -32,19 +32,22 @@ Public Class visitAndParseExcelXLSFilesWithScope
         Dim oWorkbooks As Excel.Workbooks
 
         oWorkbooks = myExcelApplication.Workbooks
-        Dim owb As Excel.Workbook
-        ' Add with a file name creates a new workbook based on that file, so the file itself is
-        ' not opened for editing.
-        owb = oWorkbooks.Add(_filename)
+        Dim owb As Excel.Workbook = Nothing
         Dim owst As Excel.Worksheet = Nothing
-        If Not owb Is Nothing Then
-            owst = owb.ActiveSheet
-            Call parseWorkSheet(owst)
-        End If
-        'clean up settings
-        generalExcelFunctions.quit_Excel(myExcelApplication, oWorkbooks, owb, owst)
-        'Cultuur terug laten wisselen. 
-        System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture
+        Try
+            ' Add with a file name creates a new workbook based on that file, so the file itself is
+            ' not opened for editing.
+            owb = oWorkbooks.Add(_filename)
+            If Not owb Is Nothing Then
+                owst = owb.ActiveSheet
+                Call parseWorkSheet(owst)
+            End If
+        Finally
+            'clean up settings
+            generalExcelFunctions.quit_Excel(myExcelApplication, oWorkbooks, owb, owst)
+            'Cultuur terug laten wisselen. 
+            System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture
+        End Try
         Exit Sub
     End Sub
 
@@ -61,7 +64,7 @@ Public Class visitAndParseExcelXLSFilesWithScope
             Dim FunctionCollection As functionsClass
             ' The comparison ignores case. An empty or unknown column A value leaves the
             ' collection from an earlier row in place, because locals declared in a VB loop body
-            ' keep their value across iterations.
+            ' keep their value across iterations. Before the first known value no group is looked up.
             If Not (value = "" OrElse Not (value.ToLower = "infrastructure" Or value.ToLower = "operations" Or value.ToLower = "collaborative")) Then
                 Select Case value.ToLower
                     Case Is = "infrastructure"
@@ -89,7 +92,7 @@ Public Class visitAndParseExcelXLSFilesWithScope
                 ' which is matched exactly within the group found on the most recent group row.
                 If abbrev.IndexOf("-"c) = -1 Then
                     'Ophalen van de Function uit de functiecollectie adhv van de Abbreviated name
-                    aFunction = FunctionCollection.getFunctionFromAbbreviation(abbrev)
+                    If Not FunctionCollection Is Nothing Then aFunction = FunctionCollection.getFunctionFromAbbreviation(abbrev)
                     If Not aFunction Is Nothing Then
                         aFunction.scope = Scope
                     End If

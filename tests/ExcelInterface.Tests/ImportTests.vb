@@ -27,6 +27,7 @@ Public Class ImportTests
     Public Sub ScopeImportSetsScopeOfGroupsAndProcesses()
         Dim file As String = TestUniverse.WriteSheet("Scope.xlsx", "Scoping",
             {"Process Type", "IP Code", "Process Name", "Phase 1", "Phase 2", "Phase 3", "Not in scope", "Undefined"},
+            {"", "SAL", "Sales", "", "", "x"},
             {"Operations", "SAL", "Sales", "X"},
             {"Operations", "SAL-01", "Order to cash", "", "x"},
             {"Infrastructure", "IT", "IT", "", "", "", "X"})
@@ -49,7 +50,8 @@ Public Class ImportTests
             {"Operations", "SAL", "Sales", "Sales group", "SAL-01", "Order to cash", "Order to cash process", "3", "Invoice", "Send the invoice"},
             {"Operations", "SAL", "Sales", "Sales group", "SAL-01", "Order to cash", "Order to cash process", "3", "Invoice", "Send the invoice", "3-1", "Print", "Print it"},
             {"Operations", "SAL", "Sales", "Sales group", "SAL-01", "Order to cash", "Order to cash process", "Gateway", "Sent?", ""},
-            {"Operations", "FIN", "Finance", "Finance group", "FIN-01", "Close books", "Month end", "1", "Reconcile", ""})
+            {"Operations", "FIN", "Finance", "Finance group", "FIN-01", "Close books", "Month end", "1", "Reconcile", ""},
+            {"operation", "HR", "Staff", "", "HR-01", "Hire", "", "1", "Interview", ""})
         Dim u As Universe = TestUniverse.Build()
         Dim importer As New Excel_Interface.ImportProcessDecompositionExcelFile()
 
@@ -71,6 +73,7 @@ Public Class ImportTests
         Assert.Matches("Number Of Rows Processed\r?\n.*\r?\nNumber Of Occurrences: 5", report)
         Assert.Matches("Processes Processed\r?\n.*\r?\nNumber Of Occurrences: 2", report)
         Assert.Matches("Gateways Processed\r?\n.*\r?\nNumber Of Occurrences: 1", report)
+        Assert.Matches("ERROR AT ROW 7\*\* - .*Failed to create a new cached instance object for ProcessGroup", report)
     End Sub
 
     <Fact>
@@ -132,15 +135,18 @@ Public Class ImportTests
     Public Sub SoftwareImportAddsPackageWithSolutionAndApplication()
         Dim header As String() = PathHeader.Concat({"Software Package", "Solution", "Application", "Hyperlink", "Command Line", "System Components", "Customization Level", "Description", "IP ID"}).ToArray
         Dim file As String = TestUniverse.WriteSheet("Software.xlsx", "Software", header,
-            Row(Pack, "WMS", "Stock", "Picking", "http://wms/pick", "wms.exe", "Scanner", "Low", "Warehouse system"))
+            Row(Pack, "WMS", "Stock", "Picking", "http://wms/pick", "wms.exe", "Scanner", "Low", "Warehouse system"),
+            Row(Receive, "ERP", "", "Orders"))
         Dim u As Universe = TestUniverse.Build()
+        Dim importer As New Excel_Interface.ImportSoftwareExcelFile()
 
-        Call New Excel_Interface.ImportSoftwareExcelFile().ParseFile(file, u)
+        importer.ParseFile(file, u)
 
         Dim wms As softwareSupportItemClass = Activity(u, "2-1").softwareSupport.getSoftwareItem("WMS")
         Assert.Equal("wms.exe", wms.commandLine)
         Assert.Equal("Warehouse system", wms.description)
         Assert.True(wms.solutions.getSolution("Stock", "").applicationExist("Picking"))
+        Assert.Contains("Application may not be specified without a Solution being specified.", importer.GenerateStatisticsReport().ToString())
     End Sub
 
     <Fact>
@@ -185,6 +191,21 @@ Public Class ImportTests
         Assert.Throws(Of ArgumentException)(Sub() importer.ParseFile("", TestUniverse.Build()))
         Assert.Throws(Of ArgumentException)(Sub() importer.ParseFile(Nothing, TestUniverse.Build()))
         Assert.Throws(Of ArgumentException)(Sub() importer.ParseFile(TestUniverse.NewFile("Missing.xlsx"), TestUniverse.Build()))
+    End Sub
+
+    <Fact>
+    Public Sub ImportOfAFileThatIsNoWorkbookKeepsItsErrorAndRestoresTheCulture()
+        Dim file As String = TestUniverse.NewFile("Roles.xlsx")
+        IO.File.WriteAllText(file, "not a workbook")
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("nl-NL")
+        Try
+            Dim thrown As Exception = Record.Exception(Sub() Call New Excel_Interface.ImportRolesExcelFiles().ParseFile(file, TestUniverse.Build()))
+            Assert.IsNotType(Of NullReferenceException)(thrown)
+            Assert.Equal("nl-NL", Threading.Thread.CurrentThread.CurrentCulture.Name)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
 End Class

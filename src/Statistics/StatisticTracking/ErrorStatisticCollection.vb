@@ -61,7 +61,7 @@ Namespace Statistics.StatisticTracking
         ''' </summary>
         Protected Overridable ReadOnly Property defaultReportSectionWriter As IStatisticsReportSectionWriter
             Get
-                Return New Reports.SectionWriters.ErrorStatisticCollectionSectionWriter(Me, defaultErrorItemSeperatorWriter)
+                Return New Reports.SectionWriters.ErrorStatisticCollectionSectionWriter(Me, If(errorItemStatisticsReportSectionSeperatorWriter_, defaultErrorItemSeperatorWriter))
             End Get
         End Property
 

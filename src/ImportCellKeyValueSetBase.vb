@@ -127,10 +127,13 @@ Friend MustInherit Class ImportCellKeyValueSetBase
     End Function
     ''' <summary>
     ''' Called from _processRow only when areImportValuesDifferent reports a difference and
-    ''' canUpdate is set. Updates through internalUpdateCachedInstance when _isDirty finds a change.
+    ''' canUpdate is set. When _isDirty finds a change, the name and description of a non-empty
+    ''' cell are written, then the rest through internalUpdateCachedInstance.
     ''' </summary>
     Protected Overridable Sub updateCachedInstanceObject(ByVal row As Integer, ByVal parsedRow As ImportCellKeyValueSetBase)
         If _isDirty(row, parsedRow) Then
+            If Not parsedRow.internalName Is Nothing AndAlso CType(parsedRow.internalName.Value, String) <> String.Empty Then Me.internalName.SetValue(parsedRow.internalName, nameValueObjectInstance(Me.cachedInstanceObject_))
+            If Not parsedRow.Description Is Nothing AndAlso CType(parsedRow.Description.Value, String) <> String.Empty Then Me.Description.SetValue(parsedRow.Description, descriptionValueObjectInstance(Me.cachedInstanceObject_))
             internalUpdateCachedInstance(row, parsedRow)
             RaiseEvent ObjectUpdated(row, parsedRow, Me.cachedInstanceObject_, False, True, False)
         End If
@@ -324,7 +327,7 @@ Friend MustInherit Class ImportCellKeyValueSetBase
             If Not (parsedRow.internalName Is Nothing) Then
                 If Not (parsedRow.internalName.Value Is Nothing) Then
                     If CType(parsedRow.internalName.Value, String) <> String.Empty Then
-                        If Me.internalName.IsDirty(parsedRow.internalName, Me.cachedInstanceObject_) Then
+                        If Me.internalName.IsDirty(parsedRow.internalName, nameValueObjectInstance(Me.cachedInstanceObject_)) Then
                             rc = True
                         End If
                     End If
@@ -335,7 +338,7 @@ Friend MustInherit Class ImportCellKeyValueSetBase
             If Not (parsedRow.Description Is Nothing) Then
                 If Not (parsedRow.Description.Value Is Nothing) Then
                     If CType(parsedRow.Description.Value, String) <> String.Empty Then
-                        If Me.Description.IsDirty(parsedRow.Description, Me.cachedInstanceObject_) Then
+                        If Me.Description.IsDirty(parsedRow.Description, descriptionValueObjectInstance(Me.cachedInstanceObject_)) Then
                             rc = True
                         End If
                     End If

@@ -46,10 +46,10 @@ Public Class ImportTests
         Dim header As String() = {"Process Type", "Process Group Abbreviation", "Process Group Name", "Process Group Description", "Process IP Code", "Process Name", "Process Description",
             "Task/Subprocess IP Code", "Task/Subprocess/Gateway Name", "Task/Subprocess/Gateway Description", "Task/Subprocess IP Code", "Task/Subprocess/Gateway Name", "Task/Subprocess/Gateway Description", "IP ID"}
         Dim file As String = TestUniverse.WriteSheet("Decomposition.xlsx", "Process Decomposition - All Lev", header,
-            {"Operations", "SAL", "Sales", "Sales group", "SAL-01", "Order to cash", "Order to cash process", "1", "Receive order", "Receive order step"},
-            {"Operations", "SAL", "Sales", "Sales group", "SAL-01", "Order to cash", "Order to cash process", "3", "Invoice", "Send the invoice"},
-            {"Operations", "SAL", "Sales", "Sales group", "SAL-01", "Order to cash", "Order to cash process", "3", "Invoice", "Send the invoice", "3-1", "Print", "Print it"},
-            {"Operations", "SAL", "Sales", "Sales group", "SAL-01", "Order to cash", "Order to cash process", "Gateway", "Sent?", ""},
+            {"Operations", "SAL", "Sales", "Selling", "SAL-01", "Order to cash", "Orders to payment", "1", "Receive order", "Take the order"},
+            {"Operations", "SAL", "Sales", "Selling", "SAL-01", "Order to cash", "Orders to payment", "3", "Invoice", "Send the invoice"},
+            {"Operations", "SAL", "Sales", "Selling", "SAL-01", "Order to cash", "Orders to payment", "3", "Invoice", "Send the invoice", "3-1", "Print", "Print it"},
+            {"Operations", "SAL", "Sales", "Selling", "SAL-01", "Order to cash", "Orders to payment", "Gateway", "Sent?", ""},
             {"Operations", "FIN", "Finance", "Finance group", "FIN-01", "Close books", "Month end", "1", "Reconcile", ""},
             {"operation", "HR", "Staff", "", "HR-01", "Hire", "", "1", "Interview", ""})
         Dim u As Universe = TestUniverse.Build()
@@ -57,6 +57,9 @@ Public Class ImportTests
 
         importer.ParseFile(file, u)
 
+        Assert.Equal("Take the order", Activity(u, "1").description)
+        Assert.Equal("Orders to payment", u.getAllDiagramsInUniverse()(0).description)
+        Assert.Equal("Selling", u.valueChain.getFunctionFromName("Sales").description)
         Dim invoice As BPMNActivityObject = Activity(u, "3")
         Assert.IsType(Of BPMNSubProcess)(invoice)
         Assert.Equal("Send the invoice", invoice.description)
@@ -86,8 +89,9 @@ Public Class ImportTests
             Row(Pack, "Warehouse", "Packer", "Responsible"),
             Row({"SAL", "Sales", "SAL-01", "Order to cash", "2", "Ship", "", ""}, "Transport", "Driver", "Responsible"))
         Dim u As Universe = TestUniverse.Build()
+        Dim importer As New Excel_Interface.ImportRolesExcelFiles()
 
-        Call New Excel_Interface.ImportRolesExcelFiles().ParseFile(file, u)
+        importer.ParseFile(file, u)
 
         Dim sales As functionalGroupItemClass = Activity(u, "1").roles.getFunctionalGroupItem("Sales", "")
         Dim clerk As functionalGroupItemClass.roleItemClass = sales.retrieveRoleFromName("Clerk")
@@ -98,6 +102,7 @@ Public Class ImportTests
         Dim packClerk As functionalGroupItemClass.roleItemClass = Activity(u, "2-1").roles.getFunctionalGroupItem("Sales", "").retrieveRoleFromName("Clerk")
         Assert.True(packClerk.accountable And Not packClerk.responsible)
         Assert.True(Activity(u, "2").roles.getFunctionalGroupItem("Transport", "").retrieveRoleFromName("Driver").responsible)
+        Assert.Matches("Number Of Rows Processed\r?\n.*\r?\nNumber Of Occurrences: 5", importer.GenerateStatisticsReport().ToString())
     End Sub
 
     <Fact>
@@ -107,14 +112,16 @@ Public Class ImportTests
             Row(Receive, "Customer", "Read Update"),
             Row(Receive, "Order", "Create"))
         Dim u As Universe = TestUniverse.Build()
+        Dim importer As New Excel_Interface.ImportDataElementsExcelFiles()
 
-        Call New Excel_Interface.ImportDataElementsExcelFiles().ParseFile(file, u)
+        importer.ParseFile(file, u)
 
         Dim customer As dataItemClass = Activity(u, "1").dataElements.getDataElementFromName("Customer")
         Assert.False(customer.create)
         Assert.True(customer.read And customer.update)
         Assert.True(Activity(u, "1").dataElements.getDataElementFromName("Order").create)
         Assert.NotNull(u.getAllDiagramsInUniverse()(0).allDataElements.getDataElementFromName("Order"))
+        Assert.Matches("Number Of Rows Processed\r?\n.*\r?\nNumber Of Occurrences: 2", importer.GenerateStatisticsReport().ToString())
     End Sub
 
     <Fact>
@@ -174,15 +181,15 @@ Public Class ImportTests
             {"SAL", "Sales", "SAL-99", "Nowhere", "1", "Receive order", "", "", "Sales", "Clerk", "Accountable"},
             {"SAL", "Sales", "SAL-01", "Order to kash", "1", "Receive order", "", "", "Sales", "Clerk", "Responsible"})
         Dim importer As New Excel_Interface.ImportRolesExcelFiles()
+        Dim wrongSheet As String = TestUniverse.WriteSheet("Roles.xlsx", "Rollen", header, Row(Receive, "Sales", "Clerk", "Accountable"))
+        importer.ParseFile(wrongSheet, TestUniverse.Build())
+        Assert.Contains("Worksheet name ""Rollen"" is invalid", importer.GenerateStatisticsReport().ToString())
+
         importer.ParseFile(unknownProcess, TestUniverse.Build())
         Dim report As String = importer.GenerateStatisticsReport().ToString()
         Assert.Matches("NonExistentProcessErrorStatistics\r?\n.*\r?\n-+\r?\nMessage: SAL-99 Nowhere was not found", report)
         Assert.Contains("Sheet [Row,Column]: [2,3]", report)
         Assert.Matches("ProcessObjectNameMismatchProcessErrorStatistics\r?\n.*\r?\n-+\r?\nMessage: SAL-01 has a different name", report)
-
-        Dim wrongSheet As String = TestUniverse.WriteSheet("Roles.xlsx", "Rollen", header, Row(Receive, "Sales", "Clerk", "Accountable"))
-        importer.ParseFile(wrongSheet, TestUniverse.Build())
-        Assert.Contains("Worksheet name ""Rollen"" is invalid", importer.GenerateStatisticsReport().ToString())
     End Sub
 
     <Fact>

@@ -295,7 +295,7 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
 
     ''' <summary>
     ''' Columns follow the header order: 4 to 6 are Phase 1 to 3, 7 is "Not in scope" and 8 is
-    ''' "Undefined".
+    ''' "Undefined", which also takes an empty or unknown scope.
     ''' </summary>
     Public Function getColumnNumber(ByVal scope As String)
         Select Case scope
@@ -310,6 +310,7 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
             Case "Scope9"
                 Return 8
             Case Else
+                Return 8
         End Select
     End Function
 

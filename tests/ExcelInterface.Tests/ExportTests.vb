@@ -37,6 +37,7 @@ Public Class ExportTests
         Dim u As Universe = TestUniverse.Build()
         u.valueChain.operationalFunctions.item(0).scope = "Scope1"
         SalesProcess(u).scope = "Scope0"
+        u.valueChain.infrastructureFunctions.item(0).scope = ""
         Dim file As String = TestUniverse.NewFile("Scope.xlsx")
 
         Call New visitAndCreateExcelXLSFileOfTheScope(file, "Scope1", "", "").visitUniverse(u)
@@ -47,6 +48,7 @@ Public Class ExportTests
         Assert.Equal({"Process Type", "IP Code", "Process Name", "Phase 1", "Phase 2", "Phase 3", "Not in scope", "Undefined"}, rows(0))
         Assert.Equal({"Operations", "SAL", "Sales", "X"}, rows(1))
         Assert.Equal({"Operations", "SAL-01", "Order to cash", "", "", "", "X"}, rows(2))
+        Assert.Equal({"Infrastructure", "IT", "IT", "", "", "", "", "X"}, rows(3))
         Assert.Equal({"Infrastructure", "IT-01", "Install", "", "", "", "", "X"}, rows(4))
         Assert.Equal(New Byte() {211, 211, 211}, sheet.GetRow(1).GetCell(0).CellStyle.FillForegroundColorColor.RGB)
         Assert.Equal(FillPattern.NoFill, sheet.GetRow(2).GetCell(0).CellStyle.FillPattern)

@@ -359,6 +359,7 @@ Public Class visitAndCreateExcelXLSFilesHyperlinks
                     For j = 0 To theFunctionItems.Length - 1
                         theOutput(j) = theFunctionItems(j)
                     Next
+                    hyperlinkstr = Nothing
                     If Not hyperlinkItem.hyperlink Is Nothing Then
                         hyperlinkstr = hyperlinkItem.hyperlink
                     End If
@@ -431,6 +432,7 @@ Public Class visitAndCreateExcelXLSFilesHyperlinks
                     For j = 0 To theProcessItems.Length - 1
                         theOutput(j) = theProcessItems(j)
                     Next
+                    hyperlinkstr = Nothing
                     If Not hyperlinkItem.hyperlink Is Nothing Then
                         hyperlinkstr = hyperlinkItem.hyperlink
                     End If
@@ -554,6 +556,7 @@ Public Class visitAndCreateExcelXLSFilesHyperlinks
                             numberElements = numberElements + 1
                         End If
 
+                        hyperlinkstr = Nothing
                         If Not hyperlinkItem.hyperlink Is Nothing Then
                             hyperlinkstr = hyperlinkItem.hyperlink
                         End If

@@ -84,6 +84,11 @@ Public Class ExportTests
     <Fact>
     Public Sub HyperlinkSheetHasGroupProcessAndElementRows()
         Dim u As Universe = TestUniverse.Build()
+        Dim it As functionClass = u.valueChain.infrastructureFunctions.item(0)
+        it.hyperlinks.add(New BPMN.additionalInfo.hyperlinkItemClass With {.hyperlink = "http://it", .description = "IT home"})
+        it.hyperlinks.add(New BPMN.additionalInfo.hyperlinkItemClass With {.description = "IT notes"})
+        Dim paid As BPMN.BPMNGateway = SalesProcess(u).diagram.getAllGatewaysInDiagram(0)
+        paid.hyperlinks.add(New BPMN.additionalInfo.hyperlinkItemClass With {.description = "Check"})
         Dim file As String = TestUniverse.NewFile("Hyperlinks.xlsx")
 
         Call New visitAndCreateExcelXLSFilesHyperlinks(file, "", "").visitUniverse(u)
@@ -95,6 +100,9 @@ Public Class ExportTests
         Assert.Equal({"SAL", "Sales", "SAL-01", "Order to cash"}, rows(2))
         Assert.Equal(Cat(ReceiveOrder, "http://doc/order", "Order form"), rows(3))
         Assert.Equal({"SAL", "Sales", "SAL-01", "Order to cash", "Dataobject", "Invoice", "", "", "", "", SalesProcess(u).diagram.getAllDataobjectsInDiagram(0).id}, rows(6))
+        Assert.Equal({"SAL", "Sales", "SAL-01", "Order to cash", "Gateway", "Paid?", "", "", "", "Check", paid.id}, rows(7))
+        Assert.Equal({"IT", "IT", "", "", "", "", "", "", "http://it", "IT home"}, rows(8))
+        Assert.Equal({"IT", "IT", "", "", "", "", "", "", "", "IT notes"}, rows(9))
     End Sub
 
     <Fact>

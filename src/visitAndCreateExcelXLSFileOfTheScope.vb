@@ -39,7 +39,7 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
     Public Overrides Sub visitUniverse(ByVal universe As Universe)
         Dim currentCulture As CultureInfo = Thread.CurrentThread.CurrentCulture
         ' Excel interop calls run under en-US culture, and the caller's culture is put back at
-        ' the end of the normal path.
+        ' the end of the normal path and on cancel.
         Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("en-US")
 
 
@@ -79,6 +79,7 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
             ' header, sheet name or page setup are applied.
             If CancelButtonTest Then
                 quit_Excel(excelApp, books, _workbook, _worksheet)
+                Thread.CurrentThread.CurrentCulture = currentCulture
                 Exit Sub
             End If
 

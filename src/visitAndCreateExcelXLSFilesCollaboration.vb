@@ -54,7 +54,8 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
         isUniverse = True
         _maxHierarchyDepth = universe.getMaxHierarchyDepth
         Dim currentCulture = Thread.CurrentThread.CurrentCulture
-        ' Excel is driven under en-US. The thread culture is restored at the end of the method.
+        ' Excel is driven under en-US. The thread culture is restored at the end of the method
+        ' and on cancel.
         Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("en-US")
         AppExcel = New Excel.Application()
         ' These settings keep the hidden instance from taking requests from other programs,
@@ -90,6 +91,7 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
             ' an existing file at _filename is left in place.
             If (generalExcelFunctions.CancelButtonTest = True) Then
                 generalExcelFunctions.quit_Excel(AppExcel, WorkBookCollection, _workbook, _worksheet)
+                Thread.CurrentThread.CurrentCulture = currentCulture
                 Exit Sub
             End If
             ' The header is created last because createHeader formats every cell of the sheet
@@ -144,7 +146,7 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
             visitProcessWithSubProcess(process)
             If (generalExcelFunctions.CancelButtonTest = True) Then
                 generalExcelFunctions.quit_Excel(processAppExcel, processWorkBookCollection, _workbook, _worksheet)
-
+                Thread.CurrentThread.CurrentCulture = currentCulture
                 Exit Sub
             End If
             _currentRowNumber = 1

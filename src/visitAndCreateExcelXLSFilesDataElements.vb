@@ -43,7 +43,7 @@ Public Class visitAndCreateExcelXLSFilesDataElements
         isUniverse = True
         _maxHierarchyDepth = universe.getMaxHierarchyDepth()
         ' Excel interop calls can fail when the thread culture differs from Excel's, so en-US
-        ' is set for the export and the saved culture is restored at the end.
+        ' is set for the export and the saved culture is restored at the end and on cancel.
         Dim saveCulture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
 
@@ -85,6 +85,7 @@ Public Class visitAndCreateExcelXLSFilesDataElements
             ' name and page setup are skipped.
             If CancelButtonTest Then
                 quit_Excel(_excel, _workbooks, _workbook, _worksheet)
+                System.Threading.Thread.CurrentThread.CurrentCulture = saveCulture
                 Exit Sub
             End If
 
@@ -148,6 +149,7 @@ Public Class visitAndCreateExcelXLSFilesDataElements
 
             If CancelButtonTest Then
                 quit_Excel(_excel, _workbooks, _workbook, _worksheet)
+                System.Threading.Thread.CurrentThread.CurrentCulture = saveCulture
                 Exit Sub
             End If
 

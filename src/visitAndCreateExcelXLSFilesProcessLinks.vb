@@ -120,9 +120,9 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
             Me.visitValueChain(universe.valueChain)
             If generalExcelFunctions.CancelButtonTest = True Then
                 generalExcelFunctions.quit_Excel(xlapp, workbooks, _workbook, _worksheet)
-                ' A cancel returns here, so the file delete and the culture restore at the end
-                ' never run, and the calling thread keeps en-US. quit_Excel gets no file name
-                ' on this path.
+                ' A cancel returns here, so the file delete at the end never runs. quit_Excel
+                ' gets no file name on this path, and the caller's culture is put back.
+                System.Threading.Thread.CurrentThread.CurrentCulture = originalCultureInfo_
                 Exit Sub
             End If
 
@@ -207,8 +207,9 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
             Me.visitProcessWithSubProcess(process)
             If generalExcelFunctions.CancelButtonTest = True Then
                 generalExcelFunctions.quit_Excel(xlapp, workbooks, _workbook, _worksheet)
-                ' Same as the universe path: on cancel the thread culture stays en-US and
-                ' quit_Excel gets no file name.
+                ' Same as the universe path: on cancel quit_Excel gets no file name and the
+                ' caller's culture is put back.
+                System.Threading.Thread.CurrentThread.CurrentCulture = originalCultureInfo_
                 Exit Sub
             End If
 

@@ -49,7 +49,7 @@ Public Class visitAndCreateExcelXLSFilesRoles
         _maxHierarchyDepth = universe.getMaxHierarchyDepth
         Dim _application As Microsoft.Office.Interop.Excel.Application
         ' The thread culture is switched to en-US for the Excel calls and restored at the end
-        ' of the method.
+        ' of the method and on cancel.
         Dim ci As CultureInfo = CurrentThread.CurrentCulture
         CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("en-US")
 
@@ -95,6 +95,7 @@ Public Class visitAndCreateExcelXLSFilesRoles
             ' overload without a file name is used.
             If CancelButtonTest = True Then
                 quit_Excel(_application, _workbooks, _workbook, _worksheet)
+                CurrentThread.CurrentCulture = ci
                 Exit Sub
             End If
 
@@ -158,6 +159,7 @@ Public Class visitAndCreateExcelXLSFilesRoles
 
             If CancelButtonTest = True Then
                 quit_Excel(_application, _workbooks, _workbook, _worksheet)
+                CurrentThread.CurrentCulture = ci
                 Exit Sub
             End If
 

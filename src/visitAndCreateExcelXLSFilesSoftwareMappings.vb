@@ -99,9 +99,10 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
             RaiseEvent initiateProgressBar(numberOfDiagrams)
             visitValueChain(universe.valueChain)
             ' On cancel, this returns before the header, page setup and file deletion. quit_Excel
-            ' is called without a filename.
+            ' is called without a filename, and the caller's culture is put back.
             If CancelButtonTest Then
                 quit_Excel(oExcel, oBooks, _workbook, _worksheet)
+                System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture
                 Exit Sub
             End If
    
@@ -173,6 +174,7 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
             visitProcessWithSubProcess(process)
             If CancelButtonTest Then
                 quit_Excel(oExcel, oBooks, _workbook, _worksheet)
+                System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture
                 Exit Sub
             End If
 

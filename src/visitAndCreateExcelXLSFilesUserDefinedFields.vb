@@ -60,7 +60,8 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         _maxHierarchyDepth = universe.getMaxHierarchyDepth()
         Dim currentThreadCulture As CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         ' The thread runs under en-US during the export, so culture-dependent formatting does not
-        ' follow the user's settings. The previous culture is kept for restoring.
+        ' follow the user's settings. The previous culture is kept for restoring, at the end and
+        ' on cancel.
         Threading.Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("en-US")
 
         Dim excelApp As New Microsoft.Office.Interop.Excel.Application
@@ -113,6 +114,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
 
         If generalExcelFunctions.CancelButtonTest Then
             generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+            Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
             Exit Sub
         End If
 
@@ -148,6 +150,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -159,6 +162,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -168,6 +172,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -177,6 +182,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -189,6 +195,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -198,6 +205,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -278,6 +286,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
 
         If generalExcelFunctions.CancelButtonTest Then
             generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+            Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
             Exit Sub
         End If
 
@@ -307,6 +316,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     createWorksheetForProcess(process, _availableUDFs.udfProcess)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -316,6 +326,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     createWorksheetForElement(process, _availableUDFs.udfTask, GetType(BPMN.BPMNTask).Name)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -325,6 +336,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     createWorksheetForElement(process, _availableUDFs.udfGateway, GetType(BPMN.BPMNGateway).Name)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -334,6 +346,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     createWorksheetForElement(process, _availableUDFs.udfEvent, GetType(BPMN.BPMNEvent).Name)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -343,6 +356,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     createWorksheetForElement(process, _availableUDFs.udfDataObject, GetType(BPMN.BPMNDataobject).Name)
                     If generalExcelFunctions.CancelButtonTest Then
                         generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
                     _currentRowNumber = 1
@@ -360,6 +374,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
             ' Cancellation is checked again after each finished sheet.
             If generalExcelFunctions.CancelButtonTest Then
                 generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                 Exit Sub
             End If
         Next

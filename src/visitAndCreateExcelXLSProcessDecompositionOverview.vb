@@ -94,10 +94,11 @@ Public Class visitAndCreateExcelXLSProcessDecompositionOverview
 
             visitValueChain(universe.valueChain)
 
-            ' On cancel, quit_Excel receives the file name and the method returns before the
-            ' header and sheet formatting are done.
+            ' On cancel, quit_Excel receives the file name, the caller's culture is put back and
+            ' the method returns before the header and sheet formatting are done.
             If generalExcelFunctions.CancelButtonTest = True Then
                 generalExcelFunctions.quit_Excel(_filename, myExcelApplication, oWorkbooks, _workbook, _worksheet)
+                System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture
                 Exit Sub
             End If
 
@@ -186,6 +187,8 @@ Public Class visitAndCreateExcelXLSProcessDecompositionOverview
             RaiseEvent diagramParsed()
 
             If generalExcelFunctions.CancelButtonTest = True Then
+                generalExcelFunctions.quit_Excel(myExcelApplication, oWorkbooks, _workbook, _worksheet)
+                System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture
                 Exit Sub
             End If
             _currentRowNumber = 1

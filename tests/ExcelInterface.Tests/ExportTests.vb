@@ -241,4 +241,40 @@ Public Class ExportTests
         Assert.Equal(1, parsed)
         Assert.False(System.IO.File.Exists(file))
     End Sub
+
+    ''' <summary>
+    ''' With cancel already pressed, each job takes its cancel path at once.
+    ''' </summary>
+    <Theory>
+    <InlineData("Roles")>
+    <InlineData("Roles process")>
+    <InlineData("Software")>
+    <InlineData("Software process")>
+    <InlineData("UserDefinedFields")>
+    <InlineData("UserDefinedFields process")>
+    <InlineData("Overview")>
+    <InlineData("Overview process")>
+    Public Sub CancelPutsBackTheCallersCulture(ByVal job As String)
+        Dim u As Universe = TestUniverse.Build()
+        Dim file As String = TestUniverse.NewFile("Cancelled.xlsx")
+        Dim callers As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        generalExcelFunctions.CancelButtonTest = True
+        Try
+            Select Case job
+                Case "Roles" : Call New visitAndCreateExcelXLSFilesRoles(file, "", "").visitUniverse(u)
+                Case "Roles process" : Call New visitAndCreateExcelXLSFilesRoles(file, "", "").visitProcess(SalesProcess(u))
+                Case "Software" : Call New visitAndCreateExcelXLSFilesSoftwareMappings(file, "", "").visitUniverse(u)
+                Case "Software process" : Call New visitAndCreateExcelXLSFilesSoftwareMappings(file, "", "").visitProcess(SalesProcess(u))
+                Case "UserDefinedFields" : Call New visitAndCreateExcelXLSFilesUserDefinedFields(file, "", "").visitUniverse(u)
+                Case "UserDefinedFields process" : Call New visitAndCreateExcelXLSFilesUserDefinedFields(file, "", "").visitProcess(SalesProcess(u), u.availableUserDefinedFields)
+                Case "Overview" : Call New visitAndCreateExcelXLSProcessDecompositionOverview(file, "", "").visitUniverse(u)
+                Case "Overview process" : Call New visitAndCreateExcelXLSProcessDecompositionOverview(file, "", "").visitProcess(SalesProcess(u))
+            End Select
+            Assert.Equal("de-DE", Threading.Thread.CurrentThread.CurrentCulture.Name)
+        Finally
+            generalExcelFunctions.CancelButtonTest = False
+            Threading.Thread.CurrentThread.CurrentCulture = callers
+        End Try
+    End Sub
 End Class

@@ -581,9 +581,8 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         ' The activity prefix drops the last four characters
                                                         ' of the code, so a 10-character code "abcdefghij"
                                                         ' gives "abcdef". A code shorter than four
-                                                        ' characters makes Substring throw, and the Catch
-                                                        ' below takes over.
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                        ' characters gives an empty prefix.
+                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
@@ -614,16 +613,15 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                     Dim proc As processWithoutSubProcessClass
                                                                     ' The owning process code is rebuilt from the first
                                                                     ' two "-"-separated parts of the event code, so
-                                                                    ' "x-y-z" gives "x-y". A code with no "-" makes the
-                                                                    ' index (1) throw, which ends this collection in the
-                                                                    ' Catch.
-                                                                    proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                                    ' "x-y-z" gives "x-y". A code with no "-" has no
+                                                                    ' owning process and is compared whole below.
+                                                                    proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                                     If Not proc Is Nothing Then
                                                                         Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                         If Not task Is Nothing Then
 
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                                             If activityIPCode = intevalIPCode Then
                                                                                 found = True
                                                                             End If
@@ -665,7 +663,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                             Else
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
                                                                     Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                     If Not task Is Nothing Then
@@ -712,7 +710,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                     task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
@@ -989,7 +987,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                     Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
@@ -1016,13 +1014,13 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
                                                             If subProc.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
                                                                     Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                     If Not task Is Nothing Then
 
                                                                         Dim activityIPCode As String
-                                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                                         If activityIPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
@@ -1061,7 +1059,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                         Else
                                                             Dim proc As processWithoutSubProcessClass
-                                                            proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                            proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                             If Not proc Is Nothing Then
                                                                 Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                 If Not task Is Nothing Then
@@ -1104,7 +1102,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                     task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
@@ -1275,7 +1273,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                         If Not task Is Nothing Then
                                                             Dim activityIPCode As String
-                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                             If activityIPCode = intevalIPCode Then
                                                                 found = True
                                                             End If
@@ -1297,13 +1295,13 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
                                                                 If subProc.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
                                                                     Dim proc As processWithoutSubProcessClass
-                                                                    proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                                    proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                                     If Not proc Is Nothing Then
                                                                         Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                         If Not task Is Nothing Then
 
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                                             If activityIPCode = intevalIPCode Then
                                                                                 found = True
                                                                             End If
@@ -1342,7 +1340,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                             Else
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
                                                                     Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                     If Not task Is Nothing Then
@@ -1385,7 +1383,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
                                                         If Not task Is Nothing Then
                                                             Dim activityIPCode As String
-                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                             If activityIPCode = intevalIPCode Then
                                                                 found = True
                                                             End If

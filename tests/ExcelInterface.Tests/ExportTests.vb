@@ -197,6 +197,21 @@ Public Class ExportTests
         Assert.Equal(5, rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub ShortLinkCodeLosesNoRowOfTheDiagram()
+        Dim u As Universe = TestUniverse.Build()
+        TestUniverse.Place(u.valueChain.infrastructureFunctions.item(0).processes.item(0).diagram,
+                           New BPMN.BPMNIntermediateEvent With {.name = "Back", .IPCode = "1", .trigger = "Link", .middlePoint = New System.Drawing.Point(300, 100)})
+        Dim file As String = TestUniverse.NewFile("ProcessLinks.xlsx")
+
+        Call New visitAndCreateExcelXLSFilesProcessLinks(file, "", "").visitUniverse(u)
+
+        Dim rows As List(Of String()) = TestUniverse.ReadSheet(file)
+        Assert.Equal({"SAL-01", "Order to cash", "", "", "Out", "IT-01", "To install", "", "Yes"}, rows(1))
+        Assert.Equal({"SAL-01", "Order to cash", "2", "Ship", "", "IT-01", "Ask IT", "", "No"}, rows(2))
+        Assert.Equal(5, rows.Count)
+    End Sub
+
     <Theory>
     <InlineData("Infrastructure", "", "IT-01")>
     <InlineData("", "Sales", "SAL-01 SAL-01")>

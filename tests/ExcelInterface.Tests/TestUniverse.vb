@@ -91,7 +91,7 @@ Friend Module TestUniverse
         Return t
     End Function
 
-    Private Sub Place(d As BPMNDiagram, o As BPMNGraphicalObject)
+    Friend Sub Place(d As BPMNDiagram, o As BPMNGraphicalObject)
         Dim pool As BPMNPool = d.poolCollection.first
         o.BPMNDiagram = d
         o.isContainedInPool = pool

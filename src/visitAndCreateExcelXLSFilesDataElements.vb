@@ -142,9 +142,9 @@ Public Class visitAndCreateExcelXLSFilesDataElements
 
         If Not _worksheet Is Nothing Then
             _currentRowNumber = 2
-            ' In process mode diagramParsed fires once per task, subprocess or gateway, so the
-            ' maximum is that object count.
-            RaiseEvent initiateProgressBar(process.diagram.getAllTasksSubProcessAndGatewaysInDiagram.Count())
+            ' In process mode diagramParsed fires once per task, subprocess or gateway and once
+            ' per subprocess after them, so the maximum is the sum of both counts.
+            RaiseEvent initiateProgressBar(process.diagram.getAllTasksSubProcessAndGatewaysInDiagram.Count() + process.subProcesses.count)
             Me.visitProcessWithSubProcess(process)
 
             If CancelButtonTest Then

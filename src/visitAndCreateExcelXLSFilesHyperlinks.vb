@@ -163,7 +163,7 @@ Public Class visitAndCreateExcelXLSFilesHyperlinks
 
             _currentRowNumber = 2
 
-            RaiseEvent initiateProgressBar(process.diagram.getAllTasksSubProcessAndGatewaysInDiagram.Count)
+            RaiseEvent initiateProgressBar(process.diagram.getAllTasksSubProcessGatewaysAndDataobjectInDiagram.Count + process.subProcesses.count)
 
             visitProcessWithSubProcess(process)
             If CancelButtonTest = True Then
@@ -627,8 +627,9 @@ Public Class visitAndCreateExcelXLSFilesHyperlinks
                 _currentRowNumber = _currentRowNumber + 1
             End If
 
-            ' In single-process mode the progress maximum is the number of tasks, subprocesses and
-            ' gateways, so one tick is raised per drawn object. In universe mode the tick is
+            ' In single-process mode the progress maximum is the number of tasks, subprocesses,
+            ' gateways and data objects plus the child subprocesses, so one tick is raised per
+            ' drawn object and one per child subprocess below. In universe mode the tick is
             ' raised once per diagram below.
             If isUniverse = False Then
                 If CancelButtonTest = True Then

@@ -56,7 +56,7 @@ Public Module generalExcelFunctions
     ''' <summary>
     ''' Same shutdown, but a copy is saved to filename first. If the direct save fails, the copy
     ''' goes to the temp folder under the same name and is moved to filename. An error there
-    ''' propagates and the workbook is left open.
+    ''' closes the workbook and quits Excel as the overload above does, then propagates.
     ''' </summary>
     Public Sub quit_Excel(ByVal filename As String, ByVal app As Microsoft.Office.Interop.Excel.Application, ByVal books As Microsoft.Office.Interop.Excel.Workbooks, _
                                  ByVal book As Microsoft.Office.Interop.Excel.Workbook, ByVal sheet As Microsoft.Office.Interop.Excel.Worksheet)
@@ -76,6 +76,7 @@ Public Module generalExcelFunctions
                     File.Move(tempname, filename)
                 End If
             Catch ex2 As Exception
+                quit_Excel(app, books, book, sheet)
                 Throw ex2
             End Try
         End Try

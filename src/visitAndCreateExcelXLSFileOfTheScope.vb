@@ -283,7 +283,10 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
             _currentRowNumber = _currentRowNumber + 1
             ' Progress advances once per process row written.
             RaiseEvent diagramParsed()
-            If CancelButtonTest Then Exit Sub
+            If CancelButtonTest Then
+                NAR(xlRows)
+                Exit Sub
+            End If
 
 
         Next

@@ -534,14 +534,15 @@ Public Class visitAndCreateExcelXLSFilesRoles
             'checking which lane the current task is in
             Do While laneEnum.MoveNext
                 currentLane = laneEnum.Current
-                Dim laneGraphicsPath As New System.Drawing.Drawing2D.GraphicsPath
-                laneGraphicsPath.AddRectangle(New System.Drawing.Rectangle(currentLane.getLeftUpperPointBB.X, _
-                                                            currentLane.getLeftUpperPointBB.Y, _
-                                                            currentLane.size.Width, currentLane.size.Height))
-                If laneGraphicsPath.IsVisible(go.middlePoint.X, go.middlePoint.Y) Then
-                    swimlaneName = currentLane.name
-                    Exit Do
-                End If
+                Using laneGraphicsPath As New System.Drawing.Drawing2D.GraphicsPath
+                    laneGraphicsPath.AddRectangle(New System.Drawing.Rectangle(currentLane.getLeftUpperPointBB.X, _
+                                                                currentLane.getLeftUpperPointBB.Y, _
+                                                                currentLane.size.Width, currentLane.size.Height))
+                    If laneGraphicsPath.IsVisible(go.middlePoint.X, go.middlePoint.Y) Then
+                        swimlaneName = currentLane.name
+                        Exit Do
+                    End If
+                End Using
             Loop
         End If
         Return swimlaneName

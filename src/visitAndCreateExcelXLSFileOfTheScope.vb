@@ -39,7 +39,7 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
     Public Overrides Sub visitUniverse(ByVal universe As Universe)
         Dim currentCulture As CultureInfo = Thread.CurrentThread.CurrentCulture
         ' Excel interop calls run under en-US culture, and the caller's culture is put back at
-        ' the end of the normal path.
+        ' the end of the normal path and on cancel.
         Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("en-US")
 
 
@@ -79,6 +79,7 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
             ' header, sheet name or page setup are applied.
             If CancelButtonTest Then
                 quit_Excel(excelApp, books, _workbook, _worksheet)
+                Thread.CurrentThread.CurrentCulture = currentCulture
                 Exit Sub
             End If
 
@@ -282,7 +283,10 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
             _currentRowNumber = _currentRowNumber + 1
             ' Progress advances once per process row written.
             RaiseEvent diagramParsed()
-            If CancelButtonTest Then Exit Sub
+            If CancelButtonTest Then
+                NAR(xlRows)
+                Exit Sub
+            End If
 
 
         Next
@@ -295,7 +299,7 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
 
     ''' <summary>
     ''' Columns follow the header order: 4 to 6 are Phase 1 to 3, 7 is "Not in scope" and 8 is
-    ''' "Undefined".
+    ''' "Undefined", which also takes an empty or unknown scope.
     ''' </summary>
     Public Function getColumnNumber(ByVal scope As String)
         Select Case scope
@@ -310,6 +314,7 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
             Case "Scope9"
                 Return 8
             Case Else
+                Return 8
         End Select
     End Function
 

@@ -43,7 +43,7 @@ Public Class visitAndCreateExcelXLSFilesDataElements
         isUniverse = True
         _maxHierarchyDepth = universe.getMaxHierarchyDepth()
         ' Excel interop calls can fail when the thread culture differs from Excel's, so en-US
-        ' is set for the export and the saved culture is restored at the end.
+        ' is set for the export and the saved culture is restored at the end and on cancel.
         Dim saveCulture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
 
@@ -85,6 +85,7 @@ Public Class visitAndCreateExcelXLSFilesDataElements
             ' name and page setup are skipped.
             If CancelButtonTest Then
                 quit_Excel(_excel, _workbooks, _workbook, _worksheet)
+                System.Threading.Thread.CurrentThread.CurrentCulture = saveCulture
                 Exit Sub
             End If
 
@@ -141,13 +142,14 @@ Public Class visitAndCreateExcelXLSFilesDataElements
 
         If Not _worksheet Is Nothing Then
             _currentRowNumber = 2
-            ' In process mode diagramParsed fires once per task, subprocess or gateway, so the
-            ' maximum is that object count.
-            RaiseEvent initiateProgressBar(process.diagram.getAllTasksSubProcessAndGatewaysInDiagram.Count())
+            ' In process mode diagramParsed fires once per task, subprocess or gateway and once
+            ' per subprocess after them, so the maximum is the sum of both counts.
+            RaiseEvent initiateProgressBar(process.diagram.getAllTasksSubProcessAndGatewaysInDiagram.Count() + process.subProcesses.count)
             Me.visitProcessWithSubProcess(process)
 
             If CancelButtonTest Then
                 quit_Excel(_excel, _workbooks, _workbook, _worksheet)
+                System.Threading.Thread.CurrentThread.CurrentCulture = saveCulture
                 Exit Sub
             End If
 

@@ -163,7 +163,7 @@ Public Class visitAndCreateExcelXLSFilesHyperlinks
 
             _currentRowNumber = 2
 
-            RaiseEvent initiateProgressBar(process.diagram.getAllTasksSubProcessAndGatewaysInDiagram.Count)
+            RaiseEvent initiateProgressBar(process.diagram.getAllTasksSubProcessGatewaysAndDataobjectInDiagram.Count + process.subProcesses.count)
 
             visitProcessWithSubProcess(process)
             If CancelButtonTest = True Then
@@ -359,6 +359,7 @@ Public Class visitAndCreateExcelXLSFilesHyperlinks
                     For j = 0 To theFunctionItems.Length - 1
                         theOutput(j) = theFunctionItems(j)
                     Next
+                    hyperlinkstr = Nothing
                     If Not hyperlinkItem.hyperlink Is Nothing Then
                         hyperlinkstr = hyperlinkItem.hyperlink
                     End If
@@ -431,6 +432,7 @@ Public Class visitAndCreateExcelXLSFilesHyperlinks
                     For j = 0 To theProcessItems.Length - 1
                         theOutput(j) = theProcessItems(j)
                     Next
+                    hyperlinkstr = Nothing
                     If Not hyperlinkItem.hyperlink Is Nothing Then
                         hyperlinkstr = hyperlinkItem.hyperlink
                     End If
@@ -554,6 +556,7 @@ Public Class visitAndCreateExcelXLSFilesHyperlinks
                             numberElements = numberElements + 1
                         End If
 
+                        hyperlinkstr = Nothing
                         If Not hyperlinkItem.hyperlink Is Nothing Then
                             hyperlinkstr = hyperlinkItem.hyperlink
                         End If
@@ -624,8 +627,9 @@ Public Class visitAndCreateExcelXLSFilesHyperlinks
                 _currentRowNumber = _currentRowNumber + 1
             End If
 
-            ' In single-process mode the progress maximum is the number of tasks, subprocesses and
-            ' gateways, so one tick is raised per drawn object. In universe mode the tick is
+            ' In single-process mode the progress maximum is the number of tasks, subprocesses,
+            ' gateways and data objects plus the child subprocesses, so one tick is raised per
+            ' drawn object and one per child subprocess below. In universe mode the tick is
             ' raised once per diagram below.
             If isUniverse = False Then
                 If CancelButtonTest = True Then

@@ -120,9 +120,9 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
             Me.visitValueChain(universe.valueChain)
             If generalExcelFunctions.CancelButtonTest = True Then
                 generalExcelFunctions.quit_Excel(xlapp, workbooks, _workbook, _worksheet)
-                ' A cancel returns here, so the file delete and the culture restore at the end
-                ' never run, and the calling thread keeps en-US. quit_Excel gets no file name
-                ' on this path.
+                ' A cancel returns here, so the file delete at the end never runs. quit_Excel
+                ' gets no file name on this path, and the caller's culture is put back.
+                System.Threading.Thread.CurrentThread.CurrentCulture = originalCultureInfo_
                 Exit Sub
             End If
 
@@ -207,8 +207,9 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
             Me.visitProcessWithSubProcess(process)
             If generalExcelFunctions.CancelButtonTest = True Then
                 generalExcelFunctions.quit_Excel(xlapp, workbooks, _workbook, _worksheet)
-                ' Same as the universe path: on cancel the thread culture stays en-US and
-                ' quit_Excel gets no file name.
+                ' Same as the universe path: on cancel quit_Excel gets no file name and the
+                ' caller's culture is put back.
+                System.Threading.Thread.CurrentThread.CurrentCulture = originalCultureInfo_
                 Exit Sub
             End If
 
@@ -580,9 +581,8 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         ' The activity prefix drops the last four characters
                                                         ' of the code, so a 10-character code "abcdefghij"
                                                         ' gives "abcdef". A code shorter than four
-                                                        ' characters makes Substring throw, and the Catch
-                                                        ' below takes over.
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                        ' characters gives an empty prefix.
+                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
@@ -613,16 +613,15 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                     Dim proc As processWithoutSubProcessClass
                                                                     ' The owning process code is rebuilt from the first
                                                                     ' two "-"-separated parts of the event code, so
-                                                                    ' "x-y-z" gives "x-y". A code with no "-" makes the
-                                                                    ' index (1) throw, which ends this collection in the
-                                                                    ' Catch.
-                                                                    proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                                    ' "x-y-z" gives "x-y". A code with no "-" has no
+                                                                    ' owning process and is compared whole below.
+                                                                    proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                                     If Not proc Is Nothing Then
                                                                         Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                         If Not task Is Nothing Then
 
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                                             If activityIPCode = intevalIPCode Then
                                                                                 found = True
                                                                             End If
@@ -664,7 +663,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                             Else
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
                                                                     Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                     If Not task Is Nothing Then
@@ -711,7 +710,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                     task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
@@ -988,7 +987,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                     Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
@@ -1015,13 +1014,13 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
                                                             If subProc.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
                                                                     Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                     If Not task Is Nothing Then
 
                                                                         Dim activityIPCode As String
-                                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                                         If activityIPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
@@ -1060,7 +1059,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                         Else
                                                             Dim proc As processWithoutSubProcessClass
-                                                            proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                            proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                             If Not proc Is Nothing Then
                                                                 Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                 If Not task Is Nothing Then
@@ -1103,7 +1102,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                     task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
@@ -1274,7 +1273,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                         If Not task Is Nothing Then
                                                             Dim activityIPCode As String
-                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                             If activityIPCode = intevalIPCode Then
                                                                 found = True
                                                             End If
@@ -1296,13 +1295,13 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
                                                                 If subProc.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
                                                                     Dim proc As processWithoutSubProcessClass
-                                                                    proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                                    proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                                     If Not proc Is Nothing Then
                                                                         Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                         If Not task Is Nothing Then
 
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                                             If activityIPCode = intevalIPCode Then
                                                                                 found = True
                                                                             End If
@@ -1341,7 +1340,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                             Else
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1))
+                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
                                                                     Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
                                                                     If Not task Is Nothing Then
@@ -1384,7 +1383,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
                                                         If Not task Is Nothing Then
                                                             Dim activityIPCode As String
-                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
                                                             If activityIPCode = intevalIPCode Then
                                                                 found = True
                                                             End If

@@ -37,6 +37,7 @@ Public Class ExportTests
         Dim u As Universe = TestUniverse.Build()
         u.valueChain.operationalFunctions.item(0).scope = "Scope1"
         SalesProcess(u).scope = "Scope0"
+        u.valueChain.infrastructureFunctions.item(0).scope = ""
         Dim file As String = TestUniverse.NewFile("Scope.xlsx")
 
         Call New visitAndCreateExcelXLSFileOfTheScope(file, "Scope1", "", "").visitUniverse(u)
@@ -47,6 +48,7 @@ Public Class ExportTests
         Assert.Equal({"Process Type", "IP Code", "Process Name", "Phase 1", "Phase 2", "Phase 3", "Not in scope", "Undefined"}, rows(0))
         Assert.Equal({"Operations", "SAL", "Sales", "X"}, rows(1))
         Assert.Equal({"Operations", "SAL-01", "Order to cash", "", "", "", "X"}, rows(2))
+        Assert.Equal({"Infrastructure", "IT", "IT", "", "", "", "", "X"}, rows(3))
         Assert.Equal({"Infrastructure", "IT-01", "Install", "", "", "", "", "X"}, rows(4))
         Assert.Equal(New Byte() {211, 211, 211}, sheet.GetRow(1).GetCell(0).CellStyle.FillForegroundColorColor.RGB)
         Assert.Equal(FillPattern.NoFill, sheet.GetRow(2).GetCell(0).CellStyle.FillPattern)
@@ -82,6 +84,11 @@ Public Class ExportTests
     <Fact>
     Public Sub HyperlinkSheetHasGroupProcessAndElementRows()
         Dim u As Universe = TestUniverse.Build()
+        Dim it As functionClass = u.valueChain.infrastructureFunctions.item(0)
+        it.hyperlinks.add(New BPMN.additionalInfo.hyperlinkItemClass With {.hyperlink = "http://it", .description = "IT home"})
+        it.hyperlinks.add(New BPMN.additionalInfo.hyperlinkItemClass With {.description = "IT notes"})
+        Dim paid As BPMN.BPMNGateway = SalesProcess(u).diagram.getAllGatewaysInDiagram(0)
+        paid.hyperlinks.add(New BPMN.additionalInfo.hyperlinkItemClass With {.description = "Check"})
         Dim file As String = TestUniverse.NewFile("Hyperlinks.xlsx")
 
         Call New visitAndCreateExcelXLSFilesHyperlinks(file, "", "").visitUniverse(u)
@@ -93,6 +100,9 @@ Public Class ExportTests
         Assert.Equal({"SAL", "Sales", "SAL-01", "Order to cash"}, rows(2))
         Assert.Equal(Cat(ReceiveOrder, "http://doc/order", "Order form"), rows(3))
         Assert.Equal({"SAL", "Sales", "SAL-01", "Order to cash", "Dataobject", "Invoice", "", "", "", "", SalesProcess(u).diagram.getAllDataobjectsInDiagram(0).id}, rows(6))
+        Assert.Equal({"SAL", "Sales", "SAL-01", "Order to cash", "Gateway", "Paid?", "", "", "", "Check", paid.id}, rows(7))
+        Assert.Equal({"IT", "IT", "", "", "", "", "", "", "http://it", "IT home"}, rows(8))
+        Assert.Equal({"IT", "IT", "", "", "", "", "", "", "", "IT notes"}, rows(9))
     End Sub
 
     <Fact>
@@ -187,6 +197,21 @@ Public Class ExportTests
         Assert.Equal(5, rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub ShortLinkCodeLosesNoRowOfTheDiagram()
+        Dim u As Universe = TestUniverse.Build()
+        TestUniverse.Place(u.valueChain.infrastructureFunctions.item(0).processes.item(0).diagram,
+                           New BPMN.BPMNIntermediateEvent With {.name = "Back", .IPCode = "1", .trigger = "Link", .middlePoint = New System.Drawing.Point(300, 100)})
+        Dim file As String = TestUniverse.NewFile("ProcessLinks.xlsx")
+
+        Call New visitAndCreateExcelXLSFilesProcessLinks(file, "", "").visitUniverse(u)
+
+        Dim rows As List(Of String()) = TestUniverse.ReadSheet(file)
+        Assert.Equal({"SAL-01", "Order to cash", "", "", "Out", "IT-01", "To install", "", "Yes"}, rows(1))
+        Assert.Equal({"SAL-01", "Order to cash", "2", "Ship", "", "IT-01", "Ask IT", "", "No"}, rows(2))
+        Assert.Equal(5, rows.Count)
+    End Sub
+
     <Theory>
     <InlineData("Infrastructure", "", "IT-01")>
     <InlineData("", "Sales", "SAL-01 SAL-01")>
@@ -230,5 +255,41 @@ Public Class ExportTests
         Assert.Equal(2, maxValue)
         Assert.Equal(1, parsed)
         Assert.False(System.IO.File.Exists(file))
+    End Sub
+
+    ''' <summary>
+    ''' With cancel already pressed, each job takes its cancel path at once.
+    ''' </summary>
+    <Theory>
+    <InlineData("Roles")>
+    <InlineData("Roles process")>
+    <InlineData("Software")>
+    <InlineData("Software process")>
+    <InlineData("UserDefinedFields")>
+    <InlineData("UserDefinedFields process")>
+    <InlineData("Overview")>
+    <InlineData("Overview process")>
+    Public Sub CancelPutsBackTheCallersCulture(ByVal job As String)
+        Dim u As Universe = TestUniverse.Build()
+        Dim file As String = TestUniverse.NewFile("Cancelled.xlsx")
+        Dim callers As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        generalExcelFunctions.CancelButtonTest = True
+        Try
+            Select Case job
+                Case "Roles" : Call New visitAndCreateExcelXLSFilesRoles(file, "", "").visitUniverse(u)
+                Case "Roles process" : Call New visitAndCreateExcelXLSFilesRoles(file, "", "").visitProcess(SalesProcess(u))
+                Case "Software" : Call New visitAndCreateExcelXLSFilesSoftwareMappings(file, "", "").visitUniverse(u)
+                Case "Software process" : Call New visitAndCreateExcelXLSFilesSoftwareMappings(file, "", "").visitProcess(SalesProcess(u))
+                Case "UserDefinedFields" : Call New visitAndCreateExcelXLSFilesUserDefinedFields(file, "", "").visitUniverse(u)
+                Case "UserDefinedFields process" : Call New visitAndCreateExcelXLSFilesUserDefinedFields(file, "", "").visitProcess(SalesProcess(u), u.availableUserDefinedFields)
+                Case "Overview" : Call New visitAndCreateExcelXLSProcessDecompositionOverview(file, "", "").visitUniverse(u)
+                Case "Overview process" : Call New visitAndCreateExcelXLSProcessDecompositionOverview(file, "", "").visitProcess(SalesProcess(u))
+            End Select
+            Assert.Equal("de-DE", Threading.Thread.CurrentThread.CurrentCulture.Name)
+        Finally
+            generalExcelFunctions.CancelButtonTest = False
+            Threading.Thread.CurrentThread.CurrentCulture = callers
+        End Try
     End Sub
 End Class

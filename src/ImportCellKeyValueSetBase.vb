@@ -132,8 +132,8 @@ Friend MustInherit Class ImportCellKeyValueSetBase
     ''' </summary>
     Protected Overridable Sub updateCachedInstanceObject(ByVal row As Integer, ByVal parsedRow As ImportCellKeyValueSetBase)
         If _isDirty(row, parsedRow) Then
-            If Not parsedRow.internalName Is Nothing AndAlso CType(parsedRow.internalName.Value, String) <> String.Empty Then Me.internalName.SetValue(parsedRow.internalName, nameValueObjectInstance(Me.cachedInstanceObject_))
-            If Not parsedRow.Description Is Nothing AndAlso CType(parsedRow.Description.Value, String) <> String.Empty Then Me.Description.SetValue(parsedRow.Description, descriptionValueObjectInstance(Me.cachedInstanceObject_))
+            If Not parsedRow.internalName Is Nothing AndAlso CType(parsedRow.internalName.Value, String) <> String.Empty Then parsedRow.internalName.SetValue(parsedRow.internalName, nameValueObjectInstance(Me.cachedInstanceObject_))
+            If Not parsedRow.Description Is Nothing AndAlso CType(parsedRow.Description.Value, String) <> String.Empty Then parsedRow.Description.SetValue(parsedRow.Description, descriptionValueObjectInstance(Me.cachedInstanceObject_))
             internalUpdateCachedInstance(row, parsedRow)
             RaiseEvent ObjectUpdated(row, parsedRow, Me.cachedInstanceObject_, False, True, False)
         End If

@@ -83,6 +83,7 @@ Public Class ImportTests
     Public Sub RolesImportUpdatesRaciFlagsAndAddsRoles()
         Dim header As String() = PathHeader.Concat({"Functional Group", "Role", "RACI Property", "Swimlane", "IP ID"}).ToArray
         Dim file As String = TestUniverse.WriteSheet("Roles.xlsx", "Roles", header,
+            Row(Receive, "Sales", "Clerk", "Responsible"),
             Row(Receive, "Sales", "Clerk", "Responsible Accountable"),
             Row(Pack, "Sales", "Clerk", "Accountable"),
             Row(Receive, "Sales", "Manager", "Consulting"),
@@ -102,13 +103,14 @@ Public Class ImportTests
         Dim packClerk As functionalGroupItemClass.roleItemClass = Activity(u, "2-1").roles.getFunctionalGroupItem("Sales", "").retrieveRoleFromName("Clerk")
         Assert.True(packClerk.accountable And Not packClerk.responsible)
         Assert.True(Activity(u, "2").roles.getFunctionalGroupItem("Transport", "").retrieveRoleFromName("Driver").responsible)
-        Assert.Matches("Number Of Rows Processed\r?\n.*\r?\nNumber Of Occurrences: 5", importer.GenerateStatisticsReport().ToString())
+        Assert.Matches("Number Of Rows Processed\r?\n.*\r?\nNumber Of Occurrences: 6", importer.GenerateStatisticsReport().ToString())
     End Sub
 
     <Fact>
     Public Sub DataElementsImportUpdatesCrudFlagsAndAddsElements()
         Dim header As String() = PathHeader.Concat({"Data Element", "CRUD Property", "IP ID"}).ToArray
         Dim file As String = TestUniverse.WriteSheet("DataElements.xlsx", "Data Elements", header,
+            Row(Receive, "Customer", "Read"),
             Row(Receive, "Customer", "Read Update"),
             Row(Receive, "Order", "Create"))
         Dim u As Universe = TestUniverse.Build()
@@ -121,7 +123,7 @@ Public Class ImportTests
         Assert.True(customer.read And customer.update)
         Assert.True(Activity(u, "1").dataElements.getDataElementFromName("Order").create)
         Assert.NotNull(u.getAllDiagramsInUniverse()(0).allDataElements.getDataElementFromName("Order"))
-        Assert.Matches("Number Of Rows Processed\r?\n.*\r?\nNumber Of Occurrences: 2", importer.GenerateStatisticsReport().ToString())
+        Assert.Matches("Number Of Rows Processed\r?\n.*\r?\nNumber Of Occurrences: 3", importer.GenerateStatisticsReport().ToString())
     End Sub
 
     <Fact>

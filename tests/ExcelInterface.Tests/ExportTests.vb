@@ -5,7 +5,7 @@ Imports UniverseCollector
 Imports Xunit
 
 ''' <summary>
-''' The export jobs X1 to X10, each started the way a caller starts it on the test universe, with
+''' The ten export jobs, each started the way a caller starts it on the test universe, with
 ''' the saved workbook read back. CancelButtonTest is one flag for all exporters, so the tests stay
 ''' in this one class and run one at a time.
 ''' </summary>

@@ -56,10 +56,10 @@ Friend Class ErrorStatisticSectionWriter
         ''' argument gives an empty string.
         ''' </summary>
         Protected Function buildMethodInfoAsString(ByVal methodInfoToUse As MethodInfo) As String
-            Dim methoddInfoAsString As New StringBuilder
+            Dim methodInfoAsString As New StringBuilder
 
             If methodInfoToUse IsNot Nothing Then
-                methoddInfoAsString.Append(String.Format("{0} {1} {2}(", _
+                methodInfoAsString.Append(String.Format("{0} {1} {2}(", _
                                                          _getScope(methodInfoToUse.IsPublic, methodInfoToUse.IsFamily, methodInfoToUse.IsPrivate), _
                                                          methodInfoToUse.MemberType.ToString, _
                                                          methodInfoToUse.Name))
@@ -68,34 +68,34 @@ Friend Class ErrorStatisticSectionWriter
                 Dim parameters As ParameterInfo() = methodInfoToUse.GetParameters()
 
                 If parameters IsNot Nothing Then
-                    Dim paramCount As Boolean = False
+                    Dim hasParameters As Boolean = False
                     Dim infoItem As ParameterInfo
                     For Each infoItem In parameters
-                        methoddInfoAsString.Append(String.Format("{0} {1} As {2}{3}", _
+                        methodInfoAsString.Append(String.Format("{0} {1} As {2}{3}", _
                                                                   infoItem.Attributes.ToString(), _
                                                                   infoItem.Name, _
                                                                   infoItem.ParameterType.Name, _
                                                                   ", "))
-                        paramCount = True
+                        hasParameters = True
 
                     Next
                     ' Drops the trailing ", " after the last parameter. Skipped when there are no
                     ' parameters.
-                    If paramCount Then methodDInfoAsString.Remove(methodDinfoAsString.Length - ", ".Length, ", ".Length)
+                    If hasParameters Then methodInfoAsString.Remove(methodInfoAsString.Length - ", ".Length, ", ".Length)
                 End If
 
                 'if an object was passed
                 If methodInfoToUse.ReturnType IsNot Nothing Then
                     ' The closing parenthesis is added only here. A Sub reports its return type as
                     ' Void.
-                    methodDInfoAsString.Append(String.Format(") As {0}", _
+                    methodInfoAsString.Append(String.Format(") As {0}", _
                                                               methodInfoToUse.ReturnType.Name))
                 End If
 
             End If
 
 
-            Return methoddInfoAsString.ToString()
+            Return methodInfoAsString.ToString()
         End Function
 
 

@@ -23,14 +23,14 @@ Namespace Statistics.Reports.SectionWriters
 
             'write the error collection into the report
 
-            Dim errorStatisticEnumerator As IStatisticsErrorCollectionItemWriter
+            Dim errorItem As IStatisticsErrorCollectionItemWriter
             Dim errorStatisticReportSectionwriter As IStatisticsReportSectionWriter
 
-            For Each errorStatisticEnumerator In statisticItem_
+            For Each errorItem In statisticItem_
 
                 ' Each item supplies its own section writer, so each item decides its own
                 ' formatting.
-                errorStatisticReportSectionwriter = errorStatisticEnumerator.StatisticsReportSectionWriter
+                errorStatisticReportSectionwriter = errorItem.StatisticsReportSectionWriter
                 'add a seperatorr
                 errorItemSeperatorWriter_.WriteSection(statisticsReportWriter)
 

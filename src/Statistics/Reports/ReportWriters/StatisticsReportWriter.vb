@@ -65,14 +65,14 @@ Friend Class StatisticsReportWriter
     ''' every call and is not stored.
     ''' </summary>
     Protected Overridable Function getStatisticsReportHeadingWriter(ByVal statisticsReportHeadingWriterFromBaseClass As IStatisticsReportHeadingWriter) As IStatisticsReportHeadingWriter
-        Dim newStatisticsReportWriter As IStatisticsReportHeadingWriter = statisticsReportHeadingWriterFromBaseClass
-        If newStatisticsReportWriter Is Nothing Then
-            newStatisticsReportWriter = New StatisticReportHeadingWriter(Me)
+        Dim headingWriter As IStatisticsReportHeadingWriter = statisticsReportHeadingWriterFromBaseClass
+        If headingWriter Is Nothing Then
+            headingWriter = New StatisticReportHeadingWriter(Me)
 
 
         End If
 
-        Return newStatisticsReportWriter
+        Return headingWriter
 
     End Function
 

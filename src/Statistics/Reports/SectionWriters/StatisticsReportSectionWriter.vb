@@ -37,12 +37,9 @@ Friend MustInherit Class StatisticsReportSectionWriter
     Public Shared Function FormatLabelTextAndValueWithNewLine(ByVal labelText As String, _
                                                               ByVal value As Object) As String
 
-        Dim formattedStringWithNewline As String = _
-            String.Format("{0}: {1}", _
+        Return String.Format("{0}: {1}", _
                           labelText, _
                           value)
-
-        Return formattedStringWithNewline
     End Function
 #End Region
 

@@ -42,7 +42,7 @@ Namespace Statistics.Reports.SectionWriters
 
             'write the error count to the report
             statisticsReportWriter.WriteLine(StatisticsReportSectionWriter. _
-                FormatLabelTextAndValueWithNewLine("Error Count", statisticItem_.Count))
+                FormatLabelTextAndValue("Error Count", statisticItem_.Count))
 
         End Sub
 

@@ -25,21 +25,21 @@ Friend Class ErrorStatisticSectionWriter
 
                 If statisticItem_.ExceptionType IsNot Nothing Then
                     statisticsReportWriter.WriteLine(StatisticsReportSectionWriter. _
-                        FormatLabelTextAndValueWithNewLine("Exception Type", statisticItem_.ExceptionType))
+                        FormatLabelTextAndValue("Exception Type", statisticItem_.ExceptionType))
                 End If
 
                 If statisticItem_.Message IsNot Nothing Then
                     statisticsReportWriter.WriteLine(StatisticsReportSectionWriter. _
-                        FormatLabelTextAndValueWithNewLine("Message", statisticItem_.Message))
+                        FormatLabelTextAndValue("Message", statisticItem_.Message))
                 End If
 
                 If statisticItem_.MethodInError IsNot Nothing Then
                     statisticsReportWriter.WriteLine(StatisticsReportSectionWriter. _
-                        FormatLabelTextAndValueWithNewLine("Method Name", buildMethodInfoAsString(statisticItem_.MethodInError)))
+                        FormatLabelTextAndValue("Method Name", buildMethodInfoAsString(statisticItem_.MethodInError)))
                 End If
 
                 statisticsReportWriter.WriteLine(StatisticsReportSectionWriter. _
-                FormatLabelTextAndValueWithNewLine("Sheet [Row,Column]", String.Format("[{0},{1}]", _
+                FormatLabelTextAndValue("Sheet [Row,Column]", String.Format("[{0},{1}]", _
                                                                                         statisticItem_.RowNumberAtTimeOfError, _
                                                                                         Me.statisticItem_.ColumnNumberAtTimeOfError)))
 

@@ -35,9 +35,9 @@ Namespace Statistics.Reports.SectionWriters
                                                                       ByVal reportTitle As String, _
                                                                       ByVal reportDescription As String)
 
-            ' The format helper adds no line break despite its name. WriteLine supplies it.
+            ' The format helper adds no line break. WriteLine supplies it.
             statisticsReportWriter.WriteLine( _
-                StatisticsReportSectionWriter.FormatLabelTextAndValueWithNewLine(reportTitle, reportDescription))
+                StatisticsReportSectionWriter.FormatLabelTextAndValue(reportTitle, reportDescription))
 
             writeHeadingSectionSpacer(statisticsReportWriter)
 
@@ -47,7 +47,7 @@ Namespace Statistics.Reports.SectionWriters
                                                                      ByVal numberOfStatisticsBeingTracked As Integer)
             statisticsReportWriter.WriteLine( _
                 StatisticsReportSectionWriter. _
-                    FormatLabelTextAndValueWithNewLine("Statistics Sections In Report", numberOfStatisticsBeingTracked))
+                    FormatLabelTextAndValue("Statistics Sections In Report", numberOfStatisticsBeingTracked))
             writeHeadingSectionSpacer(statisticsReportWriter)
 
 
@@ -57,7 +57,7 @@ Namespace Statistics.Reports.SectionWriters
                                                              ByVal statisticsReportFilename As String)
             statisticsReportWriter.WriteLine( _
                 StatisticsReportSectionWriter. _
-                    FormatLabelTextAndValueWithNewLine("Statistics Report Filename", statisticsReportFilename))
+                    FormatLabelTextAndValue("Statistics Report Filename", statisticsReportFilename))
             writeHeadingSectionSpacer(statisticsReportWriter)
 
 

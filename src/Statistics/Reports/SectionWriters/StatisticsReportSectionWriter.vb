@@ -34,7 +34,7 @@ Friend MustInherit Class StatisticsReportSectionWriter
     ''' Gives "label: value" with no line break, and callers pass the result to WriteLine. A Nothing
     ''' value prints as empty text.
     ''' </summary>
-    Public Shared Function FormatLabelTextAndValueWithNewLine(ByVal labelText As String, _
+    Public Shared Function FormatLabelTextAndValue(ByVal labelText As String, _
                                                               ByVal value As Object) As String
 
         Return String.Format("{0}: {1}", _

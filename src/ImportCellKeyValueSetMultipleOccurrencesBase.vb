@@ -18,7 +18,7 @@ Friend MustInherit Class ImportCellKeyValueSetMultipleOccurrencesBase
     ''' can be zero.
     ''' </summary>
     Private numberOfOccurrences_ As Integer = -1
-    Private columnColumnHeadingNameUsed_ As String = Nothing
+    Private columnHeadingNameUsed_ As String = Nothing
     Private items_ As Specialized.ListDictionary = Nothing
     Private listInitialized_ As Boolean = False
 
@@ -190,7 +190,7 @@ Friend MustInherit Class ImportCellKeyValueSetMultipleOccurrencesBase
         Try
 
 
-            Me.columnColumnHeadingNameUsed_ = Me.initializationValuesForList_.ColumnHeadingNameToDetermineOccurrences
+            Me.columnHeadingNameUsed_ = Me.initializationValuesForList_.ColumnHeadingNameToDetermineOccurrences
             Dim startingIndex As Integer = Me.initializationValuesForList_.StartingIndex
             Dim lastItem As IProcessImportValueSet = Me.parent_
             Me.numberOfOccurrences_ = 0
@@ -208,7 +208,7 @@ Friend MustInherit Class ImportCellKeyValueSetMultipleOccurrencesBase
                 ' The walk stops at the first header that does not match, so groups must be
                 ' adjacent and all the same width. Example: start 5, width 3, matching headers at
                 ' 5 and 8 and a different one at 11 give two items, at columns 5 and 8.
-                If ColumnHeadingValue = Me.columnColumnHeadingNameUsed_ Then
+                If ColumnHeadingValue = Me.columnHeadingNameUsed_ Then
 
                     Dim newItem As ImportCellKeyValueSetMultipleOccuranceItem = Me.createNewItem(startingIndex, lastItem)
                     Me.items_.Add(newItem.OccuranceId, newItem)

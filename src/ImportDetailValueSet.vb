@@ -47,10 +47,10 @@ Friend MustInherit Class ImportDetailValueSet
     Protected Sub [add](ByVal detailColumn As ImportObjectValue)
         detailColumns_.Add(detailColumn)
     End Sub
-    Protected Function getDetailImportValueObjectForDetailColumnIndex(ByVal columnIndex As Integer, ByVal parsedRowToRetrievImportValueObjectFrom As ImportCellKeyValueSetBase) As ImportObjectValue
+    Protected Function getDetailImportValueObjectForDetailColumnIndex(ByVal columnIndex As Integer, ByVal parsedRowToRetrieveImportValueObjectFrom As ImportCellKeyValueSetBase) As ImportObjectValue
         ' The parsed row must be an ImportDetailValueSet, or CType throws
         ' InvalidCastException.
-        Return CType(parsedRowToRetrievImportValueObjectFrom, ImportDetailValueSet).getDetailImportValueObjectForDetailColumnIndex(columnIndex)
+        Return CType(parsedRowToRetrieveImportValueObjectFrom, ImportDetailValueSet).getDetailImportValueObjectForDetailColumnIndex(columnIndex)
     End Function
     Protected Function getDetailImportValueObjectForDetailColumnIndex(ByVal columnIndex As Integer) As ImportObjectValue
         ' An index outside 0 to Count - 1 throws ArgumentOutOfRangeException from the
@@ -96,13 +96,13 @@ Friend MustInherit Class ImportDetailValueSet
     ''' </summary>
     Protected Overrides Function createNewCachedInstance(ByVal row As Integer, ByVal parsedRow As ImportCellKeyValueSetBase) As Object
         'build cached instance.. it should be fully populated
-        Dim newCachedIntanceObject As Object = createNewDetailCachedIntance(parsedRow)
+        Dim newCachedInstanceObject As Object = createNewDetailCachedIntance(parsedRow)
 
         'now, update the cached instance with the values from the parsedRow
-        internalUpdateCachedInstance(newCachedIntanceObject)
+        internalUpdateCachedInstance(newCachedInstanceObject)
 
         'return the newCachedInstanceObject
-        Return newCachedIntanceObject
+        Return newCachedInstanceObject
     End Function
     Protected Overrides Function getNewInstanceForCache(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
         'be sure to only return a NEW BLANK instance of the detailobjectValue

@@ -141,36 +141,36 @@ Public Class ImportObjectValue
   End Sub
 
   ''' <summary>
-  ''' The variable same holds the result to return: True means the property value differs from
+  ''' The variable isDifferent holds the result to return: True means the property value differs from
   ''' value_. When both are Nothing, the result is no difference.
   ''' </summary>
   Overridable Function IsValueDifferent(ByVal objectThatHasProperty As Object) As Boolean
     Dim derivedSetting As Object
-    Dim same As Boolean = True
+    Dim isDifferent As Boolean = True
 
     derivedSetting = GetValue(objectThatHasProperty)
 
     If Not derivedSetting Is Nothing Then
       If derivedSetting.Equals(value_) Then
-        same = False
+        isDifferent = False
       End If
     Else
       If Not value_ Is Nothing Then
         If value_.Equals(derivedSetting) Then
-          same = False
+          isDifferent = False
         End If
       End If
     End If
 
-    If same Then
+    If isDifferent Then
       If TypeOf (derivedSetting) Is String Or derivedSetting Is Nothing Then
         If (CStr(derivedSetting) Is String.Empty Or derivedSetting Is Nothing) And (CStr(value_) Is String.Empty Or value_ Is Nothing) Then
-          same = False
+          isDifferent = False
         End If
       End If
     End If
 
-    Return same
+    Return isDifferent
   End Function
 
   ''' <summary>
@@ -285,16 +285,16 @@ Public Class ImportObjectValue
   ''' info. Two Nothing values count as not dirty.
   ''' </summary>
   Private Function _isDirty(ByVal valueToCompare As ImportObjectValue, ByVal objectThatHasPropertyToGetValueFrom As Object) As Boolean
-    Dim derivedValue As Boolean = False
-    Dim derivedExcelValue As Object = GetValue(objectThatHasPropertyToGetValueFrom)
+    Dim dirty As Boolean = False
+    Dim propertyValue As Object = GetValue(objectThatHasPropertyToGetValueFrom)
 
     If Not valueToCompare.value_ Is Nothing Then ' If known value is not nothing
-      derivedValue = Not CBool(valueToCompare.value_.Equals(derivedExcelValue))
-    ElseIf (valueToCompare.value_ Is Nothing And Not derivedExcelValue Is Nothing) Then
-      derivedValue = Not CBool(derivedExcelValue.Equals(valueToCompare.value_))
+      dirty = Not CBool(valueToCompare.value_.Equals(propertyValue))
+    ElseIf (valueToCompare.value_ Is Nothing And Not propertyValue Is Nothing) Then
+      dirty = Not CBool(propertyValue.Equals(valueToCompare.value_))
     End If
 
-    Return derivedValue
+    Return dirty
   End Function
 #End Region
 

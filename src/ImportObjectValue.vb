@@ -289,9 +289,9 @@ Public Class ImportObjectValue
     Dim propertyValue As Object = GetValue(objectThatHasPropertyToGetValueFrom)
 
     If Not valueToCompare.value_ Is Nothing Then ' If known value is not nothing
-      dirty = Not CBool(valueToCompare.value_.Equals(propertyValue))
+      dirty = Not valueToCompare.value_.Equals(propertyValue)
     ElseIf (valueToCompare.value_ Is Nothing And Not propertyValue Is Nothing) Then
-      dirty = Not CBool(propertyValue.Equals(valueToCompare.value_))
+      dirty = Not propertyValue.Equals(valueToCompare.value_)
     End If
 
     Return dirty

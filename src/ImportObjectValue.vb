@@ -85,16 +85,14 @@ Public Class ImportObjectValue
   ''' </summary>
   Overridable Sub LoadFromImportRow(ByVal row As Integer, ByVal range As Microsoft.Office.Interop.Excel.Range)
     Dim val As Microsoft.Office.Interop.Excel.Range
-    Dim rangeForLoadingCell As Microsoft.Office.Interop.Excel.Range
     Dim ex As Exception
 
     If Not range Is Nothing Then
-      rangeForLoadingCell = range
       val = Nothing
 
       Try
         Try
-          val = rangeForLoadingCell.Item(row, columnIndex_)
+          val = range.Item(row, columnIndex_)
         Catch ex
           generalExcelFunctions.NAR(val)
           ' Cleared after each NAR call so the Finally block does not pass the same reference

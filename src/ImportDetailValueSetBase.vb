@@ -113,8 +113,7 @@ Friend MustInherit Class ImportDetailValueSetBase
     ''' rows.
     ''' </summary>
     Private Function _shouldGetNewCachedUniverseHierarchyInstance(ByVal parsedRow As ImportDetailValueSetBase) As Boolean
-        Dim rc As Boolean = True
-        Return rc
+        Return True
     End Function
     ''' <summary>
     ''' Always returns Nothing. The outcome is kept in cachedInstanceObject_ and reported

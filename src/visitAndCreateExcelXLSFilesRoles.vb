@@ -132,7 +132,7 @@ Public Class visitAndCreateExcelXLSFilesRoles
         'going through all hierarchies in selected diagram
         isUniverse = False
         Dim _application As Microsoft.Office.Interop.Excel.Application
-        Dim diagram As BPMNDiagram = CType(process.diagram, BPMNDiagram)
+        Dim diagram As BPMNDiagram = process.diagram
         _maxHierarchyDepth = 2 + diagram.getMaxHierarchyDepth(0, Nothing)
 
         Dim ci As CultureInfo = CurrentThread.CurrentCulture
@@ -376,7 +376,7 @@ Public Class visitAndCreateExcelXLSFilesRoles
                         For Each subproc As BPMNSubProcess In subprocessList
                             columnArray.SetValue(subproc.IPCode, columnCounterCopy)
                             columnCounterCopy += 1
-                            columnArray.SetValue(CType(subproc, BPMNGraphicalObject).name, columnCounterCopy)
+                            columnArray.SetValue(subproc.name, columnCounterCopy)
                             columnCounterCopy += 1
                         Next
                         columnArray.SetValue(myIPCode, columnCounterCopy)
@@ -473,7 +473,7 @@ Public Class visitAndCreateExcelXLSFilesRoles
                     For Each subproc As BPMNSubProcess In subprocessList
                         columnArray.SetValue(subproc.IPCode, columnCounterCopy)
                         columnCounterCopy += 1
-                        columnArray.SetValue(CType(subproc, BPMNGraphicalObject).name, columnCounterCopy)
+                        columnArray.SetValue(subproc.name, columnCounterCopy)
                         columnCounterCopy += 1
                     Next
                     columnArray.SetValue(myIPCode, columnCounterCopy)

@@ -343,7 +343,7 @@ Public Class visitAndCreateExcelXLSFilesRoles
 
             If roles.count > 0 Then
                 For roleCounter As Integer = 0 To roles.count - 1
-                    Dim _role As bpmn.additionalInfo.functionalGroupItemClass = roles.retrieve(roleCounter)
+                    Dim functionalGroup As bpmn.additionalInfo.functionalGroupItemClass = roles.retrieve(roleCounter)
                     Dim columnCounterCopy As Integer = info.Length
                     Dim columnArray(columnSize - 1) As Object
                     ' put info into cell array
@@ -387,9 +387,9 @@ Public Class visitAndCreateExcelXLSFilesRoles
                     ' The role's functional group must also exist in the diagram's allRoles.
                     ' If it does not, the group column is blank and no role rows are written,
                     ' so the fallback below still gives exactly one row.
-                    Dim functionGroupItem As bpmn.additionalInfo.functionalGroupItemClass = _diagram.allRoles.getFunctionalGroupItem(_role.functionalGroup, "")
+                    Dim functionGroupItem As bpmn.additionalInfo.functionalGroupItemClass = _diagram.allRoles.getFunctionalGroupItem(functionalGroup.functionalGroup, "")
                     If Not functionGroupItem Is Nothing Then
-                        columnArray.SetValue(_role.functionalGroup, _maxHierarchyDepth * 2 + 2 + 0)
+                        columnArray.SetValue(functionalGroup.functionalGroup, _maxHierarchyDepth * 2 + 2 + 0)
                     Else
                         columnArray.SetValue("", _maxHierarchyDepth * 2 + 2 + 0)
                     End If
@@ -397,7 +397,7 @@ Public Class visitAndCreateExcelXLSFilesRoles
                     columnArray.SetValue(gatewayID, columnArray.Length - 1)
                     ' A functional group with no role carrying any RACI flag still gets one
                     ' row, with the role and RACI columns left empty.
-                    If countRoles(_role) = 0 Then
+                    If countRoles(functionalGroup) = 0 Then
                         Dim rows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
                         Dim cell As Microsoft.Office.Interop.Excel.Range = CType(rows(_currentRowNumber), Microsoft.Office.Interop.Excel.Range)
                         storeArrayIntoRange(cell, columnArray)
@@ -409,8 +409,8 @@ Public Class visitAndCreateExcelXLSFilesRoles
                         ' Only roles with at least one RACI flag get a row. The role and RACI
                         ' cells are cleared after each role so the next role never inherits
                         ' them.
-                        For roleIndex As Integer = 0 To _role.allRolesInList.Count - 1
-                            Dim role As bpmn.additionalInfo.functionalGroupItemClass.roleItemClass = CType(_role.allRolesInList(roleIndex), bpmn.additionalInfo.functionalGroupItemClass.roleItemClass)
+                        For roleIndex As Integer = 0 To functionalGroup.allRolesInList.Count - 1
+                            Dim role As bpmn.additionalInfo.functionalGroupItemClass.roleItemClass = CType(functionalGroup.allRolesInList(roleIndex), bpmn.additionalInfo.functionalGroupItemClass.roleItemClass)
                             If Not functionGroupItem Is Nothing Then
                                 Dim raciString As String = createRACIString(role)
                                 If raciString <> "" Then
@@ -522,8 +522,8 @@ Public Class visitAndCreateExcelXLSFilesRoles
         Dim swimlaneName As String = ""
         Dim lanes As bpmn.Collections.BPMNLanes
         If Not go.isContainedInSubProcess Is Nothing Then
-            Dim sub1 As BPMNSubProcess = go.isContainedInSubProcess
-            lanes = sub1.pool.laneCollection
+            Dim containingSubProcess As BPMNSubProcess = go.isContainedInSubProcess
+            lanes = containingSubProcess.pool.laneCollection
         Else
             Dim diagram As BPMNDiagram = go.BPMNDiagram
             lanes = diagram.poolCollection.first.laneCollection

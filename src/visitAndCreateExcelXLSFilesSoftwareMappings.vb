@@ -255,19 +255,19 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
         NAR(cellRange)
         NAR(cellRows)
         For i As Integer = 0 To headerArraylist.Count - 1
-            Dim tester As String = CStr(headerArraylist(i)).ToLower
-            Dim tempCol As Integer = i + 1
+            Dim headerName As String = CStr(headerArraylist(i)).ToLower
+            Dim columnNumber As Integer = i + 1
             Dim cellColumns As Microsoft.Office.Interop.Excel.Range = _worksheet.Columns
-            cellRange = cellColumns.Item(tempCol, System.Reflection.Missing.Value)
+            cellRange = cellColumns.Item(columnNumber, System.Reflection.Missing.Value)
             ' Widths are chosen by substrings of the header text, tested in this order. Renaming a
             ' header can change its width, so "IP Code" must be tested before "name".
-            If tester.IndexOf("ip code") >= 0 Or tester.IndexOf("abbrev") >= 0 Then
+            If headerName.IndexOf("ip code") >= 0 Or headerName.IndexOf("abbrev") >= 0 Then
                 cellRange.ColumnWidth = 10
-            ElseIf tester.IndexOf("name") >= 0 Then
+            ElseIf headerName.IndexOf("name") >= 0 Then
                 cellRange.ColumnWidth = 24.29
-            ElseIf tester.IndexOf("description") >= 0 Then
+            ElseIf headerName.IndexOf("description") >= 0 Then
                 cellRange.ColumnWidth = 35
-            ElseIf tester.IndexOf("ip id") >= 0 Then
+            ElseIf headerName.IndexOf("ip id") >= 0 Then
                 ' The IP ID column is narrow and does not wrap, so ids stay on one line.
                 cellRange.ColumnWidth = 4.2
                 cellRange.WrapText = False
@@ -351,31 +351,31 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
         ' Rows are written in the order produced by this sort.
         objArray.sort()
         For Each grObj As BPMNGraphicalObject In objArray
-            Dim inputs As bpmn.additionalInfo.softwareSupportCollectionClass
-            Dim name As String
+            Dim softwareSupport As bpmn.additionalInfo.softwareSupportCollectionClass
+            Dim ipCode As String
             Dim id As String
 
             ' Tasks and subprocesses put their IP code in the code column and leave IP ID empty.
             ' Gateways put the word "Gateway" there and their id in the IP ID column.
             If grObj.isTask Then
                 tempTask = DirectCast(grObj, BPMNTask)
-                inputs = tempTask.softwareSupport
-                name = tempTask.IPCode
+                softwareSupport = tempTask.softwareSupport
+                ipCode = tempTask.IPCode
                 id = ""
             ElseIf grObj.isSubProcess Then
                 tempSubProcess = DirectCast(grObj, BPMNSubProcess)
-                inputs = tempSubProcess.softwareSupport
-                name = tempSubProcess.IPCode
+                softwareSupport = tempSubProcess.softwareSupport
+                ipCode = tempSubProcess.IPCode
                 id = ""
             ElseIf grObj.isGateway Then
                 tempGateway = DirectCast(grObj, BPMNGateway)
-                inputs = tempGateway.softwareSupport
-                name = "Gateway"
+                softwareSupport = tempGateway.softwareSupport
+                ipCode = "Gateway"
                 id = tempGateway.id
             End If
-            If inputs.count > 0 Then
-                For j As Integer = 0 To inputs.count - 1
-                    Dim input As bpmn.additionalInfo.softwareSupportItemClass = inputs.retrieve(j)
+            If softwareSupport.count > 0 Then
+                For j As Integer = 0 To softwareSupport.count - 1
+                    Dim softwareSupportItem As bpmn.additionalInfo.softwareSupportItemClass = softwareSupport.retrieve(j)
                     ' Hierarchy cells start right after the four process cells.
                     location = preTaskObject.Length
                     Dim taskObject(0 To (numberOfColumns - 1)) As Object
@@ -385,7 +385,7 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
                     Next k
 
                     If grObj.isContainedInSubProcess Is Nothing Then
-                        taskObject.SetValue(name, location)
+                        taskObject.SetValue(ipCode, location)
                         location += 1
                         taskObject.SetValue(grObj.name, location)
                         location += 1
@@ -406,7 +406,7 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
                             taskObject.SetValue(tempSubProcess.name, location)
                             location += 1
                         Next
-                        taskObject.SetValue(name, location)
+                        taskObject.SetValue(ipCode, location)
                         location += 1
                         taskObject.SetValue(grObj.name, location)
                         location += 1
@@ -416,34 +416,34 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
                     ' columns, whatever the nesting. Hierarchy columns a shallow object does not
                     ' use stay empty. An object may be nested at most _maxHierarchyDepth - 2
                     ' subprocesses deep, or its hierarchy cells reach these columns.
-                    taskObject.SetValue(input.softwareProgramName, _maxHierarchyDepth * 2 + 2 + 0)
-                    taskObject.SetValue(input.fullHyperlink, (_maxHierarchyDepth * 2 + 2) + 3)
-                    taskObject.SetValue(input.commandLine, (_maxHierarchyDepth * 2 + 2) + 4)
-                    taskObject.SetValue(input.systemComponents, (_maxHierarchyDepth * 2 + 2) + 5)
-                    taskObject.SetValue(input.customizationLevel, (_maxHierarchyDepth * 2 + 2) + 6)
-                    taskObject.SetValue(input.description, (_maxHierarchyDepth * 2 + 2) + 7) 'Description
+                    taskObject.SetValue(softwareSupportItem.softwareProgramName, _maxHierarchyDepth * 2 + 2 + 0)
+                    taskObject.SetValue(softwareSupportItem.fullHyperlink, (_maxHierarchyDepth * 2 + 2) + 3)
+                    taskObject.SetValue(softwareSupportItem.commandLine, (_maxHierarchyDepth * 2 + 2) + 4)
+                    taskObject.SetValue(softwareSupportItem.systemComponents, (_maxHierarchyDepth * 2 + 2) + 5)
+                    taskObject.SetValue(softwareSupportItem.customizationLevel, (_maxHierarchyDepth * 2 + 2) + 6)
+                    taskObject.SetValue(softwareSupportItem.description, (_maxHierarchyDepth * 2 + 2) + 7) 'Description
                     taskObject.SetValue(id, (_maxHierarchyDepth * 2 + 2) + 8) 'ID
 
                     ' One row is written per application. A solution with no applications gets one
                     ' row, and a package with no solutions gets one row with the solution and
                     ' application cells empty.
-                    If input.solutions.count = 0 Then
-                        Dim snglRows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
-                        range = snglRows.Item(_currentRowNumber, System.Reflection.Missing.Value)
+                    If softwareSupportItem.solutions.count = 0 Then
+                        Dim sheetRows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
+                        range = sheetRows.Item(_currentRowNumber, System.Reflection.Missing.Value)
                         storeArrayIntoRange(range, taskObject)
                         NAR(range)
-                        NAR(snglRows)
+                        NAR(sheetRows)
                         _currentRowNumber += 1
                     Else
-                        For k As Integer = 0 To input.solutions.count - 1
-                            Dim solution As bpmn.additionalInfo.solutionItemClass = input.solutions.retrieve(k)
+                        For k As Integer = 0 To softwareSupportItem.solutions.count - 1
+                            Dim solution As bpmn.additionalInfo.solutionItemClass = softwareSupportItem.solutions.retrieve(k)
                             If solution.applicationList.Count = 0 Then
                                 taskObject.SetValue(solution.solution, (_maxHierarchyDepth * 2 + 2) + 1)
-                                Dim snglrows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
-                                range = snglrows.Item(_currentRowNumber, System.Reflection.Missing.Value)
+                                Dim sheetRows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
+                                range = sheetRows.Item(_currentRowNumber, System.Reflection.Missing.Value)
                                 storeArrayIntoRange(range, taskObject)
                                 NAR(range)
-                                NAR(snglrows)
+                                NAR(sheetRows)
                                 _currentRowNumber += 1
                                 ' taskObject is reused for the next solution, so the solution cell
                                 ' is cleared. Otherwise it would carry into a row that has none.
@@ -453,11 +453,11 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
                                 Dim applicationNames As ArrayList = solution.getAllApplicationNames
                                 For Each applicationName As String In applicationNames
                                     taskObject.SetValue(applicationName, (_maxHierarchyDepth * 2 + 2) + 2)
-                                    Dim snglrows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
-                                    range = snglrows.Item(_currentRowNumber, System.Reflection.Missing.Value)
+                                    Dim sheetRows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
+                                    range = sheetRows.Item(_currentRowNumber, System.Reflection.Missing.Value)
                                     storeArrayIntoRange(range, taskObject)
                                     NAR(range)
-                                    NAR(snglrows)
+                                    NAR(sheetRows)
                                     _currentRowNumber += 1
                                     ' The application cell is cleared after each row, so a later
                                     ' solution without applications does not repeat the last one.
@@ -480,7 +480,7 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
                 Next k
 
                 If grObj.isContainedInSubProcess Is Nothing Then
-                    taskObject.SetValue(name, location)
+                    taskObject.SetValue(ipCode, location)
                     location += 1
                     taskObject.SetValue(grObj.name, location)
                     location += 1
@@ -498,18 +498,18 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
                         taskObject.SetValue(tempSubProcess.name, location)
                         location += 1
                     Next
-                    taskObject.SetValue(name, location)
+                    taskObject.SetValue(ipCode, location)
                     location += 1
                     taskObject.SetValue(grObj.name, location)
                     location += 1
                 End If
                 taskObject.SetValue(id, (_maxHierarchyDepth * 2 + 2) + 8)
 
-                Dim snglrows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
-                range = snglrows.Item(_currentRowNumber, System.Reflection.Missing.Value)
+                Dim sheetRows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
+                range = sheetRows.Item(_currentRowNumber, System.Reflection.Missing.Value)
                 storeArrayIntoRange(range, taskObject)
                 NAR(range)
-                NAR(snglrows)
+                NAR(sheetRows)
                 taskObject = Nothing
                 _currentRowNumber += 1
             End If

@@ -58,8 +58,7 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
         ' Excel runs under the en-US culture for the whole export. The caller's culture is put
         ' back at the end.
         Dim currentCulture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
-        Dim myCulture As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
-        System.Threading.Thread.CurrentThread.CurrentCulture = myCulture
+        System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
         oExcel = New Microsoft.Office.Interop.Excel.ApplicationClass
 
         With oExcel.Application
@@ -145,8 +144,7 @@ Public Class visitAndCreateExcelXLSFilesSoftwareMappings
         Dim oExcel As Microsoft.Office.Interop.Excel.Application
         Dim oBooks As Microsoft.Office.Interop.Excel.Workbooks
         Dim currentCulture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
-        Dim myCulture As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
-        System.Threading.Thread.CurrentThread.CurrentCulture = myCulture
+        System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
         oExcel = New Microsoft.Office.Interop.Excel.ApplicationClass
 
         With oExcel.Application

@@ -53,18 +53,18 @@ Public Class visitAndCreateExcelXLSProcessDecomposition
                 System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
            ' A hidden, non-interactive instance with events and alerts off, so the export runs
            ' without prompts or screen redraws.
-           Dim excelapplic As New Excel.Application
-           With excelapplic.Application
+           Dim excelApplication As New Excel.Application
+           With excelApplication.Application
                 .IgnoreRemoteRequests = True
            End With
-           excelapplic.Visible = False
-           excelapplic.DisplayAlerts = False
-           excelapplic.UserControl = False
-           excelapplic.ScreenUpdating = False
-           excelapplic.EnableEvents = False
+           excelApplication.Visible = False
+           excelApplication.DisplayAlerts = False
+           excelApplication.UserControl = False
+           excelApplication.ScreenUpdating = False
+           excelApplication.EnableEvents = False
 
            'create workbooks and workbook
-           Dim workbooks As Excel.Workbooks = excelapplic.Workbooks
+           Dim workbooks As Excel.Workbooks = excelApplication.Workbooks
            ' xlWBATWorksheet creates a workbook with a single worksheet, so ActiveSheet is
            ' that sheet.
            _workbook = workbooks.Add(Excel.XlWBATemplate.xlWBATWorksheet)
@@ -97,7 +97,7 @@ Public Class visitAndCreateExcelXLSProcessDecomposition
                 ' _filename is not deleted.
                 If generalExcelFunctions.CancelButtonTest Then
                      ' if cancel button is pressed, stop making the excel sheet
-                     generalExcelFunctions.quit_Excel(_filename, excelapplic, workbooks, _workbook, _worksheet)
+                     generalExcelFunctions.quit_Excel(_filename, excelApplication, workbooks, _workbook, _worksheet)
                      System.Threading.Thread.CurrentThread.CurrentCulture = ci
                      Exit Sub
                 End If
@@ -123,7 +123,7 @@ Public Class visitAndCreateExcelXLSProcessDecomposition
                 Catch ex As Exception
                 End Try
            End If
-           generalExcelFunctions.quit_Excel(_filename, excelapplic, workbooks, _workbook, _worksheet)
+           generalExcelFunctions.quit_Excel(_filename, excelApplication, workbooks, _workbook, _worksheet)
            System.Threading.Thread.CurrentThread.CurrentCulture = ci
       End Sub
 
@@ -141,18 +141,18 @@ Public Class visitAndCreateExcelXLSProcessDecomposition
                System.Threading.Thread.CurrentThread.CurrentCulture
            System.Threading.Thread.CurrentThread.CurrentCulture = _
                 System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
-           Dim excelapplic As New Excel.Application
-           With excelapplic.Application
+           Dim excelApplication As New Excel.Application
+           With excelApplication.Application
                 .IgnoreRemoteRequests = True
            End With
-           excelapplic.Visible = False
-           excelapplic.DisplayAlerts = False
-           excelapplic.UserControl = False
-           excelapplic.ScreenUpdating = False
-           excelapplic.EnableEvents = False
+           excelApplication.Visible = False
+           excelApplication.DisplayAlerts = False
+           excelApplication.UserControl = False
+           excelApplication.ScreenUpdating = False
+           excelApplication.EnableEvents = False
 
            'create workbooks and workbook
-           Dim workbooks As Excel.Workbooks = excelapplic.Workbooks
+           Dim workbooks As Excel.Workbooks = excelApplication.Workbooks
            _workbook = workbooks.Add(Excel.XlWBATemplate.xlWBATWorksheet)
 
            If Not _workbook Is Nothing Then
@@ -168,7 +168,7 @@ Public Class visitAndCreateExcelXLSProcessDecomposition
                 visitProcessWithSubProcess(process)
                 If generalExcelFunctions.CancelButtonTest Then
                      ' if cancel button is pressed, stop making the excel sheet
-                     generalExcelFunctions.quit_Excel(_filename, excelapplic, workbooks, _workbook, _worksheet)
+                     generalExcelFunctions.quit_Excel(_filename, excelApplication, workbooks, _workbook, _worksheet)
                      System.Threading.Thread.CurrentThread.CurrentCulture = ci
                      Exit Sub
                 End If
@@ -191,7 +191,7 @@ Public Class visitAndCreateExcelXLSProcessDecomposition
                 Catch ex As Exception
                 End Try
            End If
-           generalExcelFunctions.quit_Excel(_filename, excelapplic, workbooks, _workbook, _worksheet)
+           generalExcelFunctions.quit_Excel(_filename, excelApplication, workbooks, _workbook, _worksheet)
            System.Threading.Thread.CurrentThread.CurrentCulture = ci
       End Sub
 
@@ -213,63 +213,63 @@ Public Class visitAndCreateExcelXLSProcessDecomposition
            generalExcelFunctions.NAR(entireRange)
 
            ' create a array which will store the needed header text
-           Dim coldata As New ArrayList
-           coldata.Add("Process Type")
-           coldata.Add("Process Group Abbreviation")
-           coldata.Add("Process Group Name")
-           coldata.Add("Process Group Description")
-           coldata.Add("Process IP Code")
-           coldata.Add("Process Name")
-           coldata.Add("Process Description")
+           Dim headerList As New ArrayList
+           headerList.Add("Process Type")
+           headerList.Add("Process Group Abbreviation")
+           headerList.Add("Process Group Name")
+           headerList.Add("Process Group Description")
+           headerList.Add("Process IP Code")
+           headerList.Add("Process Name")
+           headerList.Add("Process Description")
            For i = 3 To _maxHierarchyDepth
-                coldata.Add("Task/Subprocess IP Code")
-                coldata.Add("Task/Subprocess/Gateway Name")
-                coldata.Add("Task/Subprocess/Gateway Description")
+                headerList.Add("Task/Subprocess IP Code")
+                headerList.Add("Task/Subprocess/Gateway Name")
+                headerList.Add("Task/Subprocess/Gateway Description")
            Next
-           coldata.Add("Task/Subprocess IP Code")
-           coldata.Add("Task/Subprocess/Gateway Name")
-           coldata.Add("Task/Subprocess/Gateway Description")
-           coldata.Add("IP ID")
-           Dim hdata() As Object = coldata.ToArray
+           headerList.Add("Task/Subprocess IP Code")
+           headerList.Add("Task/Subprocess/Gateway Name")
+           headerList.Add("Task/Subprocess/Gateway Description")
+           headerList.Add("IP ID")
+           Dim headerArray() As Object = headerList.ToArray
 
-           Dim cont As Integer
-           Dim res, names, entireCol As Excel.Range
+           Dim columnNumber As Integer
+           Dim headerRange, names, entireCol As Excel.Range
            ' define a range for the cells that need the header
            entireCol = _worksheet.Rows
            entireRange = entireCol.Item(_currentRowNumber)
            ' Sized to exactly one row and the header count, so the array fills the range with
            ' nothing left over.
-           res = entireRange.Resize(1, coldata.Count)
+           headerRange = entireRange.Resize(1, headerList.Count)
 
            ' place the array with the header text in the range
-           res.Value = hdata
+           headerRange.Value = headerArray
 
            ' make the header bold
-           fontItem = res.Font
+           fontItem = headerRange.Font
            fontItem.Bold = True
 
            ' release the objects
            generalExcelFunctions.NAR(fontItem)
-           generalExcelFunctions.NAR(res)
+           generalExcelFunctions.NAR(headerRange)
            generalExcelFunctions.NAR(entireRange)
            generalExcelFunctions.NAR(entireCol)
            ' change the columnwidth of different columns such that
            ' the data will fit better in the sheet
-           For j = 0 To coldata.Count - 1
+           For j = 0 To headerList.Count - 1
                 ' get name that will be placed in the header and make
                 ' the text lowercase
                 Dim strName As String
                 ' The lower-cased text is matched against lower-case keys. Order matters: "ip
                 ' code", "abbrev" and "process type" are tested before "name", so "Process IP
                 ' Code" gets width 10.
-                strName = CStr(coldata(j)).ToLower
+                strName = CStr(headerList(j)).ToLower
                 ' Get column which needs to be adjusted, columns start
                 ' at 1 while j starts at 0
-                cont = j + 1
+                columnNumber = j + 1
                 entireCol = _worksheet.Columns
 
                 ' select the needed column depending on name
-                entireRange = entireCol.Item(cont)
+                entireRange = entireCol.Item(columnNumber)
 
                 ' change columnwidth
                 If strName.IndexOf("ip code") >= 0 Or strName.IndexOf("abbrev") >= 0 Or strName.IndexOf("process type") >= 0 Then
@@ -342,14 +342,14 @@ Public Class visitAndCreateExcelXLSProcessDecomposition
            ' add this part
            Dim mainObject() As Object = {functionItem.FunctionType, functionItem.abbreviation, functionItem.name, functionItem.description}
 
-           Dim entireCol As Excel.Range = _worksheet.Rows
-           Dim entireRange As Excel.Range = entireCol.Item(_currentRowNumber)
+           Dim sheetRows As Excel.Range = _worksheet.Rows
+           Dim entireRange As Excel.Range = sheetRows.Item(_currentRowNumber)
 
            ' place the row in the worksheet
            generalExcelFunctions.storeArrayIntoRange(entireRange, mainObject)
            ' release the objects
            generalExcelFunctions.NAR(entireRange)
-           generalExcelFunctions.NAR(entireCol)
+           generalExcelFunctions.NAR(sheetRows)
            ' Release the variable mainObject
            mainObject = Nothing
 
@@ -369,14 +369,14 @@ Public Class visitAndCreateExcelXLSProcessDecomposition
            ' create the mainObject containing the first part of the rows
            Dim mainObject() As Object = {functionItem.FunctionType, functionItem.abbreviation, functionItem.name, "", diagram.IPCode, diagram.name, diagram.description}
            Dim entireRange As Excel.Range
-           Dim entireCol As Excel.Range = _worksheet.Rows
-           entireRange = entireCol.Item(_currentRowNumber)
+           Dim sheetRows As Excel.Range = _worksheet.Rows
+           entireRange = sheetRows.Item(_currentRowNumber)
 
            ' place the row in the worksheet
            generalExcelFunctions.storeArrayIntoRange(entireRange, mainObject)
            ' release the objects
            generalExcelFunctions.NAR(entireRange)
-           generalExcelFunctions.NAR(entireCol)
+           generalExcelFunctions.NAR(sheetRows)
 
            _currentRowNumber = _currentRowNumber + 1
 
@@ -410,16 +410,16 @@ Public Class visitAndCreateExcelXLSProcessDecomposition
 Public Event initiateProgressBar(ByVal maxValue As Integer)
 
 Private Sub addRowsForTasksAndGateways(ByVal mainObject() As Object, ByVal GOs As bpmn.Collections.BPMNGraphicalObjects)
-      Dim hData() As Object
-      Dim nrMainObject As Integer
-      Dim entireCol As Excel.Range
+      Dim rowData() As Object
+      Dim columnIndex As Integer
+      Dim sheetRows As Excel.Range
       Dim entireRange As Excel.Range
       Dim GO As BPMN.BPMNGraphicalObject
       Dim task As BPMN.BPMNTask
       Dim subProcess As BPMN.BPMNSubProcess
-      Dim GoType As String
+      Dim ipCode As String
       Dim innerSubProcesses As ArrayList
-      Dim GOValue As String
+      Dim gatewayId As String
       ' The row array must match the header built in createHeader: 7 fixed columns, 3 for each
       ' level from 3 to _maxHierarchyDepth, 3 more for the item and 1 for IP ID. That is 3 *
       ' depth + 5; for example, a depth of 2 gives 7 + 3 + 1 = 11 columns.
@@ -432,42 +432,42 @@ Private Sub addRowsForTasksAndGateways(ByVal mainObject() As Object, ByVal GOs A
     For Each GO In GOs
            If GO.isTask Then
                 task = GO
-                GoType = task.IPCode
-                GOValue = ""
+                ipCode = task.IPCode
+                gatewayId = ""
            ElseIf GO.isGateway Then
                 Dim gateway As BPMN.BPMNGateway
                 gateway = GO
-                GoType = "Gateway"
-                GOValue = GO.id
+                ipCode = "Gateway"
+                gatewayId = GO.id
            ElseIf GO.isSubProcess Then
                 subProcess = GO
-                GoType = subProcess.IPCode
-                GOValue = ""
+                ipCode = subProcess.IPCode
+                gatewayId = ""
            End If
            ' Get the length of the mainObject
-           nrMainObject = mainObject.Length
+           columnIndex = mainObject.Length
            ' Each item gets a fresh array, so slots left unset stay Nothing instead of keeping
            ' the previous row's values.
-           ReDim hData(maxNrOfColumns - 1)
+           ReDim rowData(maxNrOfColumns - 1)
         For i As Integer = 0 To mainObject.Length - 1
-            hData(i) = mainObject(i)
+            rowData(i) = mainObject(i)
         Next
            ' IP ID is always the last column. Only gateways put their id there; tasks and
            ' sub-processes leave it empty.
-           hData.SetValue(GOValue, hData.Length - 1)
+           rowData.SetValue(gatewayId, rowData.Length - 1)
            ' An item at the top level of the diagram goes in the three columns right after the
            ' process columns. A nested item first gets three columns for each enclosing
            ' sub-process. The array only has room for depth - 2 enclosing sub-processes,
            ' because SetValue past the end throws.
            If GO.isContainedInSubProcess Is Nothing Then
-                hData.SetValue(GoType, nrMainObject)
-                nrMainObject = nrMainObject + 1
+                rowData.SetValue(ipCode, columnIndex)
+                columnIndex = columnIndex + 1
 
-                hData.SetValue(GO.name, nrMainObject)
-                nrMainObject = nrMainObject + 1
+                rowData.SetValue(GO.name, columnIndex)
+                columnIndex = columnIndex + 1
 
-                hData.SetValue(GO.description, nrMainObject)
-                nrMainObject = nrMainObject + 1
+                rowData.SetValue(GO.description, columnIndex)
+                columnIndex = columnIndex + 1
            Else
                 subProcess = GO.isContainedInSubProcess
                 innerSubProcesses = New ArrayList
@@ -481,33 +481,33 @@ Private Sub addRowsForTasksAndGateways(ByVal mainObject() As Object, ByVal GOs A
                 innerSubProcesses.Reverse()
                 For Each innerSubProcess As BPMN.BPMNSubProcess In innerSubProcesses
 
-                     hData.SetValue(innerSubProcess.IPCode, nrMainObject)
-                     nrMainObject = nrMainObject + 1
+                     rowData.SetValue(innerSubProcess.IPCode, columnIndex)
+                     columnIndex = columnIndex + 1
 
-                     hData.SetValue(innerSubProcess.name, nrMainObject)
-                     nrMainObject = nrMainObject + 1
+                     rowData.SetValue(innerSubProcess.name, columnIndex)
+                     columnIndex = columnIndex + 1
 
-                     hData.SetValue(innerSubProcess.description, nrMainObject)
-                     nrMainObject = nrMainObject + 1
+                     rowData.SetValue(innerSubProcess.description, columnIndex)
+                     columnIndex = columnIndex + 1
                 Next
-                hData.SetValue(GoType, nrMainObject)
-                nrMainObject = nrMainObject + 1
+                rowData.SetValue(ipCode, columnIndex)
+                columnIndex = columnIndex + 1
 
-                hData.SetValue(GO.name, nrMainObject)
-                nrMainObject = nrMainObject + 1
+                rowData.SetValue(GO.name, columnIndex)
+                columnIndex = columnIndex + 1
 
-                hData.SetValue(GO.description, nrMainObject)
-                nrMainObject = nrMainObject + 1
+                rowData.SetValue(GO.description, columnIndex)
+                columnIndex = columnIndex + 1
            End If
 
-           entireCol = _worksheet.Rows
-           entireRange = entireCol.Item(_currentRowNumber)
-           generalExcelFunctions.storeArrayIntoRange(entireRange, hData)
+           sheetRows = _worksheet.Rows
+           entireRange = sheetRows.Item(_currentRowNumber)
+           generalExcelFunctions.storeArrayIntoRange(entireRange, rowData)
            ' release the objects
            generalExcelFunctions.NAR(entireRange)
-           generalExcelFunctions.NAR(entireCol)
-           ' Release the variable hData
-           hData = Nothing
+           generalExcelFunctions.NAR(sheetRows)
+           ' Release the variable rowData
+           rowData = Nothing
 
             _currentRowNumber = _currentRowNumber + 1
            ' Per-item progress is only raised in single-process mode; universe mode reports

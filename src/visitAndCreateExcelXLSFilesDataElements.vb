@@ -222,12 +222,12 @@ Public Class visitAndCreateExcelXLSFilesDataElements
         'Set the column-widths of each of the header-items
         Dim iCount As Integer = 0
         Dim colNum As Integer
-        Dim strTitel As String
+        Dim strTitle As String
         Dim selectedColumns As Microsoft.Office.Interop.Excel.Range
 
         'Loop throu the columns of each item and set the desired width
         For iCount = 0 To headerArrayList.Count - 1
-            strTitel = CStr(headerArrayList.Item(iCount)).ToLower
+            strTitle = CStr(headerArrayList.Item(iCount)).ToLower
             ' Excel column numbers start at 1, hence the +1 on the 0-based list index.
             colNum = iCount + 1 'do not Return 0
             selectedColumns = _worksheet.Columns
@@ -235,13 +235,13 @@ Public Class visitAndCreateExcelXLSFilesDataElements
             ' Widths are picked by substring of the lowercased title, so renaming a header
             ' changes its width. "Data Element" and "CRUD Property" fall through to the
             ' default width.
-            If strTitel.IndexOf("ip code") >= 0 Or strTitel.IndexOf("abbrev") >= 0 Then
+            If strTitle.IndexOf("ip code") >= 0 Or strTitle.IndexOf("abbrev") >= 0 Then
                 selectedRange.ColumnWidth = 10
-            ElseIf strTitel.IndexOf("name") >= 0 Then
+            ElseIf strTitle.IndexOf("name") >= 0 Then
                 selectedRange.ColumnWidth = 24.29
-            ElseIf strTitel.IndexOf("description") >= 0 Then
+            ElseIf strTitle.IndexOf("description") >= 0 Then
                 selectedRange.ColumnWidth = 35
-            ElseIf strTitel.IndexOf("ip id") >= 0 Then
+            ElseIf strTitle.IndexOf("ip id") >= 0 Then
                 selectedRange.ColumnWidth = 4.2
                 selectedRange.WrapText = False
             Else
@@ -292,14 +292,14 @@ Public Class visitAndCreateExcelXLSFilesDataElements
         Dim diagram As BPMNDiagram = process.diagram
         Dim parentFunction As functionClass = process.parentFunction
         Dim currentDataElements As bpmn.additionalInfo.dataElementsClass
-        Dim processIPCode As String
+        Dim ipCode As String
         Dim ipID As String
-        Dim retval(3) As Object
-        retval(0) = parentFunction.abbreviation
-        retval(1) = parentFunction.name
-        retval(2) = diagram.IPCode
-        retval(3) = diagram.name
-        Dim commonInfoArray As Object() = retval
+        Dim commonInfo(3) As Object
+        commonInfo(0) = parentFunction.abbreviation
+        commonInfo(1) = parentFunction.name
+        commonInfo(2) = diagram.IPCode
+        commonInfo(3) = diagram.name
+        Dim commonInfoArray As Object() = commonInfo
         Dim gateway As bpmn.BPMNGateway
         Dim task As bpmn.BPMNTask
         Dim BPMNObject As bpmn.BPMNGraphicalObject
@@ -321,17 +321,17 @@ Public Class visitAndCreateExcelXLSFilesDataElements
                 If BPMNObject.isTask Then
                     task = BPMNObject
                     currentDataElements = task.dataElements
-                    processIPCode = task.IPCode
+                    ipCode = task.IPCode
                     ipID = ""
                 ElseIf BPMNObject.isSubProcess Then
                     SubProcess = BPMNObject
                     currentDataElements = SubProcess.dataElements
-                    processIPCode = SubProcess.IPCode
+                    ipCode = SubProcess.IPCode
                     ipID = ""
                 ElseIf BPMNObject.isGateway Then
                     gateway = BPMNObject
                     currentDataElements = gateway.dataElements
-                    processIPCode = "Gateway"
+                    ipCode = "Gateway"
                     ' Gateways show the literal "Gateway" in the code column and carry their
                     ' id in the IP ID column. Tasks and subprocesses leave IP ID empty.
                     ipID = BPMNObject.id
@@ -347,23 +347,23 @@ Public Class visitAndCreateExcelXLSFilesDataElements
                             ' whose elements all lack flags is left out entirely.
                             If (dataElement.create Or dataElement.read Or dataElement.update Or dataElement.delete) Then
                                 Dim currentBPMNSubProcessList As ArrayList
-                                ' ioIndex starts at the first hierarchy column, directly after
+                                ' columnIndex starts at the first hierarchy column, directly after
                                 ' the four common values.
-                                Dim ioIndex As Integer = commonInfoArray.Length
-                                Dim myArray(dynamicArrayLength - 1) As Object
+                                Dim columnIndex As Integer = commonInfoArray.Length
+                                Dim rowArray(dynamicArrayLength - 1) As Object
 
                                 'Add common information in current row
                                 For j As Integer = 0 To commonInfoArray.Length - 1
-                                    myArray(j) = commonInfoArray(j)
+                                    rowArray(j) = commonInfoArray(j)
                                 Next
 
                                 'Add Task/Gateway/SubProcess unique information in current row
 
                                 If BPMNObject.isContainedInSubProcess Is Nothing Then
-                                    myArray.SetValue(processIPCode, ioIndex)
-                                    ioIndex = ioIndex + 1
-                                    myArray.SetValue(BPMNObject.name, ioIndex)
-                                    ioIndex = ioIndex + 1
+                                    rowArray.SetValue(ipCode, columnIndex)
+                                    columnIndex = columnIndex + 1
+                                    rowArray.SetValue(BPMNObject.name, columnIndex)
+                                    columnIndex = columnIndex + 1
                                 Else
                                     Dim currentSubProcess As BPMNSubProcess = BPMNObject.isContainedInSubProcess
                                     currentBPMNSubProcessList = New ArrayList
@@ -382,58 +382,58 @@ Public Class visitAndCreateExcelXLSFilesDataElements
                                     currentBPMNSubProcessList.Reverse()
 
                                     For Each listedSubProcess As BPMNSubProcess In currentBPMNSubProcessList
-                                        myArray.SetValue(listedSubProcess.IPCode, ioIndex)
-                                        ioIndex = ioIndex + 1
-                                        myArray.SetValue(listedSubProcess.name, ioIndex)
-                                        ioIndex = ioIndex + 1
+                                        rowArray.SetValue(listedSubProcess.IPCode, columnIndex)
+                                        columnIndex = columnIndex + 1
+                                        rowArray.SetValue(listedSubProcess.name, columnIndex)
+                                        columnIndex = columnIndex + 1
                                     Next
 
                                     'Modeler I decided after thinking over that it's best that the Task/subprocess which actually has a datatype, gets
                                     'listed in the last column of the task/subprocess/gateway hierarchy.
-                                    myArray.SetValue(processIPCode, ioIndex)
-                                    ioIndex = ioIndex + 1
-                                    myArray.SetValue(BPMNObject.name, ioIndex)
-                                    ioIndex = ioIndex + 1
+                                    rowArray.SetValue(ipCode, columnIndex)
+                                    columnIndex = columnIndex + 1
+                                    rowArray.SetValue(BPMNObject.name, columnIndex)
+                                    columnIndex = columnIndex + 1
                                 End If
 
-                                ' The last three columns use fixed indices, not ioIndex, so
+                                ' The last three columns use fixed indices, not columnIndex, so
                                 ' they line up whatever the nesting. With depth 3 they land at
                                 ' 8, 9 and 10. Hierarchy cells a shallow row does not reach
                                 ' stay empty.
-                                myArray.SetValue(dataElement.dataName, _maxHierarchyDepth * 2 + 2)
-                                myArray.SetValue(createCRUDString(dataElement), _maxHierarchyDepth * 2 + 2 + 1)
-                                myArray.SetValue(ipID, _maxHierarchyDepth * 2 + 2 + 2)
+                                rowArray.SetValue(dataElement.dataName, _maxHierarchyDepth * 2 + 2)
+                                rowArray.SetValue(createCRUDString(dataElement), _maxHierarchyDepth * 2 + 2 + 1)
+                                rowArray.SetValue(ipID, _maxHierarchyDepth * 2 + 2 + 2)
 
                                 ' Rows and the row Range are fetched fresh for each row and
                                 ' handed to NAR straight after use, so none is held across
                                 ' iterations.
                                 selectedRows = _worksheet.Rows
                                 selectedRow = selectedRows(_currentRowNumber)
-                                storeArrayIntoRange(selectedRow, myArray)
+                                storeArrayIntoRange(selectedRow, rowArray)
                                 NAR(selectedRows)
                                 NAR(selectedRow)
-                                myArray = Nothing
+                                rowArray = Nothing
                                 _currentRowNumber += 1
                             End If
                         Next
                     End With
                 Else
                     Dim currentBPMNSubProcessList As ArrayList
-                    Dim ioIndex As Integer = commonInfoArray.Length
-                    Dim myArray(dynamicArrayLength - 1) As Object
+                    Dim columnIndex As Integer = commonInfoArray.Length
+                    Dim rowArray(dynamicArrayLength - 1) As Object
 
                     'Add common information in current row
                     For j As Integer = 0 To commonInfoArray.Length - 1
-                        myArray(j) = commonInfoArray(j)
+                        rowArray(j) = commonInfoArray(j)
                     Next
 
                     'Add Task/Gateway/SubProcess unique information in current row
 
                     If BPMNObject.isContainedInSubProcess Is Nothing Then
-                        myArray.SetValue(processIPCode, ioIndex)
-                        ioIndex = ioIndex + 1
-                        myArray.SetValue(BPMNObject.name, ioIndex)
-                        ioIndex = ioIndex + 1
+                        rowArray.SetValue(ipCode, columnIndex)
+                        columnIndex = columnIndex + 1
+                        rowArray.SetValue(BPMNObject.name, columnIndex)
+                        columnIndex = columnIndex + 1
                     Else
                         Dim currentSubProcess As BPMNSubProcess = BPMNObject.isContainedInSubProcess
                         currentBPMNSubProcessList = New ArrayList
@@ -446,28 +446,28 @@ Public Class visitAndCreateExcelXLSFilesDataElements
                         currentBPMNSubProcessList.Reverse()
 
                         For Each listedSubProcess As BPMNSubProcess In currentBPMNSubProcessList
-                            myArray.SetValue(listedSubProcess.IPCode, ioIndex)
-                            ioIndex = ioIndex + 1
-                            myArray.SetValue(listedSubProcess.name, ioIndex)
-                            ioIndex = ioIndex + 1
+                            rowArray.SetValue(listedSubProcess.IPCode, columnIndex)
+                            columnIndex = columnIndex + 1
+                            rowArray.SetValue(listedSubProcess.name, columnIndex)
+                            columnIndex = columnIndex + 1
                         Next
 
                         'Modeler I decided after thinking over that it's best that the Task/subprocess which actually has a datatype, gets
                         'listed in the last column of the task/subprocess/gateway hierarchy.
-                        myArray.SetValue(processIPCode, ioIndex)
-                        ioIndex = ioIndex + 1
-                        myArray.SetValue(BPMNObject.name, ioIndex)
-                        ioIndex = ioIndex + 1
+                        rowArray.SetValue(ipCode, columnIndex)
+                        columnIndex = columnIndex + 1
+                        rowArray.SetValue(BPMNObject.name, columnIndex)
+                        columnIndex = columnIndex + 1
                     End If
 
-                    myArray.SetValue(ipID, _maxHierarchyDepth * 2 + 2 + 2)
+                    rowArray.SetValue(ipID, _maxHierarchyDepth * 2 + 2 + 2)
 
                     selectedRows = _worksheet.Rows
                     selectedRow = selectedRows(_currentRowNumber)
-                    storeArrayIntoRange(selectedRow, myArray)
+                    storeArrayIntoRange(selectedRow, rowArray)
                     NAR(selectedRows)
                     NAR(selectedRow)
-                    myArray = Nothing
+                    rowArray = Nothing
                     _currentRowNumber += 1
                 End If
                 ' isUniverse picks the progress step: one event per object for a single

@@ -103,9 +103,9 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
             generalExcelFunctions.changePageSetup(_worksheet)
             ' Rows are autofitted after the column widths are set, so row heights follow the
             ' wrapped text.
-            Dim _excelAppRage = _worksheet.Rows
-            _excelAppRage.AutoFit()
-            generalExcelFunctions.NAR(_excelAppRage)
+            Dim _excelAppRows = _worksheet.Rows
+            _excelAppRows.AutoFit()
+            generalExcelFunctions.NAR(_excelAppRows)
         End If
         ' An old file is removed before saving. A failed delete is ignored, and the save below
         ' still runs.
@@ -153,10 +153,10 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
             createHeader()
             _worksheet.Name = "Collaboration"
             generalExcelFunctions.changePageSetup(_worksheet)
-            Dim _excelAppRage = _worksheet.Rows
-            _excelAppRage.AutoFit()
+            Dim _excelAppRows = _worksheet.Rows
+            _excelAppRows.AutoFit()
 
-            generalExcelFunctions.NAR(_excelAppRage)
+            generalExcelFunctions.NAR(_excelAppRows)
 
 
         End If
@@ -173,11 +173,11 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
     End Sub
 
     Private Sub createHeader()
-        Dim _excelAppRage As Excel.Range
+        Dim _excelAppRange As Excel.Range
         Dim _font As Excel.Font
 
-        _excelAppRage = _worksheet.Cells
-        With _excelAppRage
+        _excelAppRange = _worksheet.Cells
+        With _excelAppRange
             .WrapText = True
             .HorizontalAlignment = excel.XlHAlign.xlHAlignGeneral
             .VerticalAlignment = excel.XlVAlign.xlVAlignTop
@@ -190,7 +190,7 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
             End With
             generalExcelFunctions.NAR(_font)
         End With
-        generalExcelFunctions.NAR(_excelAppRage)
+        generalExcelFunctions.NAR(_excelAppRange)
 
         'first Define an arraylist in which each element is a cell value.
         Dim _headerArrayList As New ArrayList
@@ -211,11 +211,11 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
         _headerArrayList.Add("Description")
         _headerArrayList.Add("IP ID")
 
-        Dim _excelAppRage2 = _worksheet.Rows
+        Dim _excelAppRows = _worksheet.Rows
         ' Rows indexed by _currentRowNumber gives row 1 here. It is widened to one cell per header
         ' entry and filled in a single assignment.
-        _excelAppRage = _excelAppRage2(_currentRowNumber)
-        Dim _cell = _excelAppRage.Resize(1, _headerArrayList.Count)
+        _excelAppRange = _excelAppRows(_currentRowNumber)
+        Dim _cell = _excelAppRange.Resize(1, _headerArrayList.Count)
         _cell.Value = _headerArrayList.ToArray
         _font = _cell.Font
         With _font
@@ -224,28 +224,28 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
         End With
         generalExcelFunctions.NAR(_font)
         generalExcelFunctions.NAR(_cell)
-        generalExcelFunctions.NAR(_excelAppRage)
-        generalExcelFunctions.NAR(_excelAppRage2)
+        generalExcelFunctions.NAR(_excelAppRange)
+        generalExcelFunctions.NAR(_excelAppRows)
         For counter = 0 To _headerArrayList.Count - 1
             Dim headerColumnName As String = CStr(_headerArrayList(counter)).ToLower
             Dim _excelColumn As Integer = counter + 1
             Dim _excelAppColumns = _worksheet.Columns
-            _excelAppRage = _excelAppColumns.Item(_excelColumn)
+            _excelAppRange = _excelAppColumns.Item(_excelColumn)
             ' Widths are chosen by substring of the header text, so renaming a header can change
             ' its width. Headers matching none of these (Collaboration, Hyperlink) get 20.71.
             If (headerColumnName.IndexOf("ip code") >= 0) Or (headerColumnName.IndexOf("abbrev") >= 0) Then
-                _excelAppRage.ColumnWidth = 10
+                _excelAppRange.ColumnWidth = 10
             ElseIf (headerColumnName.IndexOf("name") >= 0) Then
-                _excelAppRage.ColumnWidth = 24.29
+                _excelAppRange.ColumnWidth = 24.29
             ElseIf (headerColumnName.IndexOf("description") >= 0) Then
-                _excelAppRage.ColumnWidth = 35
+                _excelAppRange.ColumnWidth = 35
             ElseIf (headerColumnName.IndexOf("ip id") >= 0) Then
-                _excelAppRage.ColumnWidth = 4.2
-                _excelAppRage.WrapText = False
+                _excelAppRange.ColumnWidth = 4.2
+                _excelAppRange.WrapText = False
             Else
-                _excelAppRage.ColumnWidth = 20.71
+                _excelAppRange.ColumnWidth = 20.71
             End If
-            generalExcelFunctions.NAR(_excelAppRage)
+            generalExcelFunctions.NAR(_excelAppRange)
             generalExcelFunctions.NAR(_excelAppColumns)
         Next
         _currentRowNumber += 1
@@ -297,12 +297,12 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
         Dim _graphicalObjects As BPMNGraphicalObjects
         _graphicalObjects = _diagram.getAllTasksSubProcessAndGatewaysInDiagram
 
-        Dim _rangeCellA1 As Excel.Range
+        Dim _rowRange As Excel.Range
         ' Row width is the header width, 2*_maxHierarchyDepth + 6: 4 process columns,
         ' (_maxHierarchyDepth - 1) code/name pairs, then collaboration, hyperlink, description and
         ' IP ID. With _maxHierarchyDepth 3 that is 12 slots, and the four trailing ones sit at
         ' indices 8 to 11.
-        Dim arraySpaceIncreaseCounterOffset As Integer = (_maxHierarchyDepth * 2) + 2 + 4 'Space for collaboration, links, description, IP ID
+        Dim rowArrayLength As Integer = (_maxHierarchyDepth * 2) + 2 + 4 'Space for collaboration, links, description, IP ID
         ' Rows are written in the order this sort leaves the elements.
         _graphicalObjects.sort()
         For Each graphicalObject As BPMNGraphicalObject In _graphicalObjects
@@ -336,18 +336,18 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
                     collaborationItem = collaborationCollection.retrieve(counter)
                     Dim tempArray As Object()
                     ' Element columns start right after the 4 process columns.
-                    Dim counterAOffset As Integer = processItemToPrint.Length
-                    ReDim tempArray(arraySpaceIncreaseCounterOffset - 1)
+                    Dim columnIndex As Integer = processItemToPrint.Length
+                    ReDim tempArray(rowArrayLength - 1)
                     For counterB = 0 To processItemToPrint.Length - 1
                         tempArray(counterB) = processItemToPrint(counterB)
                     Next
                     'increase arraylist
                     'save tasks parents
                     If graphicalObject.isContainedInSubProcess Is Nothing Then
-                        tempArray.SetValue(activityNumber, counterAOffset)
-                        counterAOffset += 1
-                        tempArray.SetValue(graphicalObject.name, counterAOffset)
-                        counterAOffset += 1
+                        tempArray.SetValue(activityNumber, columnIndex)
+                        columnIndex += 1
+                        tempArray.SetValue(graphicalObject.name, columnIndex)
+                        columnIndex += 1
                     Else
                         Dim potentialSurroundingSubProcess As BPMNSubProcess = graphicalObject.isContainedInSubProcess
                         Dim subsubProcesses As New ArrayList
@@ -360,15 +360,15 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
                         ' level down to the element.
                         subsubProcesses.reverse()
                         For Each subSubProcess As BPMNSubProcess In subsubProcesses
-                            tempArray.SetValue(subSubProcess.IPCode, counterAOffset)
-                            counterAOffset += 1
-                            tempArray.SetValue(subSubProcess.name, counterAOffset)
-                            counterAOffset += 1
+                            tempArray.SetValue(subSubProcess.IPCode, columnIndex)
+                            columnIndex += 1
+                            tempArray.SetValue(subSubProcess.name, columnIndex)
+                            columnIndex += 1
                         Next
-                        tempArray.SetValue(activityNumber, counterAOffset)
-                        counterAOffset += 1
-                        tempArray.SetValue(graphicalObject.name, counterAOffset)
-                        counterAOffset += 1
+                        tempArray.SetValue(activityNumber, columnIndex)
+                        columnIndex += 1
+                        tempArray.SetValue(graphicalObject.name, columnIndex)
+                        columnIndex += 1
                     End If
                     ' The trailing columns use fixed indices from _maxHierarchyDepth*2 + 2,
                     ' whatever the nesting. The code/name pairs filled from index 4 must end
@@ -378,28 +378,28 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
                     tempArray.SetValue(collaborationItem.fullHyperlink, (_maxHierarchyDepth * 2) + 2 + 1)
                     tempArray.SetValue(collaborationItem.description, (_maxHierarchyDepth * 2) + 2 + 2)
                     tempArray.SetValue(gatewayID, (_maxHierarchyDepth * 2) + 2 + 3)
-                    Dim _excelAppCell = _worksheet.Rows
-                    _rangeCellA1 = _excelAppCell(_currentRowNumber)
-                    generalExcelFunctions.storeArrayIntoRange(_rangeCellA1, tempArray)
-                    generalExcelFunctions.NAR(_rangeCellA1)
-                    generalExcelFunctions.NAR(_excelAppCell)
+                    Dim _excelAppRows = _worksheet.Rows
+                    _rowRange = _excelAppRows(_currentRowNumber)
+                    generalExcelFunctions.storeArrayIntoRange(_rowRange, tempArray)
+                    generalExcelFunctions.NAR(_rowRange)
+                    generalExcelFunctions.NAR(_excelAppRows)
                     _currentRowNumber += 1
                     tempArray = Nothing
                 Next
             Else
                 Dim tempArray As Object()
-                Dim counterAOffset As Integer = processItemToPrint.Length
-                ReDim tempArray(arraySpaceIncreaseCounterOffset - 1)
+                Dim columnIndex As Integer = processItemToPrint.Length
+                ReDim tempArray(rowArrayLength - 1)
                 For counterB = 0 To processItemToPrint.Length - 1
                     tempArray(counterB) = processItemToPrint(counterB)
                 Next
                 'increase arraylist
                 'save tasks parents
                 If graphicalObject.isContainedInSubProcess Is Nothing Then
-                    tempArray.SetValue(activityNumber, counterAOffset)
-                    counterAOffset += 1
-                    tempArray.SetValue(graphicalObject.name, counterAOffset)
-                    counterAOffset += 1
+                    tempArray.SetValue(activityNumber, columnIndex)
+                    columnIndex += 1
+                    tempArray.SetValue(graphicalObject.name, columnIndex)
+                    columnIndex += 1
                 Else
                     Dim potentialSurroundingSubProcess As BPMNSubProcess = graphicalObject.isContainedInSubProcess
                     Dim subsubProcesses As New ArrayList
@@ -409,22 +409,22 @@ Public Class visitAndCreateExcelXLSFilesCollaboration
                     End While
                     subsubProcesses.reverse()
                     For Each subSubProcess As BPMNSubProcess In subsubProcesses
-                        tempArray.SetValue(subSubProcess.IPCode, counterAOffset)
-                        counterAOffset += 1
-                        tempArray.SetValue(subSubProcess.name, counterAOffset)
-                        counterAOffset += 1
+                        tempArray.SetValue(subSubProcess.IPCode, columnIndex)
+                        columnIndex += 1
+                        tempArray.SetValue(subSubProcess.name, columnIndex)
+                        columnIndex += 1
                     Next
-                    tempArray.SetValue(activityNumber, counterAOffset)
-                    counterAOffset += 1
-                    tempArray.SetValue(graphicalObject.name, counterAOffset)
-                    counterAOffset += 1
+                    tempArray.SetValue(activityNumber, columnIndex)
+                    columnIndex += 1
+                    tempArray.SetValue(graphicalObject.name, columnIndex)
+                    columnIndex += 1
                 End If
                 tempArray.SetValue(gatewayID, (_maxHierarchyDepth * 2) + 2 + 3)
-                Dim _excelAppCell = _worksheet.Rows
-                _rangeCellA1 = _excelAppCell(_currentRowNumber)
-                generalExcelFunctions.storeArrayIntoRange(_rangeCellA1, tempArray)
-                generalExcelFunctions.NAR(_rangeCellA1)
-                generalExcelFunctions.NAR(_excelAppCell)
+                Dim _excelAppRows = _worksheet.Rows
+                _rowRange = _excelAppRows(_currentRowNumber)
+                generalExcelFunctions.storeArrayIntoRange(_rowRange, tempArray)
+                generalExcelFunctions.NAR(_rowRange)
+                generalExcelFunctions.NAR(_excelAppRows)
                 tempArray = Nothing
                 _currentRowNumber += 1
             End If

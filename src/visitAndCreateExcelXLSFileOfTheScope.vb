@@ -93,10 +93,10 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
 
             changePageSetup(_worksheet)
             ' AutoFit on the rows sets row heights to fit the wrapped text.
-            Dim xlSheetColumns As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
-            xlSheetColumns.AutoFit()
+            Dim xlSheetRows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
+            xlSheetRows.AutoFit()
 
-            NAR(xlSheetColumns)
+            NAR(xlSheetRows)
         End If
 
         ' An existing file is removed before the save, and a failed delete is ignored here.
@@ -139,10 +139,10 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
 
 
         Dim headerCapt As Object() = headerCaptions.ToArray()
-        Dim xlRules As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
+        Dim xlRows As Microsoft.Office.Interop.Excel.Range = _worksheet.Rows
         ' Rows(row) is the whole sheet row, and Resize(1, 8) narrows it to columns A to H, one
         ' caption per cell.
-        xlRange = xlRules(_currentRowNumber, System.Reflection.Missing.Value)
+        xlRange = xlRows(_currentRowNumber, System.Reflection.Missing.Value)
         xlTopLevelRange = xlRange.Resize(1, headerCaptions.Count)
         xlTopLevelRange.Value = headerCapt
         xlFont = xlTopLevelRange.Font
@@ -151,27 +151,27 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
         NAR(xlFont)
         NAR(xlTopLevelRange)
         NAR(xlRange)
-        NAR(xlRules)
+        NAR(xlRows)
 
         For i = 0 To headerCaptions.Count - 1
-            Dim lowLevelHeader As String = CStr(headerCaptions(i)).ToLower
-            Dim firstLetterColumnNumber As Integer = i + 1
-            Dim xlColls As Microsoft.Office.Interop.Excel.Range = _worksheet.Columns
-            xlRange = xlColls(firstLetterColumnNumber, System.Reflection.Missing.Value)
+            Dim lowerCaseHeader As String = CStr(headerCaptions(i)).ToLower
+            Dim columnNumber As Integer = i + 1
+            Dim xlColumns As Microsoft.Office.Interop.Excel.Range = _worksheet.Columns
+            xlRange = xlColumns(columnNumber, System.Reflection.Missing.Value)
             ' Column width is chosen from the caption text. Only "Process Name" gets the wide
             ' 24.29 width.
-            If lowLevelHeader.IndexOf("ip code") >= 0 Or lowLevelHeader.IndexOf("abbrev") >= 0 Then
+            If lowerCaseHeader.IndexOf("ip code") >= 0 Or lowerCaseHeader.IndexOf("abbrev") >= 0 Then
                 xlRange.ColumnWidth = 10
-            ElseIf lowLevelHeader.IndexOf("name") >= 0 Then
+            ElseIf lowerCaseHeader.IndexOf("name") >= 0 Then
                 xlRange.ColumnWidth = 24.29
-            ElseIf lowLevelHeader.IndexOf("description") >= 0 Then
+            ElseIf lowerCaseHeader.IndexOf("description") >= 0 Then
                 xlRange.ColumnWidth = 10.14
             Else
                 xlRange.ColumnWidth = 10.14
             End If
 
             NAR(xlRange)
-            NAR(xlColls)
+            NAR(xlColumns)
         Next
     End Sub
 
@@ -205,24 +205,24 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
 
     Public Overrides Sub visitFunction(ByVal functionItem As functionClass)
         Dim xlFirstRowRange As Microsoft.Office.Interop.Excel.Range
-        Dim xlFirstCellRange As Microsoft.Office.Interop.Excel.Range
-        Dim xlRows As Microsoft.Office.Interop.Excel.Range
-        xlRows = _worksheet.Cells
+        Dim xlCellRange As Microsoft.Office.Interop.Excel.Range
+        Dim xlCells As Microsoft.Office.Interop.Excel.Range
+        xlCells = _worksheet.Cells
 
-        xlRows.Item(_currentRowNumber, 1) = functionItem.FunctionType
+        xlCells.Item(_currentRowNumber, 1) = functionItem.FunctionType
 
-        xlFirstCellRange = xlRows.Item(_currentRowNumber, 1)
-        xlFirstCellRange.WrapText = True
-        NAR(xlFirstCellRange)
+        xlCellRange = xlCells.Item(_currentRowNumber, 1)
+        xlCellRange.WrapText = True
+        NAR(xlCellRange)
 
-        xlRows.Item(_currentRowNumber, 2) = functionItem.abbreviation
+        xlCells.Item(_currentRowNumber, 2) = functionItem.abbreviation
 
-        xlFirstCellRange = xlRows.Item(_currentRowNumber, 2)
+        xlCellRange = xlCells.Item(_currentRowNumber, 2)
         ' Only function rows are shaded grey across the entire row, which sets them apart from
         ' their process rows.
-        xlFirstCellRange.EntireRow.Interior.Color = RGB(211, 211, 211)
-        xlFirstCellRange.WrapText = True
-        NAR(xlFirstCellRange)
+        xlCellRange.EntireRow.Interior.Color = RGB(211, 211, 211)
+        xlCellRange.WrapText = True
+        NAR(xlCellRange)
 
         Dim tempFunctionName As String = functionItem.name
         ' Carriage returns are removed everywhere, and line feeds are trimmed only at the
@@ -234,57 +234,57 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
         If Not tempFunctionName Is Nothing AndAlso (tempFunctionName.StartsWith("=") Or tempFunctionName.StartsWith("-") Or tempFunctionName.StartsWith("@")) Then
             tempFunctionName = "'" & tempFunctionName
         End If
-        xlRows.Item(_currentRowNumber, 3) = tempFunctionName
+        xlCells.Item(_currentRowNumber, 3) = tempFunctionName
 
-        xlFirstCellRange = xlRows.Item(_currentRowNumber, 3)
-        xlFirstCellRange.WrapText = True
-        NAR(xlFirstCellRange)
+        xlCellRange = xlCells.Item(_currentRowNumber, 3)
+        xlCellRange.WrapText = True
+        NAR(xlCellRange)
 
         Dim scopeColumn As Integer = getColumnNumber(functionItem.scope)
-        xlRows.Item(_currentRowNumber, scopeColumn) = "X"
-        xlFirstCellRange = xlRows.Item(_currentRowNumber, scopeColumn)
-        NAR(xlFirstCellRange)
+        xlCells.Item(_currentRowNumber, scopeColumn) = "X"
+        xlCellRange = xlCells.Item(_currentRowNumber, scopeColumn)
+        NAR(xlCellRange)
 
         _currentRowNumber = _currentRowNumber + 1
 
         For indexProcesses = 0 To functionItem.processes.count - 1
 
-            Dim processWithoutSubprocessItem As processWithSubProcessClass = functionItem.processes.item(indexProcesses)
-            xlRows.Item(_currentRowNumber, 1) = functionItem.FunctionType
+            Dim processItem As processWithSubProcessClass = functionItem.processes.item(indexProcesses)
+            xlCells.Item(_currentRowNumber, 1) = functionItem.FunctionType
 
-            xlFirstCellRange = xlRows.Item(_currentRowNumber, 1)
-            xlFirstCellRange.WrapText = True
-            NAR(xlFirstCellRange)
+            xlCellRange = xlCells.Item(_currentRowNumber, 1)
+            xlCellRange.WrapText = True
+            NAR(xlCellRange)
 
-            xlRows.Item(_currentRowNumber, 2) = processWithoutSubprocessItem.IPCode
+            xlCells.Item(_currentRowNumber, 2) = processItem.IPCode
 
-            xlFirstCellRange = xlRows.Item(_currentRowNumber, 2)
-            xlFirstCellRange.WrapText = True
-            NAR(xlFirstCellRange)
+            xlCellRange = xlCells.Item(_currentRowNumber, 2)
+            xlCellRange.WrapText = True
+            NAR(xlCellRange)
 
-            Dim processName As String = processWithoutSubprocessItem.name
+            Dim processName As String = processItem.name
             ' Same cleaning as for function names: vbLf & "Sales" & vbCrLf becomes "Sales".
             processName = processName.Replace(vbCr, "").TrimStart(vbLf).TrimStart(vbLf).TrimEnd(vbLf).TrimEnd(vbCr)
             If Not processName Is Nothing AndAlso (processName.StartsWith("=") Or processName.StartsWith("-") Or processName.StartsWith("@")) Then
                 processName = "'" & processName
             End If
-            xlRows.Item(_currentRowNumber, 3) = processName
+            xlCells.Item(_currentRowNumber, 3) = processName
 
-            xlFirstCellRange = xlRows.Item(_currentRowNumber, 3)
-            xlFirstCellRange.WrapText = True
-            NAR(xlFirstCellRange)
+            xlCellRange = xlCells.Item(_currentRowNumber, 3)
+            xlCellRange.WrapText = True
+            NAR(xlCellRange)
 
-            scopeColumn = getColumnNumber(processWithoutSubprocessItem.scope)
-            xlRows.Item(_currentRowNumber, scopeColumn) = "X"
-            xlFirstCellRange = xlRows.Item(_currentRowNumber, scopeColumn)
-            xlFirstCellRange.WrapText = True
-            NAR(xlFirstCellRange)
+            scopeColumn = getColumnNumber(processItem.scope)
+            xlCells.Item(_currentRowNumber, scopeColumn) = "X"
+            xlCellRange = xlCells.Item(_currentRowNumber, scopeColumn)
+            xlCellRange.WrapText = True
+            NAR(xlCellRange)
 
             _currentRowNumber = _currentRowNumber + 1
             ' Progress advances once per process row written.
             RaiseEvent diagramParsed()
             If CancelButtonTest Then
-                NAR(xlRows)
+                NAR(xlCells)
                 Exit Sub
             End If
 
@@ -293,7 +293,7 @@ Public Class visitAndCreateExcelXLSFileOfTheScope
 
         If CancelButtonTest Then
         Else
-            NAR(xlRows)
+            NAR(xlCells)
         End If
     End Sub
 

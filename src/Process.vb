@@ -81,8 +81,8 @@ Friend Class Process
             Dim parentValueSet As ImportCellKeyValueSetBase = CType(Me.internalParent, ImportCellKeyValueSetBase)
             If (Not parentValueSet.CachedUniverseHierarchyInstance Is Nothing) Then
                 If (parentValueSet.CachedUniverseHierarchyInstance.GetType Is GetType(UniverseCollector.functionClass)) Then
-                    Dim parentExcelImportObject As UniverseCollector.functionClass = CType(parentValueSet.CachedUniverseHierarchyInstance, UniverseCollector.functionClass)
-                    newInstance = parentExcelImportObject.getProcessFromExactIPCode(parsedRow.IPCode.Value)
+                    Dim parentFunction As UniverseCollector.functionClass = CType(parentValueSet.CachedUniverseHierarchyInstance, UniverseCollector.functionClass)
+                    newInstance = parentFunction.getProcessFromExactIPCode(parsedRow.IPCode.Value)
                 Else
                     Debug.Assert(False, String.Format("CachedUniverseHierarchyInstance for ProcessGroup needs to be functionClass, not {0}.", parentValueSet.CachedUniverseHierarchyInstance.GetType.Name))
                 End If
@@ -163,12 +163,12 @@ Friend Class Process
 
     Private Shared Function _buildDefaultValueObjects(ByVal ipCodeIndex As Integer, ByVal nameIndex As Integer) As ImportObjectValue()
         Dim defaultValueObjects(DEFAULTVALUEOBJECTSARRAYUPPERBOUNDS) As ImportObjectValue
-        Dim functionClassType As Type = GetType(UniverseCollector.processWithoutSubProcessClass)
+        Dim processType As Type = GetType(UniverseCollector.processWithoutSubProcessClass)
         Dim diagramType As Type = GetType(BPMNDiagram)
 
         ' GetProperty is case-sensitive here and returns Nothing if the property name does not
         ' match exactly.
-        defaultValueObjects(DefaultValueObjectIndicies.IPCode) = New ImportObjectValueSetKey(ipCodeIndex, functionClassType.GetProperty("IPCode"))
+        defaultValueObjects(DefaultValueObjectIndicies.IPCode) = New ImportObjectValueSetKey(ipCodeIndex, processType.GetProperty("IPCode"))
         defaultValueObjects(DefaultValueObjectIndicies.Name) = New ImportObjectValue(nameIndex, diagramType.GetProperty("name"))
 
         Return defaultValueObjects

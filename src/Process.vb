@@ -51,13 +51,13 @@ Friend Class Process
         ' The cast holds because _buildDefaultValueObjects stores an ImportObjectValueSetKey at
         ' the IPCode slot. Description is read from the diagram. The flags allow update and add
         ' but not delete.
-        Return New Process(CType(defaultValueObjects(DefaultValueObjectIndicies.IPCode), ImportObjectValueSetKey), defaultValueObjects(DefaultValueObjectIndicies.Name), descriptionValue, CType(parent, IImportProcessValueSet), True, True, False)
+        Return New Process(CType(defaultValueObjects(DefaultValueObjectIndicies.IPCode), ImportObjectValueSetKey), defaultValueObjects(DefaultValueObjectIndicies.Name), descriptionValue, parent, True, True, False)
     End Function
 
     Public Shared Function CreateProcess(ByVal ipCodeIndex As Integer, ByVal nameIndex As Integer, ByVal parent As ProcessGroup) As Process
         Dim defaultValueObjects As ImportObjectValue() = _buildDefaultValueObjects(ipCodeIndex, nameIndex)
         ' No description column. Update, add and delete are all disabled.
-        Return New Process(CType(defaultValueObjects(DefaultValueObjectIndicies.IPCode), ImportObjectValueSetKey), defaultValueObjects(DefaultValueObjectIndicies.Name), CType(parent, IImportProcessValueSet), False, False, False)
+        Return New Process(CType(defaultValueObjects(DefaultValueObjectIndicies.IPCode), ImportObjectValueSetKey), defaultValueObjects(DefaultValueObjectIndicies.Name), parent, False, False, False)
     End Function
 
 #End Region

@@ -59,7 +59,7 @@ Friend Class ProcessGroup
     ''' makes GetProperty return Nothing.
     ''' </summary>
     Private Shared Function _buildDefaultValueObjects(ByVal keyIndex As Integer, ByVal nameIndex As Integer) As ImportObjectValue()
-        Dim importObjectValues(1) As ImportObjectValue
+        Dim importObjectValues(DEFAULTVALUEOBJECTSARRAYUPPERBOUNDS) As ImportObjectValue
         Dim functionClassType As System.Type = GetType(UniverseCollector.functionClass)
 
         importObjectValues(DefaultValueObjectIndicies.Abbreviation) = _

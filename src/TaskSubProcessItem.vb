@@ -282,19 +282,19 @@ Partial Friend Class TaskSubProcessItem
 #Region " areImportValuesDifferent "
     Protected Overrides Function areImportValuesDifferent(ByVal parsedRow As ImportCellKeyValueSetBase, ByVal cachedInstanceObject As Object) As Boolean
         Dim bDifferent As Boolean = False
-        Dim runningTasksIPCodeIsDifferent As Boolean = False
+        Dim ipCodeIsDifferent As Boolean = False
 
         Dim tempGraphicalObject As BPMN.BPMNGraphicalObject = CType(cachedInstanceObject, BPMN.BPMNGraphicalObject)
 
         ' Only tasks and subprocesses compare IPCode. For gateways, events and data objects only
         ' the name and description are compared.
-        If taskSubProcessType_ = TaskSubProcessTypes.Task Or taskSubProcessType_ = TaskSubProcessTypes.SubProcess Then runningTasksIPCodeIsDifferent = internalKey.IsValueDifferent(CType(cachedInstanceObject, BPMN.BPMNActivityObject))
+        If taskSubProcessType_ = TaskSubProcessTypes.Task Or taskSubProcessType_ = TaskSubProcessTypes.SubProcess Then ipCodeIsDifferent = internalKey.IsValueDifferent(CType(cachedInstanceObject, BPMN.BPMNActivityObject))
 
         If Not bDifferent And Not internalName Is Nothing Then bDifferent = internalName.IsValueDifferent(tempGraphicalObject)
 
         If Not bDifferent And Not Description Is Nothing Then bDifferent = Description.IsValueDifferent(tempGraphicalObject)
 
-        Return runningTasksIPCodeIsDifferent Or bDifferent
+        Return ipCodeIsDifferent Or bDifferent
     End Function
 #End Region
 
@@ -374,11 +374,11 @@ Partial Friend Class TaskSubProcessItem
         _getDataObjectGraphicalObject = Nothing
 
         If Not parsedRow Is Nothing Then
-            Dim eventName As String = CType(parsedRow.internalName.Value, String)
-            Dim combinedEventsList As HybridDictionary = _getCombinedDataObjectsList(processWithoutSubProcess)
+            Dim dataObjectName As String = CType(parsedRow.internalName.Value, String)
+            Dim combinedDataObjectsList As HybridDictionary = _getCombinedDataObjectsList(processWithoutSubProcess)
             ' Data objects are matched by name in their own list, separate from events.
-            If combinedEventsList.Contains(eventName) Then
-                Dim graphicalObjectEntryValue As CombinedGraphicalObjectDictionaryEntryValue = CType(combinedEventsList(eventName), CombinedGraphicalObjectDictionaryEntryValue)
+            If combinedDataObjectsList.Contains(dataObjectName) Then
+                Dim graphicalObjectEntryValue As CombinedGraphicalObjectDictionaryEntryValue = CType(combinedDataObjectsList(dataObjectName), CombinedGraphicalObjectDictionaryEntryValue)
                 If graphicalObjectEntryValue.IsValidToRetrieveGraphicalObject Then
                     _getDataObjectGraphicalObject = graphicalObjectEntryValue.GraphicalObject
                 End If

@@ -94,7 +94,7 @@ Partial Friend Class TaskSubProcessItem
         Public FoundDelegate As IProcessImportValueSet.ObjectFoundEventHandler
         Public NameMisMatchDelegate As IProcessImportValueSet.ObjectNameMismatchEventHandler
         Public TaskChangeToSubProcessDelegate As TaskChangedToSubProcessEventHandler
-        Public IsInititialized As Boolean
+        Public IsInitialized As Boolean
 
         Public ReadOnly Property TaskSubProcessType() As String
             Get
@@ -109,7 +109,7 @@ Partial Friend Class TaskSubProcessItem
                             taskSubProcessType = EVENTTYPE Or taskSubProcessType = DATAOBJECTTYPE, _
                          "TaskSubProcessType parameter but be one of the five constants on this class. They are TASKTYPE, SUBPROCESSTYPE, GATEWAYTYPE, EVENTTYPE, and DATAOBJECTTYPE.")
             type_ = taskSubProcessType
-            Me.IsInititialized = True
+            Me.IsInitialized = True
         End Sub
         ''' <summary>
         ''' Copies the type and all seven delegate references. The copy is marked initialized even
@@ -124,7 +124,7 @@ Partial Friend Class TaskSubProcessItem
             Me.FoundDelegate = copyValues.FoundDelegate
             Me.NameMisMatchDelegate = copyValues.NameMisMatchDelegate
             Me.TaskChangeToSubProcessDelegate = copyValues.TaskChangeToSubProcessDelegate
-            Me.IsInititialized = True
+            Me.IsInitialized = True
         End Sub
     End Structure
 
@@ -137,7 +137,7 @@ Partial Friend Class TaskSubProcessItem
         End Set
     End Property
     ''' <summary>
-    ''' Starts as the default structure, with IsInititialized False, until a caller assigns a list
+    ''' Starts as the default structure, with IsInitialized False, until a caller assigns a list
     ''' built with a constructor.
     ''' </summary>
     Private taskEventsList_ As TaskSubProcessEventHandlerByType = New TaskSubProcessEventHandlerByType
@@ -299,9 +299,9 @@ Partial Friend Class TaskSubProcessItem
 #End Region
 
     Private Sub _clearCurrentEventsList()
-        ' A default-constructed structure has IsInititialized False and no delegates. Nothing is
+        ' A default-constructed structure has IsInitialized False and no delegates. Nothing is
         ' removed until the list has been built with one of the constructors.
-        If currentEventList_.IsInititialized Then
+        If currentEventList_.IsInitialized Then
             RemoveHandler ObjectAdded, currentEventList_.AddDelegate
             RemoveHandler ObjectDeleted, currentEventList_.DeleteDelegate
             RemoveHandler ObjectFound, currentEventList_.FoundDelegate

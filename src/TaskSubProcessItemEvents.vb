@@ -24,7 +24,7 @@ Partial Friend Class TaskSubProcessItem
                 currentEventList_ = New TaskSubProcessEventHandlerByType
         End Select
 
-        If currentEventList_.IsInititialized Then _setupCurrentEventsList()
+        If currentEventList_.IsInitialized Then _setupCurrentEventsList()
     End Sub
 
     ''' <summary>

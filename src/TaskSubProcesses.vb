@@ -64,7 +64,7 @@ Partial Friend Class TaskSubProcesses
         Dim mci As TaskSubProcessItem
         Dim de As DictionaryEntry
         Dim loadFromImportRowResult As Object
-        Dim mciAsTaskSubProcessItem As TaskSubProcessItem
+        Dim parsedRow As TaskSubProcessItem
 
         While mciEnum.MoveNext()
             de = CType(mciEnum.Current, DictionaryEntry)
@@ -78,9 +78,9 @@ Partial Friend Class TaskSubProcesses
             'Cache hte last successful item processed based on whether or not it succeeded and if the object exists in the universe
             'or was successfully added in.
             If TypeOf loadFromImportRowResult Is TaskSubProcessItem Then
-                mciAsTaskSubProcessItem = CType(loadFromImportRowResult, TaskSubProcessItem)
-                If Not mciAsTaskSubProcessItem Is Nothing AndAlso _
-                    mciAsTaskSubProcessItem.IPCode.Value <> String.Empty Then
+                parsedRow = CType(loadFromImportRowResult, TaskSubProcessItem)
+                If Not parsedRow Is Nothing AndAlso _
+                    parsedRow.IPCode.Value <> String.Empty Then
                     ' Only a result with a non-empty IPCode updates the last successful
                     ' occurrence.
                     Me.internalKeyOfLastSuccessfulItemProcessed = mci.OccuranceId

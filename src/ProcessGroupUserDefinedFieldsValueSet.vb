@@ -21,9 +21,9 @@ Friend Class ProcessGroupUserDefinedFieldsValueSet
         If Not Me.Parent Is Nothing Then
             If Not Parent.CachedUniverseHierarchyInstance Is Nothing Then
                 If TypeOf Parent.CachedUniverseHierarchyInstance Is functionClass Then
-                    Dim _dfParent As functionClass = CType(Parent.CachedUniverseHierarchyInstance, functionClass)
+                    Dim functionParent As functionClass = CType(Parent.CachedUniverseHierarchyInstance, functionClass)
 
-                    userDefinedFieldCollection = _dfParent.userDefinedFields
+                    userDefinedFieldCollection = functionParent.userDefinedFields
                 End If
             End If
         End If

@@ -21,9 +21,9 @@ Friend Class ProcessUserDefinedFieldsValueSet
         If Not Me.Parent Is Nothing Then
             If Not Parent.CachedUniverseHierarchyInstance Is Nothing Then
                 If TypeOf Parent.CachedUniverseHierarchyInstance Is processWithoutSubProcessClass Then
-                    Dim _dfParent As processWithoutSubProcessClass = CType(Parent.CachedUniverseHierarchyInstance, processWithoutSubProcessClass)
+                    Dim processParent As processWithoutSubProcessClass = CType(Parent.CachedUniverseHierarchyInstance, processWithoutSubProcessClass)
 
-                    userDefinedFieldCollection = _dfParent.userDefinedFields
+                    userDefinedFieldCollection = processParent.userDefinedFields
                 End If
             End If
         End If

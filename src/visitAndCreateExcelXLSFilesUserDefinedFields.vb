@@ -122,18 +122,18 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
             ' The case branches below override this per sheet.
             _currentRowNumber = 1
             If isFirstTime Then
-                Dim charts As Sheets = _workbook.Sheets
-                Dim currentCount As Integer = charts.Count
-                Dim lastChart As Worksheet = CType(charts.Item(currentCount), Worksheet)
+                Dim sheets As Sheets = _workbook.Sheets
+                Dim currentCount As Integer = sheets.Count
+                Dim lastSheet As Worksheet = CType(sheets.Item(currentCount), Worksheet)
 
                 ' The sheet is added after the current last sheet, so sheets keep the order of
                 ' WorksheetList. Excel makes the added sheet active, and the ActiveSheet read
                 ' below depends on that.
-                Dim newChart As Worksheet = CType(charts.Add(Type.Missing, lastChart, Missing.Value, Missing.Value), Microsoft.Office.Interop.Excel.Worksheet)
+                Dim newSheet As Worksheet = CType(sheets.Add(Type.Missing, lastSheet, Missing.Value, Missing.Value), Microsoft.Office.Interop.Excel.Worksheet)
 
-                generalExcelFunctions.NAR(newChart)
-                generalExcelFunctions.NAR(lastChart)
-                generalExcelFunctions.NAR(charts)
+                generalExcelFunctions.NAR(newSheet)
+                generalExcelFunctions.NAR(lastSheet)
+                generalExcelFunctions.NAR(sheets)
             End If
 
             isFirstTime = True
@@ -223,11 +223,11 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         Next
 
         ' The first sheet is activated so the workbook opens on it.
-        Dim charts3 As Sheets = _workbook.Sheets
-        Dim activeChart As Worksheet = CType(charts3.Item(1), Worksheet)
-        activeChart.Activate()
-        generalExcelFunctions.NAR(activeChart)
-        generalExcelFunctions.NAR(charts3)
+        Dim workbookSheets As Sheets = _workbook.Sheets
+        Dim firstSheet As Worksheet = CType(workbookSheets.Item(1), Worksheet)
+        firstSheet.Activate()
+        generalExcelFunctions.NAR(firstSheet)
+        generalExcelFunctions.NAR(workbookSheets)
 
         ' Any existing file at the target path is removed before quit_Excel gets the path. A
         ' failed delete is swallowed and the export continues.
@@ -295,15 +295,15 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
             ' Same sheet handling as in visitUniverse: the first pass reuses the only sheet, and
             ' later passes append one at the end.
             If isFirstTime Then
-                Dim charts As Sheets = _workbook.Sheets
-                Dim currentCount As Integer = charts.Count
-                Dim lastChart As Worksheet = CType(charts.Item(currentCount), Worksheet)
+                Dim sheets As Sheets = _workbook.Sheets
+                Dim currentCount As Integer = sheets.Count
+                Dim lastSheet As Worksheet = CType(sheets.Item(currentCount), Worksheet)
 
-                Dim newChart As Worksheet = CType(charts.Add(Type.Missing, lastChart, Missing.Value, Missing.Value), Microsoft.Office.Interop.Excel.Worksheet)
+                Dim newSheet As Worksheet = CType(sheets.Add(Type.Missing, lastSheet, Missing.Value, Missing.Value), Microsoft.Office.Interop.Excel.Worksheet)
 
-                generalExcelFunctions.NAR(newChart)
-                generalExcelFunctions.NAR(lastChart)
-                generalExcelFunctions.NAR(charts)
+                generalExcelFunctions.NAR(newSheet)
+                generalExcelFunctions.NAR(lastSheet)
+                generalExcelFunctions.NAR(sheets)
             End If
 
             isFirstTime = True
@@ -379,11 +379,11 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
             End If
         Next
 
-        Dim charts3 As Sheets = _workbook.Sheets
-        Dim activeChart As Worksheet = CType(charts3.Item(1), Worksheet)
-        activeChart.Activate()
-        generalExcelFunctions.NAR(activeChart)
-        generalExcelFunctions.NAR(charts3)
+        Dim workbookSheets As Sheets = _workbook.Sheets
+        Dim firstSheet As Worksheet = CType(workbookSheets.Item(1), Worksheet)
+        firstSheet.Activate()
+        generalExcelFunctions.NAR(firstSheet)
+        generalExcelFunctions.NAR(workbookSheets)
 
         If System.IO.File.Exists(_filename) Then
             Try

@@ -923,29 +923,28 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         Dim maxColumns As Integer = 4 + availableUDFForThisElement.count + 1
         Dim diagramDefinition As udf.userDefinedFieldCollection = diagram.userDefinedFields
         If Not diagramDefinition Is Nothing AndAlso diagramDefinition.count > 0 Then
-            Dim currentRowNumber As Integer = fieldValues.Length
+            Dim currentColumnNumber As Integer = fieldValues.Length
             Dim fieldValuesWithDiagramInfo() As Object = New Object(maxColumns - 1) {}
             For counter As Integer = 0 To fieldValues.Length - 1
                 fieldValuesWithDiagramInfo(counter) = fieldValues(counter)
             Next
 
-            ' Despite its name, currentRowNumber indexes a column of the row array here. UDF
-            ' values start right after the four fixed values.
-            currentRowNumber = 4
+            ' UDF values start right after the four fixed values.
+            currentColumnNumber = 4
             For availableUDFCounter As Integer = 0 To availableUDFForThisElement.count - 1
                 Dim currentUDF As udf.userDefiniedField = availableUDFForThisElement.retrieveFromIndex(availableUDFCounter)
                 Dim fieldProcessed As Boolean = False
                 For udfCounter As Integer = 0 To diagramDefinition.count - 1
                     Dim currentUDFInstance As udf.userDefiniedField = diagramDefinition.retrieveFromIndex(udfCounter)
                     If currentUDF.id = currentUDFInstance.id Then
-                        fieldValuesWithDiagramInfo.SetValue(currentUDFInstance.propertyValue, currentRowNumber)
-                        currentRowNumber += 1
+                        fieldValuesWithDiagramInfo.SetValue(currentUDFInstance.propertyValue, currentColumnNumber)
+                        currentColumnNumber += 1
                         fieldProcessed = True
                         Exit For
                     End If
                 Next
                 If Not fieldProcessed Then
-                    currentRowNumber += 1
+                    currentColumnNumber += 1
                 End If
             Next
 
@@ -988,28 +987,28 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         Dim maxColumns As Integer = 2 + availableUDFForThisElement.count + 1
         Dim functionDefinition As udf.userDefinedFieldCollection = functionItem.userDefinedFields
         If Not functionDefinition Is Nothing AndAlso functionDefinition.count > 0 Then
-            Dim currentRowNumber As Integer = fieldValues.Length
+            Dim currentColumnNumber As Integer = fieldValues.Length
             Dim fieldValuesWithDiagramInfo() As Object = New Object(maxColumns - 1) {}
             For counter As Integer = 0 To fieldValues.Length - 1
                 fieldValuesWithDiagramInfo(counter) = fieldValues(counter)
             Next
 
             ' UDF values start right after the abbreviation and name, at zero-based index 2.
-            currentRowNumber = 2
+            currentColumnNumber = 2
             For availableUDFCounter As Integer = 0 To availableUDFForThisElement.count - 1
                 Dim currentUDF As udf.userDefiniedField = availableUDFForThisElement.retrieveFromIndex(availableUDFCounter)
                 Dim fieldProcessed As Boolean = False
                 For udfCounter As Integer = 0 To functionDefinition.count - 1
                     Dim currentUDFInstance As udf.userDefiniedField = functionDefinition.retrieveFromIndex(udfCounter)
                     If currentUDF.id = currentUDFInstance.id Then
-                        fieldValuesWithDiagramInfo.SetValue(currentUDFInstance.propertyValue, currentRowNumber)
-                        currentRowNumber += 1
+                        fieldValuesWithDiagramInfo.SetValue(currentUDFInstance.propertyValue, currentColumnNumber)
+                        currentColumnNumber += 1
                         fieldProcessed = True
                         Exit For
                     End If
                 Next
                 If Not fieldProcessed Then
-                    currentRowNumber += 1
+                    currentColumnNumber += 1
                 End If
             Next
 

@@ -728,9 +728,9 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         ' Rows are written in the order left by sort, not in the diagram's collection order.
         gros.sort()
         Dim singleElementDefinition As udf.userDefinedFieldCollection
-        Dim specificProcessIPCode As String
-        Dim specificProcessName As String
-        Dim specificProcessType As String
+        Dim elementIPCode As String
+        Dim elementName As String
+        Dim elementIPId As String
         Dim currentColumnNumber As Integer
         For Each gro As BPMN.BPMNGraphicalObject In gros
             ' The element sheet takes exact type-name matches. The task sheet also takes
@@ -743,36 +743,36 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                         ' requires Option Strict Off.
                         Dim specificTask As BPMN.BPMNTask = gro
                         singleElementDefinition = specificTask.userDefinedFields
-                        specificProcessIPCode = specificTask.IPCode
-                        specificProcessName = specificTask.name
-                        specificProcessType = ""
+                        elementIPCode = specificTask.IPCode
+                        elementName = specificTask.name
+                        elementIPId = ""
                     Case "bpmnsubprocess"
                         Dim specificSubprocess As BPMN.BPMNSubProcess = gro
                         singleElementDefinition = specificSubprocess.userDefinedFields
-                        specificProcessIPCode = specificSubprocess.IPCode
-                        specificProcessName = specificSubprocess.name
-                        specificProcessType = ""
+                        elementIPCode = specificSubprocess.IPCode
+                        elementName = specificSubprocess.name
+                        elementIPId = ""
                     Case "bpmngateway"
                         Dim specificGateway As BPMN.BPMNGateway = gro
                         singleElementDefinition = specificGateway.userDefinedFields
                         ' A fixed label fills the IP Code column for gateways.
-                        specificProcessIPCode = "Gateway"
-                        specificProcessName = specificGateway.name
-                        specificProcessType = gro.id
+                        elementIPCode = "Gateway"
+                        elementName = specificGateway.name
+                        elementIPId = gro.id
                     Case "bpmnstartevent", "bpmnintermediateevent", "bpmnendevent"
                         Dim specificEvent As BPMN.BPMNEvent = gro
                         singleElementDefinition = specificEvent.userDefinedFields
                         ' A fixed label fills the IP Code column for events.
-                        specificProcessIPCode = "Event"
-                        specificProcessName = specificEvent.name
-                        specificProcessType = gro.id
+                        elementIPCode = "Event"
+                        elementName = specificEvent.name
+                        elementIPId = gro.id
                     Case "bpmndataobject"
                         Dim specificDataObject As BPMN.BPMNDataobject = gro
                         singleElementDefinition = specificDataObject.userDefinedFields
                         ' A fixed label fills the IP Code column for data objects.
-                        specificProcessIPCode = "Data Object"
-                        specificProcessName = specificDataObject.name
-                        specificProcessType = gro.id
+                        elementIPCode = "Data Object"
+                        elementName = specificDataObject.name
+                        elementIPId = gro.id
                 End Select
 
                 If Not singleElementDefinition Is Nothing AndAlso singleElementDefinition.count > 0 Then
@@ -787,11 +787,11 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     Next
                     ' The last slot is the IP ID column. Gateways, events and data objects put
                     ' their id there. Tasks and subprocesses leave it as an empty string.
-                    fieldValuesWithElementInfo.SetValue(specificProcessType, fieldValuesWithElementInfo.Length - 1)
+                    fieldValuesWithElementInfo.SetValue(elementIPId, fieldValuesWithElementInfo.Length - 1)
                     If gro.isContainedInSubProcess Is Nothing Then
-                        fieldValuesWithElementInfo.SetValue(specificProcessIPCode, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementIPCode, currentColumnNumber)
                         currentColumnNumber += 1
-                        fieldValuesWithElementInfo.SetValue(specificProcessName, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementName, currentColumnNumber)
                         currentColumnNumber += 1
                     Else
                         ' Each enclosing subprocess takes one IP Code/Name pair. The chain is
@@ -815,7 +815,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                             currentColumnNumber += 1
                         Next
 
-                        fieldValuesWithElementInfo.SetValue(specificProcessIPCode, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementIPCode, currentColumnNumber)
                         currentColumnNumber += 1
                         fieldValuesWithElementInfo.SetValue(gro.name, currentColumnNumber)
                         currentColumnNumber += 1
@@ -864,11 +864,11 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     For counter As Integer = 0 To fieldValues.Length - 1
                         fieldValuesWithElementInfo(counter) = fieldValues(counter)
                     Next
-                    fieldValuesWithElementInfo.SetValue(specificProcessType, fieldValuesWithElementInfo.Length - 1)
+                    fieldValuesWithElementInfo.SetValue(elementIPId, fieldValuesWithElementInfo.Length - 1)
                     If gro.isContainedInSubProcess Is Nothing Then
-                        fieldValuesWithElementInfo.SetValue(specificProcessIPCode, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementIPCode, currentColumnNumber)
                         currentColumnNumber += 1
-                        fieldValuesWithElementInfo.SetValue(specificProcessName, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementName, currentColumnNumber)
                         currentColumnNumber += 1
                     Else
                         Dim currentParentLevel As BPMN.BPMNSubProcess = gro.isContainedInSubProcess
@@ -887,7 +887,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                             currentColumnNumber += 1
                         Next
 
-                        fieldValuesWithElementInfo.SetValue(specificProcessIPCode, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementIPCode, currentColumnNumber)
                         currentColumnNumber += 1
                         fieldValuesWithElementInfo.SetValue(gro.name, currentColumnNumber)
                         currentColumnNumber += 1

@@ -78,7 +78,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         ' cells are written.
         excelApp.ScreenUpdating = False
         excelApp.EnableEvents = False
-        Dim WSS As Workbooks = excelApp.Workbooks
+        Dim excelWorkbooks As Workbooks = excelApp.Workbooks
 
         Dim WorksheetList As New ArrayList
         WorksheetList.Add("Process Groups")
@@ -90,7 +90,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
 
         ' xlWBATWorksheet creates a workbook with exactly one worksheet, which the first pass of
         ' the loop reuses.
-        _workbook = WSS.Add(XlWBATemplate.xlWBATWorksheet)
+        _workbook = excelWorkbooks.Add(XlWBATemplate.xlWBATWorksheet)
 
         ' Starts False so the first pass reuses the existing sheet. Every later pass appends one.
         Dim isFirstTime As Boolean = False
@@ -113,7 +113,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         RaiseEvent initiateProgressBar(numberOfRuns)
 
         If generalExcelFunctions.CancelButtonTest Then
-            generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+            generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
             Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
             Exit Sub
         End If
@@ -149,7 +149,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -161,7 +161,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -171,7 +171,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -181,7 +181,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -194,7 +194,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -204,7 +204,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -238,7 +238,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
 
             End Try
         End If
-        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
         ' Puts back the culture saved before the export started.
         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
     End Sub
@@ -266,7 +266,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         excelApp.UserControl = False
         excelApp.ScreenUpdating = False
         excelApp.EnableEvents = False
-        Dim WSS As Workbooks = excelApp.Workbooks
+        Dim excelWorkbooks As Workbooks = excelApp.Workbooks
 
         Dim WorksheetList As New ArrayList
         WorksheetList.Add("Processes")
@@ -275,7 +275,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         WorksheetList.Add("Events")
         WorksheetList.Add("Data Objects")
 
-        _workbook = WSS.Add(XlWBATemplate.xlWBATWorksheet)
+        _workbook = excelWorkbooks.Add(XlWBATemplate.xlWBATWorksheet)
 
         Dim isFirstTime As Boolean = False
         ' One process raises diagramParsed once on each of the five sheets, so the bar maximum is
@@ -285,7 +285,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         RaiseEvent initiateProgressBar(numberOfRuns)
 
         If generalExcelFunctions.CancelButtonTest Then
-            generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+            generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
             Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
             Exit Sub
         End If
@@ -315,7 +315,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     createWorksheetForProcess(process, _availableUDFs.udfProcess)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -325,7 +325,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     createWorksheetForElement(process, _availableUDFs.udfTask, GetType(BPMN.BPMNTask).Name)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -335,7 +335,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     createWorksheetForElement(process, _availableUDFs.udfGateway, GetType(BPMN.BPMNGateway).Name)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -345,7 +345,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     createWorksheetForElement(process, _availableUDFs.udfEvent, GetType(BPMN.BPMNEvent).Name)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -355,7 +355,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     createWorksheetForElement(process, _availableUDFs.udfDataObject, GetType(BPMN.BPMNDataobject).Name)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -373,7 +373,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
 
             ' Cancellation is checked again after each finished sheet.
             If generalExcelFunctions.CancelButtonTest Then
-                generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                 Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                 Exit Sub
             End If
@@ -393,7 +393,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
             End Try
         End If
 
-        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
     End Sub
     ''' <summary>

@@ -28,26 +28,26 @@ Partial Class Collaboration
   ''' </summary>
   Protected Overrides Function createNewDetailCachedIntance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
     Dim collaborationCollection As bpmn.additionalInfo.collaborationCollectionClass
-    Dim newKeywordItem As bpmn.additionalInfo.collaborationItemClass
+    Dim newCollaborationItem As bpmn.additionalInfo.collaborationItemClass
 
-    newKeywordItem = Nothing
+    newCollaborationItem = Nothing
     With CType(parsedRow, Collaboration)
       collaborationCollection = _getDetailCollection()
       If Not collaborationCollection Is Nothing Then
-        newKeywordItem = New bpmn.additionalInfo.collaborationItemClass
+        newCollaborationItem = New bpmn.additionalInfo.collaborationItemClass
 
         ' give the collaboration its key value
-        .internalKey.SetValue(.internalKey, newKeywordItem)
+        .internalKey.SetValue(.internalKey, newCollaborationItem)
 
         ' set collaboration description
-        .Description.SetValue(.Description, newKeywordItem)
+        .Description.SetValue(.Description, newCollaborationItem)
 
         ' add to the data item collection for the cell value set
-        collaborationCollection.add(newKeywordItem)
+        collaborationCollection.add(newCollaborationItem)
       End If
     End With
 
-    createNewDetailCachedIntance = newKeywordItem
+    createNewDetailCachedIntance = newCollaborationItem
   End Function
 
   ''' <summary>

@@ -154,7 +154,7 @@ Public Class ImportCollaborationExcelFile
 
     ' The first detail column comes right after the task columns. For example, 2 occurrences of
     ' 3 columns each gives 5 + 6 = 11.
-    collaborationColumnsOffset = 5 + (taskSubProcess.NumberOfOccurrences * taskSubProcess.NumberOfColumnsInValueSet)
+    collaborationColumnsOffset = DataElementsColumns.TaskSubProcessIP + (taskSubProcess.NumberOfOccurrences * taskSubProcess.NumberOfColumnsInValueSet)
     collaboration = New Collaboration(collaborationColumnsOffset, taskSubProcess)
     processImportValueSet(3) = collaboration
 

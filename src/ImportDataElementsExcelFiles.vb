@@ -377,7 +377,7 @@ Public Class ImportDataElementsExcelFiles
 
     ' The first data element column comes right after the task columns. For example, 1
     ' occurrence of 4 columns gives 5 + 4 = 9.
-    dataElementColumnsOffset = 5 + (taskSubProcess.NumberOfOccurrences * taskSubProcess.NumberOfColumnsInValueSet)
+    dataElementColumnsOffset = DataElementsColumns.TaskSubProcessIP + (taskSubProcess.NumberOfOccurrences * taskSubProcess.NumberOfColumnsInValueSet)
     dataElement = New DataElement(dataElementColumnsOffset, taskSubProcess)
     processImportValueSet(3) = dataElement
 

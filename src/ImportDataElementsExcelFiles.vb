@@ -256,15 +256,15 @@ Class DataElement
   ''' Read" sets create and read, while "Read" is handled as one word.
   ''' </summary>
   Private Sub _parseCRUDProperty(ByVal valueFromRow As String)
-    Dim raciFlags() As String
-    Dim raciFlag As String
+    Dim crudFlags() As String
+    Dim crudFlag As String
 
     If valueFromRow <> String.Empty Then
       If valueFromRow.Trim.IndexOf(CRUDSEPERATOR) > 0 Then
-        raciFlags = valueFromRow.Split(CRUDSEPERATOR)
+        crudFlags = valueFromRow.Split(CRUDSEPERATOR)
 
-        For Each raciFlag In raciFlags
-          _setCRUDFlag(raciFlag)
+        For Each crudFlag In crudFlags
+          _setCRUDFlag(crudFlag)
         Next
       Else
         _setCRUDFlag(valueFromRow.Trim)
@@ -272,8 +272,8 @@ Class DataElement
     End If
   End Sub
 
-  Private Sub _setCRUDFlag(ByVal raciFlagCellValue As String)
-    Select Case raciFlagCellValue
+  Private Sub _setCRUDFlag(ByVal crudFlagCellValue As String)
+    Select Case crudFlagCellValue
       Case CRUDCellValues.CREATE
         canCreate_ = True
       Case CRUDCellValues.READ

@@ -141,21 +141,21 @@ Class DataElement
   ''' </summary>
   Protected Overrides Function internalIsDirty(ByVal rowNumber As Integer, ByVal parsedRow As ImportCellKeyValueSetBase) As Boolean
     Dim dataItem As bpmn.additionalInfo.dataItemClass
-    Dim dirty_ As Boolean = False
+    Dim dirty As Boolean = False
     Dim parsedDataElement As DataElement = parsedRow
     ' dataElement existing_ is not nothing if we got to isDirty. iID probably exists is not just created. 
     dataItem = _getDataItemFromParentDataElements(parsedDataElement.DataElementName)
     If dataItem.create <> parsedDataElement.canCreate_ Then
-      dirty_ = True
+      dirty = True
     ElseIf dataItem.read <> parsedDataElement.canRead_ Then
-      dirty_ = True
+      dirty = True
     ElseIf dataItem.update <> parsedDataElement.canUpdate_ Then
-      dirty_ = True
+      dirty = True
     ElseIf dataItem.delete <> parsedDataElement.canDelete_ Then
-      dirty_ = True
+      dirty = True
     End If
 
-    Return dirty_
+    Return dirty
   End Function
 
   ''' <summary>
@@ -206,16 +206,16 @@ Class DataElement
   Private Function _getAllDataElementsFromParentDiagram() As bpmn.additionalInfo.dataElementsClass
     Dim dataElementCollection As bpmn.additionalInfo.dataElementsClass = Nothing
 
-    Dim parentAsBPMNObject As BPMN.BPMNDiagram = Nothing
+    Dim parentDiagram As BPMN.BPMNDiagram = Nothing
     Dim hierarchyInstance As Object = CType(Me.internalParent, TaskSubProcessItem).CachedUniverseHierarchyInstance
     If TypeOf hierarchyInstance Is BPMN.BPMNTask Then
-      parentAsBPMNObject = CType(hierarchyInstance, BPMN.BPMNTask).BPMNDiagram
+      parentDiagram = CType(hierarchyInstance, BPMN.BPMNTask).BPMNDiagram
     ElseIf TypeOf hierarchyInstance Is BPMN.BPMNGateway Then
-      parentAsBPMNObject = CType(hierarchyInstance, BPMN.BPMNGateway).BPMNDiagram
+      parentDiagram = CType(hierarchyInstance, BPMN.BPMNGateway).BPMNDiagram
     End If
 
-    If Not parentAsBPMNObject Is Nothing Then
-      dataElementCollection = parentAsBPMNObject.allDataElements
+    If Not parentDiagram Is Nothing Then
+      dataElementCollection = parentDiagram.allDataElements
     End If
 
     Return dataElementCollection

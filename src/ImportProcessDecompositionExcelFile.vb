@@ -110,18 +110,18 @@ Partial Public Class ImportProcessDecompositionExcelFile
         taskEvents.TaskChangeToSubProcessDelegate = AddressOf OnTaskChangedToSubProcess
         createdItem.TaskEventsList = taskEvents
 
-        Dim gateway As New TaskSubProcessItem.TaskSubProcessEventHandlerByType("Gateway")
-        gateway.AddDelegate = AddressOf OnGatewayModified
-        gateway.UpdateDelegate = AddressOf OnGatewayModified
-        gateway.FoundDelegate = AddressOf OnGatewayFound
-        createdItem.GatewayEventsList = gateway
+        Dim gatewayEvents As New TaskSubProcessItem.TaskSubProcessEventHandlerByType("Gateway")
+        gatewayEvents.AddDelegate = AddressOf OnGatewayModified
+        gatewayEvents.UpdateDelegate = AddressOf OnGatewayModified
+        gatewayEvents.FoundDelegate = AddressOf OnGatewayFound
+        createdItem.GatewayEventsList = gatewayEvents
 
         ' Sub-processes get only add and update delegates. Only tasks get
         ' TaskChangeToSubProcessDelegate.
-        Dim subProcess As New TaskSubProcessItem.TaskSubProcessEventHandlerByType("Subprocess")
-        subProcess.AddDelegate = AddressOf OnSubProcessModified
-        subProcess.UpdateDelegate = AddressOf OnSubProcessModified
-        createdItem.SubProcessEventsList = subProcess
+        Dim subProcessEvents As New TaskSubProcessItem.TaskSubProcessEventHandlerByType("Subprocess")
+        subProcessEvents.AddDelegate = AddressOf OnSubProcessModified
+        subProcessEvents.UpdateDelegate = AddressOf OnSubProcessModified
+        createdItem.SubProcessEventsList = subProcessEvents
     End Sub
 
 
@@ -164,13 +164,13 @@ Partial Public Class ImportProcessDecompositionExcelFile
             ' A middle point of (0,0) marks a shape with no position yet. Shapes already
             ' placed keep theirs and take no slot.
             If bpmnGraphicalObject.middlePoint.Equals(New Point(0, 0)) Then
-                Dim bpmnGraphicalObjectIsInSubProcess As String = Nothing
+                Dim containingSubProcessId As String = Nothing
                 If Not bpmnGraphicalObject.isContainedInSubProcess Is Nothing Then
-                    bpmnGraphicalObjectIsInSubProcess = CType(bpmnGraphicalObject.isContainedInSubProcess, BPMN.BPMNGraphicalObject).id
+                    containingSubProcessId = CType(bpmnGraphicalObject.isContainedInSubProcess, BPMN.BPMNGraphicalObject).id
                 End If
                 ' VB string equality treats Nothing as empty, so top-level shapes with no
                 ' container match when callingSubProcessId is Nothing.
-                If bpmnGraphicalObjectIsInSubProcess = callingSubProcessId Then
+                If containingSubProcessId = callingSubProcessId Then
                     bpmnGraphicalObject.middlePoint = position
                     position = New Point(position.X, position.Y + BPMN.BPMNSettings.defaultTaskSize.Height + 20)
                     If position.Y > 600 Then

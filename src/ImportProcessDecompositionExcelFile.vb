@@ -214,7 +214,7 @@ Friend Class FunctionalGroup
         ' nothing.
         If Not parsedRow.IPCode.Value = String.Empty And Not functionalGroups Is Nothing Then
             retVal = New bpmn.additionalInfo.functionalGroupItemClass(String.Empty)
-            retVal.functionalGroup = CType(parsedRow.IPCode.Value, String)
+            retVal.functionalGroup = parsedRow.IPCode.Value
             functionalGroups.add(retVal)
             ' Only the diagram-wide list is checked for an existing name. It gets a separate
             ' instance from the one added to the task or gateway.
@@ -240,7 +240,7 @@ Friend Class FunctionalGroup
         Dim retVal As bpmn.additionalInfo.functionalGroupItemClass = Nothing
         Dim functionalGroups As bpmn.additionalInfo.functionalGroupCollectionClass = _getFunctionalGroupCollectionFromParent()
         If Not parsedRow.IPCode.Value = String.Empty And Not functionalGroups Is Nothing Then
-            retVal = functionalGroups.getFunctionalGroupItem(CType(parsedRow.IPCode.Value, String), String.Empty)
+            retVal = functionalGroups.getFunctionalGroupItem(parsedRow.IPCode.Value, String.Empty)
 
         End If
         Return retVal

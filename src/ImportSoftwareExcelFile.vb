@@ -43,8 +43,7 @@ Public Class ImportSoftwareExcelFile
 
 	Protected Overrides ReadOnly Property SheetsToProcess() As String()
 		Get
-			Dim rb() As String = {SHEETNAME}
-			Return rb
+			Return New String() {SHEETNAME}
 		End Get
 	End Property
 

@@ -119,12 +119,12 @@ Public Class ImportSoftwareExcelFile
 
 	Private Function _createProcess(ByVal parentProcessGroup As ProcessGroup) As Process
 		Dim rb As Process
-		Dim name As Integer
-		Dim ipCode As Integer
+		Dim nameColumn As Integer
+		Dim ipCodeColumn As Integer
 
-		ipCode = DataElementsColumns.ProcessIP
-		name = DataElementsColumns.ProcessName
-		rb = Process.CreateProcess(ipCode, name, parentProcessGroup)
+		ipCodeColumn = DataElementsColumns.ProcessIP
+		nameColumn = DataElementsColumns.ProcessName
+		rb = Process.CreateProcess(ipCodeColumn, nameColumn, parentProcessGroup)
 
 		AddHandler rb.ObjectNotFound, AddressOf OnProcessNotFound
 		AddHandler rb.ObjectFound, AddressOf OnProcessFound

@@ -164,7 +164,7 @@ Public Class ImportUserDefinedFieldsExcelFile
 		Dim processGroupObject As ProcessGroup
 		Dim taskSubProcessObject As TaskSubProcesses
 		Dim userDefinedFieldValueSets As UserDefinedFieldValueSetsWithVariableParentColumns
-        Dim firstTaskSubProcessColumnIndex As Integer
+        Dim firstUserDefinedFieldColumnIndex As Integer
 
 		processGroupObject = _createProcessGroup(universe)
 		valueSets(0) = processGroupObject
@@ -174,12 +174,12 @@ Public Class ImportUserDefinedFieldsExcelFile
 		valueSets(2) = taskSubProcessObject
 		' Gives the first column after all task/sub-process key columns. For example, 2
 		' occurrences of 2 columns gives 5 + 4 = 9.
-		firstTaskSubProcessColumnIndex = CInt(UserDefinedFieldsColumns.TaskSubProcessIP) + (taskSubProcessObject.NumberOfOccurrences * taskSubProcessObject.NumberOfColumnsInValueSet)
+		firstUserDefinedFieldColumnIndex = CInt(UserDefinedFieldsColumns.TaskSubProcessIP) + (taskSubProcessObject.NumberOfOccurrences * taskSubProcessObject.NumberOfColumnsInValueSet)
 
 		' The type must have a public constructor taking (Universe, Integer, TaskSubProcesses) and
 		' derive from UserDefinedFieldValueSetsWithVariableParentColumns. Otherwise this fails at
 		' run time.
-		userDefinedFieldValueSets = CType(Activator.CreateInstance(allParentKeyColumnsAndUserDefinedFieldsValueSetType, universe, firstTaskSubProcessColumnIndex, taskSubProcessObject), UserDefinedFieldValueSetsWithVariableParentColumns)
+		userDefinedFieldValueSets = CType(Activator.CreateInstance(allParentKeyColumnsAndUserDefinedFieldsValueSetType, universe, firstUserDefinedFieldColumnIndex, taskSubProcessObject), UserDefinedFieldValueSetsWithVariableParentColumns)
 		valueSets(3) = userDefinedFieldValueSets
 		' Subscribed before BuildCollection so items created during the build are hooked up.
 		AddHandler userDefinedFieldValueSets.ValueSetItemCreated, AddressOf userDefinedFieldsAdded

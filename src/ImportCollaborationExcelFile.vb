@@ -28,26 +28,26 @@ Partial Class Collaboration
   ''' </summary>
   Protected Overrides Function createNewDetailCachedIntance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
     Dim collaborationCollection As bpmn.additionalInfo.collaborationCollectionClass
-    Dim newKeywordItem As bpmn.additionalInfo.collaborationItemClass
+    Dim newCollaborationItem As bpmn.additionalInfo.collaborationItemClass
 
-    newKeywordItem = Nothing
+    newCollaborationItem = Nothing
     With CType(parsedRow, Collaboration)
       collaborationCollection = _getDetailCollection()
       If Not collaborationCollection Is Nothing Then
-        newKeywordItem = New bpmn.additionalInfo.collaborationItemClass
+        newCollaborationItem = New bpmn.additionalInfo.collaborationItemClass
 
         ' give the collaboration its key value
-        .internalKey.SetValue(.internalKey, newKeywordItem)
+        .internalKey.SetValue(.internalKey, newCollaborationItem)
 
         ' set collaboration description
-        .Description.SetValue(.Description, newKeywordItem)
+        .Description.SetValue(.Description, newCollaborationItem)
 
         ' add to the data item collection for the cell value set
-        collaborationCollection.add(newKeywordItem)
+        collaborationCollection.add(newCollaborationItem)
       End If
     End With
 
-    createNewDetailCachedIntance = newKeywordItem
+    createNewDetailCachedIntance = newCollaborationItem
   End Function
 
   ''' <summary>
@@ -154,7 +154,7 @@ Public Class ImportCollaborationExcelFile
 
     ' The first detail column comes right after the task columns. For example, 2 occurrences of
     ' 3 columns each gives 5 + 6 = 11.
-    collaborationColumnsOffset = 5 + (taskSubProcess.NumberOfOccurrences * taskSubProcess.NumberOfColumnsInValueSet)
+    collaborationColumnsOffset = DataElementsColumns.TaskSubProcessIP + (taskSubProcess.NumberOfOccurrences * taskSubProcess.NumberOfColumnsInValueSet)
     collaboration = New Collaboration(collaborationColumnsOffset, taskSubProcess)
     processImportValueSet(3) = collaboration
 

@@ -141,21 +141,21 @@ Class DataElement
   ''' </summary>
   Protected Overrides Function internalIsDirty(ByVal rowNumber As Integer, ByVal parsedRow As ImportCellKeyValueSetBase) As Boolean
     Dim dataItem As bpmn.additionalInfo.dataItemClass
-    Dim dirty_ As Boolean = False
+    Dim dirty As Boolean = False
     Dim parsedDataElement As DataElement = parsedRow
     ' dataElement existing_ is not nothing if we got to isDirty. iID probably exists is not just created. 
     dataItem = _getDataItemFromParentDataElements(parsedDataElement.DataElementName)
     If dataItem.create <> parsedDataElement.canCreate_ Then
-      dirty_ = True
+      dirty = True
     ElseIf dataItem.read <> parsedDataElement.canRead_ Then
-      dirty_ = True
+      dirty = True
     ElseIf dataItem.update <> parsedDataElement.canUpdate_ Then
-      dirty_ = True
+      dirty = True
     ElseIf dataItem.delete <> parsedDataElement.canDelete_ Then
-      dirty_ = True
+      dirty = True
     End If
 
-    Return dirty_
+    Return dirty
   End Function
 
   ''' <summary>
@@ -206,16 +206,16 @@ Class DataElement
   Private Function _getAllDataElementsFromParentDiagram() As bpmn.additionalInfo.dataElementsClass
     Dim dataElementCollection As bpmn.additionalInfo.dataElementsClass = Nothing
 
-    Dim parentAsBPMNObject As BPMN.BPMNDiagram = Nothing
+    Dim parentDiagram As BPMN.BPMNDiagram = Nothing
     Dim hierarchyInstance As Object = CType(Me.internalParent, TaskSubProcessItem).CachedUniverseHierarchyInstance
     If TypeOf hierarchyInstance Is BPMN.BPMNTask Then
-      parentAsBPMNObject = CType(hierarchyInstance, BPMN.BPMNTask).BPMNDiagram
+      parentDiagram = CType(hierarchyInstance, BPMN.BPMNTask).BPMNDiagram
     ElseIf TypeOf hierarchyInstance Is BPMN.BPMNGateway Then
-      parentAsBPMNObject = CType(hierarchyInstance, BPMN.BPMNGateway).BPMNDiagram
+      parentDiagram = CType(hierarchyInstance, BPMN.BPMNGateway).BPMNDiagram
     End If
 
-    If Not parentAsBPMNObject Is Nothing Then
-      dataElementCollection = parentAsBPMNObject.allDataElements
+    If Not parentDiagram Is Nothing Then
+      dataElementCollection = parentDiagram.allDataElements
     End If
 
     Return dataElementCollection
@@ -256,15 +256,15 @@ Class DataElement
   ''' Read" sets create and read, while "Read" is handled as one word.
   ''' </summary>
   Private Sub _parseCRUDProperty(ByVal valueFromRow As String)
-    Dim raciFlags() As String
-    Dim raciFlag As String
+    Dim crudFlags() As String
+    Dim crudFlag As String
 
     If valueFromRow <> String.Empty Then
       If valueFromRow.Trim.IndexOf(CRUDSEPERATOR) > 0 Then
-        raciFlags = valueFromRow.Split(CRUDSEPERATOR)
+        crudFlags = valueFromRow.Split(CRUDSEPERATOR)
 
-        For Each raciFlag In raciFlags
-          _setCRUDFlag(raciFlag)
+        For Each crudFlag In crudFlags
+          _setCRUDFlag(crudFlag)
         Next
       Else
         _setCRUDFlag(valueFromRow.Trim)
@@ -272,8 +272,8 @@ Class DataElement
     End If
   End Sub
 
-  Private Sub _setCRUDFlag(ByVal raciFlagCellValue As String)
-    Select Case raciFlagCellValue
+  Private Sub _setCRUDFlag(ByVal crudFlagCellValue As String)
+    Select Case crudFlagCellValue
       Case CRUDCellValues.CREATE
         canCreate_ = True
       Case CRUDCellValues.READ
@@ -377,7 +377,7 @@ Public Class ImportDataElementsExcelFiles
 
     ' The first data element column comes right after the task columns. For example, 1
     ' occurrence of 4 columns gives 5 + 4 = 9.
-    dataElementColumnsOffset = 5 + (taskSubProcess.NumberOfOccurrences * taskSubProcess.NumberOfColumnsInValueSet)
+    dataElementColumnsOffset = DataElementsColumns.TaskSubProcessIP + (taskSubProcess.NumberOfOccurrences * taskSubProcess.NumberOfColumnsInValueSet)
     dataElement = New DataElement(dataElementColumnsOffset, taskSubProcess)
     processImportValueSet(3) = dataElement
 

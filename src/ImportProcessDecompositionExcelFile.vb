@@ -110,18 +110,18 @@ Partial Public Class ImportProcessDecompositionExcelFile
         taskEvents.TaskChangeToSubProcessDelegate = AddressOf OnTaskChangedToSubProcess
         createdItem.TaskEventsList = taskEvents
 
-        Dim gateway As New TaskSubProcessItem.TaskSubProcessEventHandlerByType("Gateway")
-        gateway.AddDelegate = AddressOf OnGatewayModified
-        gateway.UpdateDelegate = AddressOf OnGatewayModified
-        gateway.FoundDelegate = AddressOf OnGatewayFound
-        createdItem.GatewayEventsList = gateway
+        Dim gatewayEvents As New TaskSubProcessItem.TaskSubProcessEventHandlerByType("Gateway")
+        gatewayEvents.AddDelegate = AddressOf OnGatewayModified
+        gatewayEvents.UpdateDelegate = AddressOf OnGatewayModified
+        gatewayEvents.FoundDelegate = AddressOf OnGatewayFound
+        createdItem.GatewayEventsList = gatewayEvents
 
         ' Sub-processes get only add and update delegates. Only tasks get
         ' TaskChangeToSubProcessDelegate.
-        Dim subProcess As New TaskSubProcessItem.TaskSubProcessEventHandlerByType("Subprocess")
-        subProcess.AddDelegate = AddressOf OnSubProcessModified
-        subProcess.UpdateDelegate = AddressOf OnSubProcessModified
-        createdItem.SubProcessEventsList = subProcess
+        Dim subProcessEvents As New TaskSubProcessItem.TaskSubProcessEventHandlerByType("Subprocess")
+        subProcessEvents.AddDelegate = AddressOf OnSubProcessModified
+        subProcessEvents.UpdateDelegate = AddressOf OnSubProcessModified
+        createdItem.SubProcessEventsList = subProcessEvents
     End Sub
 
 
@@ -164,13 +164,13 @@ Partial Public Class ImportProcessDecompositionExcelFile
             ' A middle point of (0,0) marks a shape with no position yet. Shapes already
             ' placed keep theirs and take no slot.
             If bpmnGraphicalObject.middlePoint.Equals(New Point(0, 0)) Then
-                Dim bpmnGraphicalObjectIsInSubProcess As String = Nothing
+                Dim containingSubProcessId As String = Nothing
                 If Not bpmnGraphicalObject.isContainedInSubProcess Is Nothing Then
-                    bpmnGraphicalObjectIsInSubProcess = CType(bpmnGraphicalObject.isContainedInSubProcess, BPMN.BPMNGraphicalObject).id
+                    containingSubProcessId = CType(bpmnGraphicalObject.isContainedInSubProcess, BPMN.BPMNGraphicalObject).id
                 End If
                 ' VB string equality treats Nothing as empty, so top-level shapes with no
                 ' container match when callingSubProcessId is Nothing.
-                If bpmnGraphicalObjectIsInSubProcess = callingSubProcessId Then
+                If containingSubProcessId = callingSubProcessId Then
                     bpmnGraphicalObject.middlePoint = position
                     position = New Point(position.X, position.Y + BPMN.BPMNSettings.defaultTaskSize.Height + 20)
                     If position.Y > 600 Then
@@ -214,7 +214,7 @@ Friend Class FunctionalGroup
         ' nothing.
         If Not parsedRow.IPCode.Value = String.Empty And Not functionalGroups Is Nothing Then
             retVal = New bpmn.additionalInfo.functionalGroupItemClass(String.Empty)
-            retVal.functionalGroup = CType(parsedRow.IPCode.Value, String)
+            retVal.functionalGroup = parsedRow.IPCode.Value
             functionalGroups.add(retVal)
             ' Only the diagram-wide list is checked for an existing name. It gets a separate
             ' instance from the one added to the task or gateway.
@@ -240,7 +240,7 @@ Friend Class FunctionalGroup
         Dim retVal As bpmn.additionalInfo.functionalGroupItemClass = Nothing
         Dim functionalGroups As bpmn.additionalInfo.functionalGroupCollectionClass = _getFunctionalGroupCollectionFromParent()
         If Not parsedRow.IPCode.Value = String.Empty And Not functionalGroups Is Nothing Then
-            retVal = functionalGroups.getFunctionalGroupItem(CType(parsedRow.IPCode.Value, String), String.Empty)
+            retVal = functionalGroups.getFunctionalGroupItem(parsedRow.IPCode.Value, String.Empty)
 
         End If
         Return retVal

@@ -51,13 +51,13 @@ Friend Class Process
         ' The cast holds because _buildDefaultValueObjects stores an ImportObjectValueSetKey at
         ' the IPCode slot. Description is read from the diagram. The flags allow update and add
         ' but not delete.
-        Return New Process(CType(defaultValueObjects(DefaultValueObjectIndicies.IPCode), ImportObjectValueSetKey), defaultValueObjects(DefaultValueObjectIndicies.Name), descriptionValue, CType(parent, IImportProcessValueSet), True, True, False)
+        Return New Process(CType(defaultValueObjects(DefaultValueObjectIndicies.IPCode), ImportObjectValueSetKey), defaultValueObjects(DefaultValueObjectIndicies.Name), descriptionValue, parent, True, True, False)
     End Function
 
     Public Shared Function CreateProcess(ByVal ipCodeIndex As Integer, ByVal nameIndex As Integer, ByVal parent As ProcessGroup) As Process
         Dim defaultValueObjects As ImportObjectValue() = _buildDefaultValueObjects(ipCodeIndex, nameIndex)
         ' No description column. Update, add and delete are all disabled.
-        Return New Process(CType(defaultValueObjects(DefaultValueObjectIndicies.IPCode), ImportObjectValueSetKey), defaultValueObjects(DefaultValueObjectIndicies.Name), CType(parent, IImportProcessValueSet), False, False, False)
+        Return New Process(CType(defaultValueObjects(DefaultValueObjectIndicies.IPCode), ImportObjectValueSetKey), defaultValueObjects(DefaultValueObjectIndicies.Name), parent, False, False, False)
     End Function
 
 #End Region
@@ -81,8 +81,8 @@ Friend Class Process
             Dim parentValueSet As ImportCellKeyValueSetBase = CType(Me.internalParent, ImportCellKeyValueSetBase)
             If (Not parentValueSet.CachedUniverseHierarchyInstance Is Nothing) Then
                 If (parentValueSet.CachedUniverseHierarchyInstance.GetType Is GetType(UniverseCollector.functionClass)) Then
-                    Dim parentExcelImportObject As UniverseCollector.functionClass = CType(parentValueSet.CachedUniverseHierarchyInstance, UniverseCollector.functionClass)
-                    newInstance = parentExcelImportObject.getProcessFromExactIPCode(parsedRow.IPCode.Value)
+                    Dim parentFunction As UniverseCollector.functionClass = CType(parentValueSet.CachedUniverseHierarchyInstance, UniverseCollector.functionClass)
+                    newInstance = parentFunction.getProcessFromExactIPCode(parsedRow.IPCode.Value)
                 Else
                     Debug.Assert(False, String.Format("CachedUniverseHierarchyInstance for ProcessGroup needs to be functionClass, not {0}.", parentValueSet.CachedUniverseHierarchyInstance.GetType.Name))
                 End If
@@ -163,12 +163,12 @@ Friend Class Process
 
     Private Shared Function _buildDefaultValueObjects(ByVal ipCodeIndex As Integer, ByVal nameIndex As Integer) As ImportObjectValue()
         Dim defaultValueObjects(DEFAULTVALUEOBJECTSARRAYUPPERBOUNDS) As ImportObjectValue
-        Dim functionClassType As Type = GetType(UniverseCollector.processWithoutSubProcessClass)
+        Dim processType As Type = GetType(UniverseCollector.processWithoutSubProcessClass)
         Dim diagramType As Type = GetType(BPMNDiagram)
 
         ' GetProperty is case-sensitive here and returns Nothing if the property name does not
         ' match exactly.
-        defaultValueObjects(DefaultValueObjectIndicies.IPCode) = New ImportObjectValueSetKey(ipCodeIndex, functionClassType.GetProperty("IPCode"))
+        defaultValueObjects(DefaultValueObjectIndicies.IPCode) = New ImportObjectValueSetKey(ipCodeIndex, processType.GetProperty("IPCode"))
         defaultValueObjects(DefaultValueObjectIndicies.Name) = New ImportObjectValue(nameIndex, diagramType.GetProperty("name"))
 
         Return defaultValueObjects

@@ -94,7 +94,7 @@ Partial Friend Class TaskSubProcessItem
         Public FoundDelegate As IProcessImportValueSet.ObjectFoundEventHandler
         Public NameMisMatchDelegate As IProcessImportValueSet.ObjectNameMismatchEventHandler
         Public TaskChangeToSubProcessDelegate As TaskChangedToSubProcessEventHandler
-        Public IsInititialized As Boolean
+        Public IsInitialized As Boolean
 
         Public ReadOnly Property TaskSubProcessType() As String
             Get
@@ -109,7 +109,7 @@ Partial Friend Class TaskSubProcessItem
                             taskSubProcessType = EVENTTYPE Or taskSubProcessType = DATAOBJECTTYPE, _
                          "TaskSubProcessType parameter but be one of the five constants on this class. They are TASKTYPE, SUBPROCESSTYPE, GATEWAYTYPE, EVENTTYPE, and DATAOBJECTTYPE.")
             type_ = taskSubProcessType
-            Me.IsInititialized = True
+            Me.IsInitialized = True
         End Sub
         ''' <summary>
         ''' Copies the type and all seven delegate references. The copy is marked initialized even
@@ -124,7 +124,7 @@ Partial Friend Class TaskSubProcessItem
             Me.FoundDelegate = copyValues.FoundDelegate
             Me.NameMisMatchDelegate = copyValues.NameMisMatchDelegate
             Me.TaskChangeToSubProcessDelegate = copyValues.TaskChangeToSubProcessDelegate
-            Me.IsInititialized = True
+            Me.IsInitialized = True
         End Sub
     End Structure
 
@@ -137,7 +137,7 @@ Partial Friend Class TaskSubProcessItem
         End Set
     End Property
     ''' <summary>
-    ''' Starts as the default structure, with IsInititialized False, until a caller assigns a list
+    ''' Starts as the default structure, with IsInitialized False, until a caller assigns a list
     ''' built with a constructor.
     ''' </summary>
     Private taskEventsList_ As TaskSubProcessEventHandlerByType = New TaskSubProcessEventHandlerByType
@@ -282,26 +282,26 @@ Partial Friend Class TaskSubProcessItem
 #Region " areImportValuesDifferent "
     Protected Overrides Function areImportValuesDifferent(ByVal parsedRow As ImportCellKeyValueSetBase, ByVal cachedInstanceObject As Object) As Boolean
         Dim bDifferent As Boolean = False
-        Dim runningTasksIPCodeIsDifferent As Boolean = False
+        Dim ipCodeIsDifferent As Boolean = False
 
         Dim tempGraphicalObject As BPMN.BPMNGraphicalObject = CType(cachedInstanceObject, BPMN.BPMNGraphicalObject)
 
         ' Only tasks and subprocesses compare IPCode. For gateways, events and data objects only
         ' the name and description are compared.
-        If taskSubProcessType_ = TaskSubProcessTypes.Task Or taskSubProcessType_ = TaskSubProcessTypes.SubProcess Then runningTasksIPCodeIsDifferent = internalKey.IsValueDifferent(CType(cachedInstanceObject, BPMN.BPMNActivityObject))
+        If taskSubProcessType_ = TaskSubProcessTypes.Task Or taskSubProcessType_ = TaskSubProcessTypes.SubProcess Then ipCodeIsDifferent = internalKey.IsValueDifferent(CType(cachedInstanceObject, BPMN.BPMNActivityObject))
 
         If Not bDifferent And Not internalName Is Nothing Then bDifferent = internalName.IsValueDifferent(tempGraphicalObject)
 
         If Not bDifferent And Not Description Is Nothing Then bDifferent = Description.IsValueDifferent(tempGraphicalObject)
 
-        Return runningTasksIPCodeIsDifferent Or bDifferent
+        Return ipCodeIsDifferent Or bDifferent
     End Function
 #End Region
 
     Private Sub _clearCurrentEventsList()
-        ' A default-constructed structure has IsInititialized False and no delegates. Nothing is
+        ' A default-constructed structure has IsInitialized False and no delegates. Nothing is
         ' removed until the list has been built with one of the constructors.
-        If currentEventList_.IsInititialized Then
+        If currentEventList_.IsInitialized Then
             RemoveHandler ObjectAdded, currentEventList_.AddDelegate
             RemoveHandler ObjectDeleted, currentEventList_.DeleteDelegate
             RemoveHandler ObjectFound, currentEventList_.FoundDelegate
@@ -374,11 +374,11 @@ Partial Friend Class TaskSubProcessItem
         _getDataObjectGraphicalObject = Nothing
 
         If Not parsedRow Is Nothing Then
-            Dim eventName As String = CType(parsedRow.internalName.Value, String)
-            Dim combinedEventsList As HybridDictionary = _getCombinedDataObjectsList(processWithoutSubProcess)
+            Dim dataObjectName As String = CType(parsedRow.internalName.Value, String)
+            Dim combinedDataObjectsList As HybridDictionary = _getCombinedDataObjectsList(processWithoutSubProcess)
             ' Data objects are matched by name in their own list, separate from events.
-            If combinedEventsList.Contains(eventName) Then
-                Dim graphicalObjectEntryValue As CombinedGraphicalObjectDictionaryEntryValue = CType(combinedEventsList(eventName), CombinedGraphicalObjectDictionaryEntryValue)
+            If combinedDataObjectsList.Contains(dataObjectName) Then
+                Dim graphicalObjectEntryValue As CombinedGraphicalObjectDictionaryEntryValue = CType(combinedDataObjectsList(dataObjectName), CombinedGraphicalObjectDictionaryEntryValue)
                 If graphicalObjectEntryValue.IsValidToRetrieveGraphicalObject Then
                     _getDataObjectGraphicalObject = graphicalObjectEntryValue.GraphicalObject
                 End If

@@ -78,7 +78,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         ' cells are written.
         excelApp.ScreenUpdating = False
         excelApp.EnableEvents = False
-        Dim WSS As Workbooks = excelApp.Workbooks
+        Dim excelWorkbooks As Workbooks = excelApp.Workbooks
 
         Dim WorksheetList As New ArrayList
         WorksheetList.Add("Process Groups")
@@ -90,7 +90,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
 
         ' xlWBATWorksheet creates a workbook with exactly one worksheet, which the first pass of
         ' the loop reuses.
-        _workbook = WSS.Add(XlWBATemplate.xlWBATWorksheet)
+        _workbook = excelWorkbooks.Add(XlWBATemplate.xlWBATWorksheet)
 
         ' Starts False so the first pass reuses the existing sheet. Every later pass appends one.
         Dim isFirstTime As Boolean = False
@@ -113,7 +113,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         RaiseEvent initiateProgressBar(numberOfRuns)
 
         If generalExcelFunctions.CancelButtonTest Then
-            generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+            generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
             Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
             Exit Sub
         End If
@@ -122,18 +122,18 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
             ' The case branches below override this per sheet.
             _currentRowNumber = 1
             If isFirstTime Then
-                Dim charts As Sheets = _workbook.Sheets
-                Dim currentCount As Integer = charts.Count
-                Dim lastChart As Worksheet = CType(charts.Item(currentCount), Worksheet)
+                Dim sheets As Sheets = _workbook.Sheets
+                Dim currentCount As Integer = sheets.Count
+                Dim lastSheet As Worksheet = CType(sheets.Item(currentCount), Worksheet)
 
                 ' The sheet is added after the current last sheet, so sheets keep the order of
                 ' WorksheetList. Excel makes the added sheet active, and the ActiveSheet read
                 ' below depends on that.
-                Dim newChart As Worksheet = CType(charts.Add(Type.Missing, lastChart, Missing.Value, Missing.Value), Microsoft.Office.Interop.Excel.Worksheet)
+                Dim newSheet As Worksheet = CType(sheets.Add(Type.Missing, lastSheet, Missing.Value, Missing.Value), Microsoft.Office.Interop.Excel.Worksheet)
 
-                generalExcelFunctions.NAR(newChart)
-                generalExcelFunctions.NAR(lastChart)
-                generalExcelFunctions.NAR(charts)
+                generalExcelFunctions.NAR(newSheet)
+                generalExcelFunctions.NAR(lastSheet)
+                generalExcelFunctions.NAR(sheets)
             End If
 
             isFirstTime = True
@@ -149,7 +149,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -161,7 +161,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -171,7 +171,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -181,7 +181,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -194,7 +194,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -204,7 +204,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     visitValueChainForCertainWorksheet(universe.valueChain, currentWorksheetName)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -223,11 +223,11 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         Next
 
         ' The first sheet is activated so the workbook opens on it.
-        Dim charts3 As Sheets = _workbook.Sheets
-        Dim activeChart As Worksheet = CType(charts3.Item(1), Worksheet)
-        activeChart.Activate()
-        generalExcelFunctions.NAR(activeChart)
-        generalExcelFunctions.NAR(charts3)
+        Dim workbookSheets As Sheets = _workbook.Sheets
+        Dim firstSheet As Worksheet = CType(workbookSheets.Item(1), Worksheet)
+        firstSheet.Activate()
+        generalExcelFunctions.NAR(firstSheet)
+        generalExcelFunctions.NAR(workbookSheets)
 
         ' Any existing file at the target path is removed before quit_Excel gets the path. A
         ' failed delete is swallowed and the export continues.
@@ -238,7 +238,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
 
             End Try
         End If
-        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
         ' Puts back the culture saved before the export started.
         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
     End Sub
@@ -266,7 +266,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         excelApp.UserControl = False
         excelApp.ScreenUpdating = False
         excelApp.EnableEvents = False
-        Dim WSS As Workbooks = excelApp.Workbooks
+        Dim excelWorkbooks As Workbooks = excelApp.Workbooks
 
         Dim WorksheetList As New ArrayList
         WorksheetList.Add("Processes")
@@ -275,7 +275,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         WorksheetList.Add("Events")
         WorksheetList.Add("Data Objects")
 
-        _workbook = WSS.Add(XlWBATemplate.xlWBATWorksheet)
+        _workbook = excelWorkbooks.Add(XlWBATemplate.xlWBATWorksheet)
 
         Dim isFirstTime As Boolean = False
         ' One process raises diagramParsed once on each of the five sheets, so the bar maximum is
@@ -285,7 +285,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         RaiseEvent initiateProgressBar(numberOfRuns)
 
         If generalExcelFunctions.CancelButtonTest Then
-            generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+            generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
             Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
             Exit Sub
         End If
@@ -295,15 +295,15 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
             ' Same sheet handling as in visitUniverse: the first pass reuses the only sheet, and
             ' later passes append one at the end.
             If isFirstTime Then
-                Dim charts As Sheets = _workbook.Sheets
-                Dim currentCount As Integer = charts.Count
-                Dim lastChart As Worksheet = CType(charts.Item(currentCount), Worksheet)
+                Dim sheets As Sheets = _workbook.Sheets
+                Dim currentCount As Integer = sheets.Count
+                Dim lastSheet As Worksheet = CType(sheets.Item(currentCount), Worksheet)
 
-                Dim newChart As Worksheet = CType(charts.Add(Type.Missing, lastChart, Missing.Value, Missing.Value), Microsoft.Office.Interop.Excel.Worksheet)
+                Dim newSheet As Worksheet = CType(sheets.Add(Type.Missing, lastSheet, Missing.Value, Missing.Value), Microsoft.Office.Interop.Excel.Worksheet)
 
-                generalExcelFunctions.NAR(newChart)
-                generalExcelFunctions.NAR(lastChart)
-                generalExcelFunctions.NAR(charts)
+                generalExcelFunctions.NAR(newSheet)
+                generalExcelFunctions.NAR(lastSheet)
+                generalExcelFunctions.NAR(sheets)
             End If
 
             isFirstTime = True
@@ -315,7 +315,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     createWorksheetForProcess(process, _availableUDFs.udfProcess)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -325,7 +325,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     createWorksheetForElement(process, _availableUDFs.udfTask, GetType(BPMN.BPMNTask).Name)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -335,7 +335,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     createWorksheetForElement(process, _availableUDFs.udfGateway, GetType(BPMN.BPMNGateway).Name)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -345,7 +345,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     createWorksheetForElement(process, _availableUDFs.udfEvent, GetType(BPMN.BPMNEvent).Name)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -355,7 +355,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     _currentRowNumber = 2
                     createWorksheetForElement(process, _availableUDFs.udfDataObject, GetType(BPMN.BPMNDataobject).Name)
                     If generalExcelFunctions.CancelButtonTest Then
-                        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                         Exit Sub
                     End If
@@ -373,17 +373,17 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
 
             ' Cancellation is checked again after each finished sheet.
             If generalExcelFunctions.CancelButtonTest Then
-                generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+                generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
                 Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
                 Exit Sub
             End If
         Next
 
-        Dim charts3 As Sheets = _workbook.Sheets
-        Dim activeChart As Worksheet = CType(charts3.Item(1), Worksheet)
-        activeChart.Activate()
-        generalExcelFunctions.NAR(activeChart)
-        generalExcelFunctions.NAR(charts3)
+        Dim workbookSheets As Sheets = _workbook.Sheets
+        Dim firstSheet As Worksheet = CType(workbookSheets.Item(1), Worksheet)
+        firstSheet.Activate()
+        generalExcelFunctions.NAR(firstSheet)
+        generalExcelFunctions.NAR(workbookSheets)
 
         If System.IO.File.Exists(_filename) Then
             Try
@@ -393,7 +393,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
             End Try
         End If
 
-        generalExcelFunctions.quit_Excel(_filename, excelApp, WSS, _workbook, _worksheet)
+        generalExcelFunctions.quit_Excel(_filename, excelApp, excelWorkbooks, _workbook, _worksheet)
         Threading.Thread.CurrentThread.CurrentCulture = currentThreadCulture
     End Sub
     ''' <summary>
@@ -728,9 +728,9 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         ' Rows are written in the order left by sort, not in the diagram's collection order.
         gros.sort()
         Dim singleElementDefinition As udf.userDefinedFieldCollection
-        Dim specificProcessIPCode As String
-        Dim specificProcessName As String
-        Dim specificProcessType As String
+        Dim elementIPCode As String
+        Dim elementName As String
+        Dim elementIPId As String
         Dim currentColumnNumber As Integer
         For Each gro As BPMN.BPMNGraphicalObject In gros
             ' The element sheet takes exact type-name matches. The task sheet also takes
@@ -743,36 +743,36 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                         ' requires Option Strict Off.
                         Dim specificTask As BPMN.BPMNTask = gro
                         singleElementDefinition = specificTask.userDefinedFields
-                        specificProcessIPCode = specificTask.IPCode
-                        specificProcessName = specificTask.name
-                        specificProcessType = ""
+                        elementIPCode = specificTask.IPCode
+                        elementName = specificTask.name
+                        elementIPId = ""
                     Case "bpmnsubprocess"
                         Dim specificSubprocess As BPMN.BPMNSubProcess = gro
                         singleElementDefinition = specificSubprocess.userDefinedFields
-                        specificProcessIPCode = specificSubprocess.IPCode
-                        specificProcessName = specificSubprocess.name
-                        specificProcessType = ""
+                        elementIPCode = specificSubprocess.IPCode
+                        elementName = specificSubprocess.name
+                        elementIPId = ""
                     Case "bpmngateway"
                         Dim specificGateway As BPMN.BPMNGateway = gro
                         singleElementDefinition = specificGateway.userDefinedFields
                         ' A fixed label fills the IP Code column for gateways.
-                        specificProcessIPCode = "Gateway"
-                        specificProcessName = specificGateway.name
-                        specificProcessType = gro.id
+                        elementIPCode = "Gateway"
+                        elementName = specificGateway.name
+                        elementIPId = gro.id
                     Case "bpmnstartevent", "bpmnintermediateevent", "bpmnendevent"
                         Dim specificEvent As BPMN.BPMNEvent = gro
                         singleElementDefinition = specificEvent.userDefinedFields
                         ' A fixed label fills the IP Code column for events.
-                        specificProcessIPCode = "Event"
-                        specificProcessName = specificEvent.name
-                        specificProcessType = gro.id
+                        elementIPCode = "Event"
+                        elementName = specificEvent.name
+                        elementIPId = gro.id
                     Case "bpmndataobject"
                         Dim specificDataObject As BPMN.BPMNDataobject = gro
                         singleElementDefinition = specificDataObject.userDefinedFields
                         ' A fixed label fills the IP Code column for data objects.
-                        specificProcessIPCode = "Data Object"
-                        specificProcessName = specificDataObject.name
-                        specificProcessType = gro.id
+                        elementIPCode = "Data Object"
+                        elementName = specificDataObject.name
+                        elementIPId = gro.id
                 End Select
 
                 If Not singleElementDefinition Is Nothing AndAlso singleElementDefinition.count > 0 Then
@@ -787,11 +787,11 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     Next
                     ' The last slot is the IP ID column. Gateways, events and data objects put
                     ' their id there. Tasks and subprocesses leave it as an empty string.
-                    fieldValuesWithElementInfo.SetValue(specificProcessType, fieldValuesWithElementInfo.Length - 1)
+                    fieldValuesWithElementInfo.SetValue(elementIPId, fieldValuesWithElementInfo.Length - 1)
                     If gro.isContainedInSubProcess Is Nothing Then
-                        fieldValuesWithElementInfo.SetValue(specificProcessIPCode, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementIPCode, currentColumnNumber)
                         currentColumnNumber += 1
-                        fieldValuesWithElementInfo.SetValue(specificProcessName, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementName, currentColumnNumber)
                         currentColumnNumber += 1
                     Else
                         ' Each enclosing subprocess takes one IP Code/Name pair. The chain is
@@ -815,7 +815,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                             currentColumnNumber += 1
                         Next
 
-                        fieldValuesWithElementInfo.SetValue(specificProcessIPCode, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementIPCode, currentColumnNumber)
                         currentColumnNumber += 1
                         fieldValuesWithElementInfo.SetValue(gro.name, currentColumnNumber)
                         currentColumnNumber += 1
@@ -864,11 +864,11 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                     For counter As Integer = 0 To fieldValues.Length - 1
                         fieldValuesWithElementInfo(counter) = fieldValues(counter)
                     Next
-                    fieldValuesWithElementInfo.SetValue(specificProcessType, fieldValuesWithElementInfo.Length - 1)
+                    fieldValuesWithElementInfo.SetValue(elementIPId, fieldValuesWithElementInfo.Length - 1)
                     If gro.isContainedInSubProcess Is Nothing Then
-                        fieldValuesWithElementInfo.SetValue(specificProcessIPCode, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementIPCode, currentColumnNumber)
                         currentColumnNumber += 1
-                        fieldValuesWithElementInfo.SetValue(specificProcessName, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementName, currentColumnNumber)
                         currentColumnNumber += 1
                     Else
                         Dim currentParentLevel As BPMN.BPMNSubProcess = gro.isContainedInSubProcess
@@ -887,7 +887,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                             currentColumnNumber += 1
                         Next
 
-                        fieldValuesWithElementInfo.SetValue(specificProcessIPCode, currentColumnNumber)
+                        fieldValuesWithElementInfo.SetValue(elementIPCode, currentColumnNumber)
                         currentColumnNumber += 1
                         fieldValuesWithElementInfo.SetValue(gro.name, currentColumnNumber)
                         currentColumnNumber += 1
@@ -923,29 +923,28 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         Dim maxColumns As Integer = 4 + availableUDFForThisElement.count + 1
         Dim diagramDefinition As udf.userDefinedFieldCollection = diagram.userDefinedFields
         If Not diagramDefinition Is Nothing AndAlso diagramDefinition.count > 0 Then
-            Dim currentRowNumber As Integer = fieldValues.Length
+            Dim currentColumnNumber As Integer = fieldValues.Length
             Dim fieldValuesWithDiagramInfo() As Object = New Object(maxColumns - 1) {}
             For counter As Integer = 0 To fieldValues.Length - 1
                 fieldValuesWithDiagramInfo(counter) = fieldValues(counter)
             Next
 
-            ' Despite its name, currentRowNumber indexes a column of the row array here. UDF
-            ' values start right after the four fixed values.
-            currentRowNumber = 4
+            ' UDF values start right after the four fixed values.
+            currentColumnNumber = 4
             For availableUDFCounter As Integer = 0 To availableUDFForThisElement.count - 1
                 Dim currentUDF As udf.userDefiniedField = availableUDFForThisElement.retrieveFromIndex(availableUDFCounter)
                 Dim fieldProcessed As Boolean = False
                 For udfCounter As Integer = 0 To diagramDefinition.count - 1
                     Dim currentUDFInstance As udf.userDefiniedField = diagramDefinition.retrieveFromIndex(udfCounter)
                     If currentUDF.id = currentUDFInstance.id Then
-                        fieldValuesWithDiagramInfo.SetValue(currentUDFInstance.propertyValue, currentRowNumber)
-                        currentRowNumber += 1
+                        fieldValuesWithDiagramInfo.SetValue(currentUDFInstance.propertyValue, currentColumnNumber)
+                        currentColumnNumber += 1
                         fieldProcessed = True
                         Exit For
                     End If
                 Next
                 If Not fieldProcessed Then
-                    currentRowNumber += 1
+                    currentColumnNumber += 1
                 End If
             Next
 
@@ -988,28 +987,28 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         Dim maxColumns As Integer = 2 + availableUDFForThisElement.count + 1
         Dim functionDefinition As udf.userDefinedFieldCollection = functionItem.userDefinedFields
         If Not functionDefinition Is Nothing AndAlso functionDefinition.count > 0 Then
-            Dim currentRowNumber As Integer = fieldValues.Length
+            Dim currentColumnNumber As Integer = fieldValues.Length
             Dim fieldValuesWithDiagramInfo() As Object = New Object(maxColumns - 1) {}
             For counter As Integer = 0 To fieldValues.Length - 1
                 fieldValuesWithDiagramInfo(counter) = fieldValues(counter)
             Next
 
             ' UDF values start right after the abbreviation and name, at zero-based index 2.
-            currentRowNumber = 2
+            currentColumnNumber = 2
             For availableUDFCounter As Integer = 0 To availableUDFForThisElement.count - 1
                 Dim currentUDF As udf.userDefiniedField = availableUDFForThisElement.retrieveFromIndex(availableUDFCounter)
                 Dim fieldProcessed As Boolean = False
                 For udfCounter As Integer = 0 To functionDefinition.count - 1
                     Dim currentUDFInstance As udf.userDefiniedField = functionDefinition.retrieveFromIndex(udfCounter)
                     If currentUDF.id = currentUDFInstance.id Then
-                        fieldValuesWithDiagramInfo.SetValue(currentUDFInstance.propertyValue, currentRowNumber)
-                        currentRowNumber += 1
+                        fieldValuesWithDiagramInfo.SetValue(currentUDFInstance.propertyValue, currentColumnNumber)
+                        currentColumnNumber += 1
                         fieldProcessed = True
                         Exit For
                     End If
                 Next
                 If Not fieldProcessed Then
-                    currentRowNumber += 1
+                    currentColumnNumber += 1
                 End If
             Next
 

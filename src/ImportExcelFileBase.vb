@@ -153,9 +153,9 @@ Public MustInherit Class ImportExcelFileBase
     ''' are logged as errors and skipped.
     ''' </summary>
     Public Sub ParseFile(ByVal fileName As String, ByVal universe As Universe)
-        Dim eaOriginalThreadCulture As Globalization.CultureInfo = Nothing
+        Dim originalThreadCulture As Globalization.CultureInfo = Nothing
         Dim xlApp As XL.Application = Nothing
-        Dim eaWorkBook As XL.Workbook = Nothing
+        Dim workBook As XL.Workbook = Nothing
         Dim excelWorkBooks As XL.Workbooks = Nothing
         Dim xlSheet As XL.Worksheet = Nothing
         Dim sheets As XL.Sheets = Nothing
@@ -165,7 +165,7 @@ Public MustInherit Class ImportExcelFileBase
                 universe_ = universe
 
                 'Stash the original Thread Culture
-                eaOriginalThreadCulture = System.Threading.Thread.CurrentThread.CurrentCulture
+                originalThreadCulture = System.Threading.Thread.CurrentThread.CurrentCulture
                 'Set the Thread Culture to US English so that the date will be read correctly.
                 System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
 
@@ -181,22 +181,22 @@ Public MustInherit Class ImportExcelFileBase
 
                 ' Workbooks.Add with a path creates a new, unsaved workbook that uses the file
                 ' as a template, so the source file is read but never changed.
-                eaWorkBook = excelWorkBooks.Add(fileName)
+                workBook = excelWorkBooks.Add(fileName)
 
-                If eaWorkBook Is Nothing = False Then
+                If workBook Is Nothing = False Then
                     Try
-                        sheets = eaWorkBook.Sheets
+                        sheets = workBook.Sheets
                         ' Excel collections are 1-based, hence 1 To Count inclusive. Any
                         ' exception leaves this loop and skips the remaining sheets. An
                         ' ImportExcelFileException from parseWorkSheet was already logged with
                         ' its row; the Catch below logs it once more as an unknown error, and
                         ' ParseFile then returns normally.
-                        For lp As Integer = 1 To sheets.Count ' multi-worksheet processing()
+                        For sheetIndex As Integer = 1 To sheets.Count ' multi-worksheet processing()
                             Try
                                 ' A chart sheet in the workbook fails this cast. The
                                 ' InvalidCastException reaches the general Catch and ends the
                                 ' import of the whole file.
-                                xlSheet = CType(sheets.Item(lp), XL.Worksheet)
+                                xlSheet = CType(sheets.Item(sheetIndex), XL.Worksheet)
                                 ' Set before validation so error messages and derived classes
                                 ' can name the sheet being read.
                                 currentSheetName = xlSheet.Name ' used in Custom Printing methods
@@ -249,16 +249,16 @@ Public MustInherit Class ImportExcelFileBase
             ' With an application, quit_Excel receives every reference still held; without
             ' one, only the references that exist are released.
             If xlApp Is Nothing = False Then
-                generalExcelFunctions.quit_Excel(xlApp, excelWorkBooks, eaWorkBook, xlSheet)
+                generalExcelFunctions.quit_Excel(xlApp, excelWorkBooks, workBook, xlSheet)
             Else
                 If excelWorkBooks Is Nothing = False Then generalExcelFunctions.NAR(excelWorkBooks)
-                If eaWorkBook Is Nothing = False Then generalExcelFunctions.NAR(eaWorkBook)
+                If workBook Is Nothing = False Then generalExcelFunctions.NAR(workBook)
                 If xlSheet Is Nothing = False Then generalExcelFunctions.NAR(xlSheet)
             End If
 
             'Restore original Thread Culture
-            If eaOriginalThreadCulture Is Nothing = False Then _
-                System.Threading.Thread.CurrentThread.CurrentCulture = eaOriginalThreadCulture
+            If originalThreadCulture Is Nothing = False Then _
+                System.Threading.Thread.CurrentThread.CurrentCulture = originalThreadCulture
         End Try
     End Sub
 
@@ -900,7 +900,7 @@ Public MustInherit Class ImportExcelFileBase
         Try
             ' Declared outside the inner Try so the Catch blocks can report the row where the
             ' failure happened.
-            Dim lp As Integer
+            Dim rowNumber As Integer
             ' parse sheet by rows
             Try
                 'Set up shared types
@@ -913,18 +913,18 @@ Public MustInherit Class ImportExcelFileBase
                 ' group cell and again for a non-empty task cell. _parseCellValue bumps it
                 ' once more for a process row whose group is found, so one sheet row can add
                 ' up to three to the count.
-                For lp = 2 To rows.Count
-                    If _parseProcessGroup(lp, range, functionsToUse) = True Then
+                For rowNumber = 2 To rows.Count
+                    If _parseProcessGroup(rowNumber, range, functionsToUse) = True Then
                         If exitImportOnInvalidProcessGroup = True Then Exit For ' Derrived class can choose to not have this method exit import on invalid process Group records.
                     Else
                         incrementRowsProcessed()
                     End If
 
-                    If _parseProcess(lp, range, functionsToUse) = True Then
+                    If _parseProcess(rowNumber, range, functionsToUse) = True Then
                         If exitImportProcessOnInvalidProcess = True Then Exit For ' Derrived class can choose to not have this method exit import on invalid process records.
                     End If
 
-                    If _parseTaskSubprocess(lp, range, functionsToUse) = True Then
+                    If _parseTaskSubprocess(rowNumber, range, functionsToUse) = True Then
                         If exitImportProcessOnInvalidTaskSubProcess = True Then Exit For ' derrived classes can choose to not have this method exit import on invalid tasksubprocess records.
                     Else
                         incrementRowsProcessed()
@@ -932,16 +932,16 @@ Public MustInherit Class ImportExcelFileBase
 
                     ' Writes a progress line to the debug output every 100 rows; it has no
                     ' effect on the import.
-                    If lp Mod 100 = 0 Then System.Diagnostics.Debug.WriteLine(String.Format("Current row number {0}", lp))
+                    If rowNumber Mod 100 = 0 Then System.Diagnostics.Debug.WriteLine(String.Format("Current row number {0}", rowNumber))
 
                 Next
 
             Catch ex As ImportExcelFileException
                 'Incrementing the Row Statistic to indicate an error has Occured on a row
-                addStatisticForError(String.Format(ErrorMessages.GENERALPROECSSINGERROR, lp), Me.GetType, "parseWorkSheet", lp, -1, ex)
+                addStatisticForError(String.Format(ErrorMessages.GENERALPROECSSINGERROR, rowNumber), Me.GetType, "parseWorkSheet", rowNumber, -1, ex)
             Catch ex As Exception
                 'Incrementing the Row Statistic to indicate an error has Occured on a row
-                addStatisticForError(String.Format(ErrorMessages.GENERALPROECSSINGERROR, lp), Me.GetType, "parseWorkSheet", lp, -1, ex)
+                addStatisticForError(String.Format(ErrorMessages.GENERALPROECSSINGERROR, rowNumber), Me.GetType, "parseWorkSheet", rowNumber, -1, ex)
                 ' Any other failure is recorded here with its row and rethrown wrapped, so
                 ' ParseFile sees an ImportExcelFileException carrying an inner exception. An
                 ' ImportExcelFileException that reaches this method directly is only recorded,

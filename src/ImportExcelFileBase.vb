@@ -644,37 +644,37 @@ Public MustInherit Class ImportExcelFileBase
 
             Public Overridable ReadOnly Property ProcessGroupAbbreviation() As Integer
                 Get
-                    Return 1 'Column A
+                    Return _columnNames.ProcessGroupAbbreviation 'Column A
                 End Get
             End Property
 
             Public Overridable ReadOnly Property ProcessGroupName() As Integer
                 Get
-                    Return 2 'Column B
+                    Return _columnNames.ProcessGroupName 'Column B
                 End Get
             End Property
 
             Public Overridable ReadOnly Property ProcessIPCode() As Integer
                 Get
-                    Return 3 'Column C
+                    Return _columnNames.ProcessIPCode 'Column C
                 End Get
             End Property
 
             Public Overridable ReadOnly Property ProcessName() As Integer
                 Get
-                    Return 4 'Column D
+                    Return _columnNames.ProcessName 'Column D
                 End Get
             End Property
 
             Public Overridable ReadOnly Property FirstTaskSubProcessIPCode() As Integer
                 Get
-                    Return 5 ' Column E
+                    Return _columnNames.FirstTaskSubProcessIPCode ' Column E
                 End Get
             End Property
 
             Public Overridable ReadOnly Property FirstTaskSubProcessName() As Integer
                 Get
-                    Return 6 ' Column F
+                    Return _columnNames.FirstTaskSubProcessName ' Column F
                 End Get
             End Property
 

@@ -97,15 +97,15 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
     ''' </summary>
     Protected Overrides Sub parseWorkSheet(ByVal worksheet As Microsoft.Office.Interop.Excel.Worksheet, ByVal functionsToUse As UniverseCollector.functionsClass)
         Dim currentRowNumber As Int32
-        Dim tempRange As Microsoft.Office.Interop.Excel.Range, currentRow As Microsoft.Office.Interop.Excel.Range = Nothing
+        Dim range As Microsoft.Office.Interop.Excel.Range, rows As Microsoft.Office.Interop.Excel.Range = Nothing
         Dim rowCounter As Int32 = 0
         Try
 
             'Get a reference to the first cell so we can generate text.
-            tempRange = worksheet.Cells
+            range = worksheet.Cells
 
             'Get a reference to the rows in the worksheet
-            currentRow = tempRange.Rows
+            rows = range.Rows
 
             'determine the value sets to be imported into the universe
             importValueSets_ = buildValueSetsForSheet(Me.Universe, worksheet.Name, worksheet.Cells)
@@ -129,13 +129,13 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
 
             ' The loop ends before the row count is reached, or earlier at the first empty
             ' cell in column A. Rows after a blank first cell are never read.
-            While currentRowNumber < currentRow.Count
+            While currentRowNumber < rows.Count
 
                 Try
                     Dim currentCell As Microsoft.Office.Interop.Excel.Range
 
                     'Get a reference to the first cell.
-                    currentCell = tempRange.Item(currentRowNumber, 1)
+                    currentCell = range.Item(currentRowNumber, 1)
 
                     'Since we are using a named range to get the entire spreadsheet, excel will return the full size of the spreadsheet,
                     'this check is to see if that has been reached, or if there are any blank cells in the spreadsheet.
@@ -146,7 +146,7 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
                     generalExcelFunctions.NAR(currentCell)
 
                     ' Each row is complete before the next one is read.
-                    executeValueSet.Invoke(currentRowNumber, tempRange, importValueSets_)
+                    executeValueSet.Invoke(currentRowNumber, range, importValueSets_)
 
                     Me.incrementRowsProcessed()
 
@@ -204,10 +204,10 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
             End If
 
             'clean up
-            generalExcelFunctions.NAR(currentRow)
+            generalExcelFunctions.NAR(rows)
             ' Both references are released in Finally, so they are let go even when the import
             ' throws.
-            generalExcelFunctions.NAR(tempRange)
+            generalExcelFunctions.NAR(range)
         End Try
     End Sub
 

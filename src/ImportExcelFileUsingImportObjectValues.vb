@@ -273,7 +273,7 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
         Me._checkGlobalRowsUpdatedCounter(row)
 
         If wasAdded Then
-            Me._incrementProcessUpdated(row, parsedRow, cachedInstance)
+            Me._incrementProcessProcessed(row, parsedRow, cachedInstance)
         End If
     End Sub
     Public Sub OnProcessNameMisMatch(ByVal row As Int32, ByVal parsedRow As Object, ByVal cachedInstance As Object, ByVal ownerOccuranceFunction As Type, ByVal occuranceFunctionName As String)
@@ -343,7 +343,7 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
             Me.lastRowIndexUsedForAddUpdate_ = row
         End If
     End Sub
-    Private Sub _incrementProcessUpdated(ByVal row As Int32, ByVal parsedRow As Object, ByVal cachedInstance As Object)
+    Private Sub _incrementProcessProcessed(ByVal row As Int32, ByVal parsedRow As Object, ByVal cachedInstance As Object)
         Me.incrementProcessesProcessed(CType(parsedRow, Process).IPCode.Value)
     End Sub
     Private Sub _incrementTaskProcessed(ByVal row As Int32, ByVal parsedRow As Object, ByVal cachedInstance As Object)

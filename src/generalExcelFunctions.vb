@@ -126,17 +126,17 @@ Public Module generalExcelFunctions
     ''' </summary>
     Public Function containsObjectToBigStrings(ByVal objectItem() As Object) As Integer
         Dim stringItem As String
-        Dim numberOfLargeStings As Integer = 0
+        Dim numberOfLargeStrings As Integer = 0
         Dim i As Integer
         For i = 0 To objectItem.Length - 1
             stringItem = CType(objectItem(i), String)
             If stringItem IsNot Nothing AndAlso stringItem.Length > 910 Then
-                numberOfLargeStings += 1
+                numberOfLargeStrings += 1
                 Exit For
             End If
         Next
 
-        containsObjectToBigStrings = numberOfLargeStings
+        containsObjectToBigStrings = numberOfLargeStrings
 
     End Function
 
@@ -171,9 +171,9 @@ Public Module generalExcelFunctions
             Next
 
             removeTheBigStrings(tempObjectContainer)
-            Dim tempRAnge As Excel.Range = range.Resize(1, tempObjectContainer.Length)
-            tempRAnge.Value = tempObjectContainer
-            NAR(tempRAnge)
+            Dim tempRange As Excel.Range = range.Resize(1, tempObjectContainer.Length)
+            tempRange.Value = tempObjectContainer
+            NAR(tempRange)
             ' Item is 1-based, so array item i goes to column i + 1.
             Dim parentRange As Excel.Range = range.Columns()
 
@@ -196,9 +196,9 @@ Public Module generalExcelFunctions
         Else
 
             ' With no long strings the whole row is written in a single Value assignment.
-            Dim tempRAnge As Excel.Range = range.Resize(1, objectItems.Length)
-            tempRAnge.Value = objectItems
-            NAR(tempRAnge)
+            Dim tempRange As Excel.Range = range.Resize(1, objectItems.Length)
+            tempRange.Value = objectItems
+            NAR(tempRange)
 
         End If
 

@@ -148,7 +148,6 @@ Public Module generalExcelFunctions
     Public Sub storeArrayIntoRange(ByVal range As Excel.Range, ByVal objectItems() As Object)
         Dim stringItem As String
         Dim i As Integer
-        Dim numLargeStrings As Integer
 
         For i = 0 To objectItems.Length - 1
             stringItem = CType(objectItems(i), String)
@@ -159,8 +158,7 @@ Public Module generalExcelFunctions
         Next
 
         ' Checked after quoting, so the added apostrophe counts toward the 910 limit.
-        numLargeStrings = containsObjectToBigStrings(objectItems)
-        If numLargeStrings > 0 Then
+        If containsObjectToBigStrings(objectItems) > 0 Then
 
             ' The copy is blanked so that the original long strings are still available for the
             ' per-cell writes below.

@@ -172,7 +172,7 @@ Friend MustInherit Class ImportCellValueSetMultipleOccurrencesBase
     ''' A subclass that builds its own list must call this, or every accessor asserts in debug
     ''' builds.
     ''' </summary>
-    Protected Sub setListIntializedFlag()
+    Protected Sub setListInitializedFlag()
         listInitialized_ = True
     End Sub
 

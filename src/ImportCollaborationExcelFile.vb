@@ -26,7 +26,7 @@ Partial Class Collaboration
   ''' are copied from the parsed row before the item is added, so it is complete once it is in the
   ''' collection. Returns Nothing when the parent has no collaboration collection.
   ''' </summary>
-  Protected Overrides Function createNewDetailCachedIntance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
+  Protected Overrides Function createNewDetailCachedInstance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
     Dim collaborationCollection As bpmn.additionalInfo.collaborationCollectionClass
     Dim newCollaborationItem As bpmn.additionalInfo.collaborationItemClass
 
@@ -47,14 +47,14 @@ Partial Class Collaboration
       End If
     End With
 
-    createNewDetailCachedIntance = newCollaborationItem
+    createNewDetailCachedInstance = newCollaborationItem
   End Function
 
   ''' <summary>
   ''' Returns Nothing when the parent has no collaboration collection. Otherwise it returns
   ''' whatever getCollaboration gives for the parsed row's key.
   ''' </summary>
-  Protected Overrides Function getDetailCachedIntance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
+  Protected Overrides Function getDetailCachedInstance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
     Dim collaborationItem As bpmn.additionalInfo.collaborationItemClass = Nothing
 
     ' locate the data to see if an existing collaboration item already matches the key
@@ -64,7 +64,7 @@ Partial Class Collaboration
       collaborationItem = collaborationCollection.getCollaboration(CType(parsedRow, Collaboration).internalKey.Value)
     End If
 
-    getDetailCachedIntance = collaborationItem
+    getDetailCachedInstance = collaborationItem
   End Function
 
   Protected Overrides Function createNewDetailValueSetInstance() As ImportDetailValueSet

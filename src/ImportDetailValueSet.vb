@@ -10,8 +10,8 @@ Friend MustInherit Class ImportDetailValueSet
     Inherits ImportCellKeyValueSetBase
 
     Private parent_ As TaskSubProcesses = Nothing
-    Protected MustOverride Function createNewDetailCachedIntance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
-    Protected MustOverride Function getDetailCachedIntance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
+    Protected MustOverride Function createNewDetailCachedInstance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
+    Protected MustOverride Function getDetailCachedInstance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
     Protected MustOverride Function createNewDetailValueSetInstance() As ImportDetailValueSet
 
     Protected Overrides Property internalParent() As Object
@@ -96,7 +96,7 @@ Friend MustInherit Class ImportDetailValueSet
     ''' </summary>
     Protected Overrides Function createNewCachedInstance(ByVal row As Integer, ByVal parsedRow As ImportCellKeyValueSetBase) As Object
         'build cached instance.. it should be fully populated
-        Dim newCachedInstanceObject As Object = createNewDetailCachedIntance(parsedRow)
+        Dim newCachedInstanceObject As Object = createNewDetailCachedInstance(parsedRow)
 
         'now, update the cached instance with the values from the parsedRow
         internalUpdateCachedInstance(newCachedInstanceObject)
@@ -109,7 +109,7 @@ Friend MustInherit Class ImportDetailValueSet
         'The detailObjectValue's CachedUniverseHierarchyInstance property will have to be set
         '  later on, when the ImportCellKeyValueSetBase.CachedUniverseHierarchyInstance property
         '  is set
-        Return getDetailCachedIntance(parsedRow)
+        Return getDetailCachedInstance(parsedRow)
     End Function
     ''' <summary>
     ''' A missing or empty detail list is never dirty. Otherwise the check stops at the first

@@ -121,12 +121,12 @@ Class SoftwareMapping
     ''' Obsolete members below follow the same rule.
     ''' </summary>
     <Obsolete("This method is no longer neccessary", True)> _
-    Protected Overrides Function createNewDetailCachedIntance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
+    Protected Overrides Function createNewDetailCachedInstance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
 
     End Function
 
     <Obsolete("This method is no longer neccessary", True)> _
-    Protected Overrides Function getDetailCachedIntance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
+    Protected Overrides Function getDetailCachedInstance(ByVal parsedRow As ImportCellKeyValueSetBase) As Object
 
     End Function
 

@@ -39,7 +39,7 @@ Friend MustInherit Class UserDefinedFieldValueSetsBase
         Next
 
         ' Set only after every field has been added.
-        setListIntializedFlag()
+        setListInitializedFlag()
     End Sub
 
     Protected Function createUserDefinedFieldValueObject(ByVal valueColumnIndex As Integer) As ImportObjectValue

@@ -9,13 +9,13 @@ Imports Microsoft.Office.Interop
 Public Interface IProcessImportValueSet
 
     Delegate Sub CreatedCachedUniverseHierarchyInstanceEventHandler(ByVal sender As Object, ByVal cachedUniverseHierarchyInstance As Object)
-    Delegate Sub ObjectFoundEventHandler(ByVal row As Integer, ByVal paredRow As Object)
+    Delegate Sub ObjectFoundEventHandler(ByVal row As Integer, ByVal parsedRow As Object)
     ''' <summary>
     ''' Added, updated and deleted share this handler; the three flags tell which change happened.
     ''' </summary>
     Delegate Sub ObjectModifiedEventHandler(ByVal row As Integer, ByVal parsedRow As Object, ByVal cachedInstance As Object, ByVal wasAdded As Boolean, ByVal wasUpdated As Boolean, ByVal wasDeleted As Boolean)
     Delegate Sub ObjectNameMismatchEventHandler(ByVal row As Integer, ByVal parsedRow As Object, ByVal cachedInstance As Object, ByVal ownerOriginatingFunction As System.Type, ByVal originatingFunctionName As String)
-    Delegate Sub ObjectNotFoundEventHandler(ByVal row As Integer, ByVal paredRow As Object, ByVal ownerOriginatingFunctionName As System.Type, ByVal originatingFunctionName As String)
+    Delegate Sub ObjectNotFoundEventHandler(ByVal row As Integer, ByVal parsedRow As Object, ByVal ownerOriginatingFunctionName As System.Type, ByVal originatingFunctionName As String)
     ''' <summary>
     ''' Reports both the row and the column so the offending cell can be located.
     ''' </summary>
@@ -24,12 +24,12 @@ Public Interface IProcessImportValueSet
     ''' <summary>
     ''' Triggered when an object with identical ipcode and processgroup is not found in cachedUniverse.
     ''' </summary>
-    ''' <param name="paredRow">includes the ipcode and processgroup of originating function/ processGroupDiagramInfo, processgroup scope </param>
+    ''' <param name="parsedRow">includes the ipcode and processgroup of originating function/ processGroupDiagramInfo, processgroup scope </param>
     Event ObjectNotFound As ObjectNotFoundEventHandler
     ''' <summary>
     ''' Triggered when an object with identical ipcode and processgroup is found in cachedUniverse.
     ''' </summary>
-    ''' <param name="paredRow">includes the ipcode and processgroup of originating function/ processGroupDiagramInfo, processgroup scope </param>
+    ''' <param name="parsedRow">includes the ipcode and processgroup of originating function/ processGroupDiagramInfo, processgroup scope </param>
     Event ObjectFound As ObjectFoundEventHandler
 
     Event ObjectAdded As ObjectModifiedEventHandler

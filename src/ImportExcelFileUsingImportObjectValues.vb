@@ -234,15 +234,15 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
     ''' could not find the object referenced.
     ''' </summary>
     ''' <param name="row">The row that is being processed.</param>
-    ''' <param name="paredRow">The parsed values for the row.</param>
+    ''' <param name="parsedRow">The parsed values for the row.</param>
     ''' <param name="ownerOccuranceFunction">The type of the class that called
     ''' the OnProcessGroupFound function</param>
     ''' <param name="occuranceFunctionName">The name of the function that raised
     ''' the event.</param>
     ''' -----------------------------------------------------------------------------
-    Public Sub OnProcessGroupNotFound(ByVal row As Int32, ByVal paredRow As Object, ByVal ownerOccuranceFunction As Type, ByVal occuranceFunctionName As String)
+    Public Sub OnProcessGroupNotFound(ByVal row As Int32, ByVal parsedRow As Object, ByVal ownerOccuranceFunction As Type, ByVal occuranceFunctionName As String)
         ' parsedRow must be a ProcessGroup; any other type throws InvalidCastException here.
-        Dim processGroup As ProcessGroup = CType(paredRow, ProcessGroup)
+        Dim processGroup As ProcessGroup = CType(parsedRow, ProcessGroup)
         Me.addStatisticsForMissingProcessObjectError(row, processGroup.Abbreviation.ColumnIndex, processGroup.Abbreviation.Value, occuranceFunctionName)
     End Sub
     Public Sub OnProcessGroupFound(ByVal row As Int32, ByVal parsedRow As Object)

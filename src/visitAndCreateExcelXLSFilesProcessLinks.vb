@@ -447,15 +447,15 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
         Dim row() As Object
 
-        Dim intermidiateEvents As bpmn.Collections.BPMNIntermediateEvents
+        Dim intermediateEvents As bpmn.Collections.BPMNIntermediateEvents
 
         If GOs.Count > 0 Then
             GOs.sort()
         End If
 
-        intermidiateEvents = GOs.getAllIntermediateEvents
+        intermediateEvents = GOs.getAllIntermediateEvents
 
-        intermidiateEvents.sort()
+        intermediateEvents.sort()
 
         Try
 
@@ -467,7 +467,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
             Dim linkFrom As String
             Dim linkTo As String
 
-            For Each BPMNObject As BPMNGraphicalObject In intermidiateEvents
+            For Each BPMNObject As BPMNGraphicalObject In intermediateEvents
 
                 If BPMNObject.isIntermediateEvent Then
 
@@ -566,29 +566,29 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                         If Not process Is Nothing Then
                                             Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                             intEvents = process.diagram.getAllIntermediateEventsInDiagram
-                                            For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
+                                            For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                                 If Not subProc Is Nothing Then
                                                     If subProc.IPCode = process.diagram.IPCode Then
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = intevalIPCode Then
                                                             found = True
                                                         End If
                                                     End If
                                                 Else
-                                                    Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                    Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
                                                         ' The activity prefix drops the last four characters
                                                         ' of the code, so a 10-character code "abcdefghij"
                                                         ' gives "abcdef". A code shorter than four
                                                         ' characters gives an empty prefix.
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
+                                                        activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
                                                     Else
 
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = intevalIPCode Then
                                                             found = True
                                                         End If
 
@@ -604,9 +604,9 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                 Dim procOrSubProc As processWithoutSubProcessClass = _universe.getProcessOrSubprocessFromIPCode(intEvent.IPCode)
                                                 Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                                 intEvents = procOrSubProc.diagram.getAllIntermediateEventsInDiagram
-                                                For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                    Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                    If intEventIner.IPCode <> "" Then
+                                                For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                    Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                    If intEventInner.IPCode <> "" Then
                                                         If Not subProc Is Nothing Then
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
                                                                 If subProc.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
@@ -615,24 +615,24 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                     ' two "-"-separated parts of the event code, so
                                                                     ' "x-y-z" gives "x-y". A code with no "-" has no
                                                                     ' owning process and is compared whole below.
-                                                                    proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                                    proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                                     If Not proc Is Nothing Then
-                                                                        Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                        Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                         If Not task Is Nothing Then
 
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
+                                                                            activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
                                                                             If activityIPCode = intevalIPCode Then
                                                                                 found = True
                                                                             End If
 
                                                                         Else
-                                                                            If intEventIner.IPCode = intevalIPCode Then
+                                                                            If intEventInner.IPCode = intevalIPCode Then
                                                                                 found = True
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
@@ -641,10 +641,10 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                 ' Only codes longer than five characters are
                                                                 ' shortened and compared here. Shorter codes leave
                                                                 ' found unchanged.
-                                                                If intEventIner.IPCode.Length > 5 Then
+                                                                If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                    If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                    If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
                                                                         If activityIPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
@@ -655,34 +655,34 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
 
-                                                                If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
+                                                                    If intEventInner.IPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
 
                                                             Else
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                                proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
-                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                     If Not task Is Nothing Then
-                                                                        If intEventIner.IPCode.Length > 4 Then
+                                                                        If intEventInner.IPCode.Length > 4 Then
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                            If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                            activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                            If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
                                                                                 If activityIPCode = intevalIPCode Then
                                                                                     found = True
                                                                                 End If
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -702,27 +702,27 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                     If Not subProc Is Nothing Then
                                         Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                         intEvents = subProc.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                        For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                            Dim subProcIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                            If Not subProcIner Is Nothing Then
-                                                If subProcIner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
+                                        For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                            Dim subProcInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                            If Not subProcInner Is Nothing Then
+                                                If subProcInner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
                                                     Dim task As BPMNTask
-                                                    task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                    task = subProcInner.BPMNDiagram.getTaskFromIPCode(intEventInner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
+                                                        activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
                                                     Else
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = intevalIPCode Then
                                                             found = True
                                                         End If
                                                     End If
                                                 End If
                                             Else
-                                                If intEventIner.BPMNDiagram.IPCode = subProc.IPCode Then
-                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                If intEventInner.BPMNDiagram.IPCode = subProc.IPCode Then
+                                                    If intEventInner.IPCode = intevalIPCode Then
                                                         found = True
                                                     End If
                                                 End If
@@ -741,35 +741,35 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                             ' code.
                                             Dim task As BPMNTask = _diagram.getTaskFromIPCode(intEvent.IPCode)
                                             If Not task Is Nothing Then
-                                                Dim subProcIner As BPMNSubProcess = task.isContainedInSubProcess
-                                                If Not subProcIner Is Nothing Then
-                                                    Dim intEventes As bpmn.Collections.BPMNIntermediateEvents = subProcIner.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                                    For Each intEventIner As BPMNIntermediateEvent In intEventes
-                                                        Dim sProcessIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                        If Not sProcessIner Is Nothing Then
-                                                            If sProcessIner.IPCode = subProcIner.IPCode Then
-                                                                If intEventIner.IPCode.Length > 5 Then
+                                                Dim subProcInner As BPMNSubProcess = task.isContainedInSubProcess
+                                                If Not subProcInner Is Nothing Then
+                                                    Dim intEvents As bpmn.Collections.BPMNIntermediateEvents = subProcInner.BPMNDiagram.getAllIntermediateEventsInDiagram
+                                                    For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                        Dim sProcessInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                        If Not sProcessInner Is Nothing Then
+                                                            If sProcessInner.IPCode = subProcInner.IPCode Then
+                                                                If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                     If activityIPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
                                                             End If
                                                         Else
-                                                            If intEventIner.BPMNDiagram.IPCode = subProcIner.IPCode Then
-                                                                If intEventIner.IPCode.Length > 5 Then
+                                                            If intEventInner.BPMNDiagram.IPCode = subProcInner.IPCode Then
+                                                                If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                     If activityIPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -892,15 +892,15 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
         Dim GOs As bpmn.Collections.BPMNGraphicalObjects = subProcess.graphicalObjects
 
-        Dim intermidiateEvents As bpmn.Collections.BPMNIntermediateEvents
+        Dim intermediateEvents As bpmn.Collections.BPMNIntermediateEvents
 
         If GOs.Count > 0 Then
             GOs.sort()
         End If
 
-        intermidiateEvents = GOs.getAllIntermediateEvents
+        intermediateEvents = GOs.getAllIntermediateEvents
 
-        intermidiateEvents.sort()
+        intermediateEvents.sort()
 
         Try
 
@@ -913,7 +913,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
             Dim linkFrom As String
             Dim linkTo As String
 
-            For Each BPMNObject As BPMNGraphicalObject In intermidiateEvents
+            For Each BPMNObject As BPMNGraphicalObject In intermediateEvents
 
                 If BPMNObject.isIntermediateEvent Then
 
@@ -975,25 +975,25 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                         If Not process Is Nothing Then
                                             Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                             intEvents = process.diagram.getAllIntermediateEventsInDiagram
-                                            For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
+                                            For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                                 If Not subProc Is Nothing Then
                                                     If subProc.IPCode = process.diagram.IPCode Then
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = intevalIPCode Then
                                                             found = True
                                                         End If
                                                     End If
                                                 Else
-                                                    Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                    Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
+                                                        activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
                                                     Else
 
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = intevalIPCode Then
                                                             found = True
                                                         End If
 
@@ -1007,40 +1007,40 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                             Dim procOrSubProc As processWithoutSubProcessClass = _universe.getProcessOrSubprocessFromIPCode(intEvent.IPCode)
                                             Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                             intEvents = procOrSubProc.diagram.getAllIntermediateEventsInDiagram
-                                            For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                If intEventIner.IPCode <> "" Then
+                                            For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                If intEventInner.IPCode <> "" Then
                                                     If Not subProc Is Nothing Then
                                                         If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
                                                             If subProc.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                                proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
-                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                     If Not task Is Nothing Then
 
                                                                         Dim activityIPCode As String
-                                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
+                                                                        activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
                                                                         If activityIPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
 
                                                                     Else
-                                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
                                                             End If
                                                         Else
-                                                            If intEventIner.IPCode.Length > 5 Then
+                                                            If intEventInner.IPCode.Length > 5 Then
                                                                 Dim activityIPCode As String
-                                                                activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
                                                                     If activityIPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
@@ -1051,34 +1051,34 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                         If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
 
-                                                            If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
-                                                                If intEventIner.IPCode = intevalIPCode Then
+                                                            If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
+                                                                If intEventInner.IPCode = intevalIPCode Then
                                                                     found = True
                                                                 End If
                                                             End If
 
                                                         Else
                                                             Dim proc As processWithoutSubProcessClass
-                                                            proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                            proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                             If Not proc Is Nothing Then
-                                                                Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                 If Not task Is Nothing Then
-                                                                    If intEventIner.IPCode.Length > 4 Then
+                                                                    If intEventInner.IPCode.Length > 4 Then
                                                                         Dim activityIPCode As String
-                                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                        If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                        activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                        If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
                                                                             If activityIPCode = intevalIPCode Then
                                                                                 found = True
                                                                             End If
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
                                                             Else
-                                                                If intEventIner.IPCode = intevalIPCode Then
+                                                                If intEventInner.IPCode = intevalIPCode Then
                                                                     found = True
                                                                 End If
                                                             End If
@@ -1094,27 +1094,27 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                     If Not subProc Is Nothing Then
                                         Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                         intEvents = subProc.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                        For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                            Dim subProcIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                            If Not subProcIner Is Nothing Then
-                                                If subProcIner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
+                                        For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                            Dim subProcInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                            If Not subProcInner Is Nothing Then
+                                                If subProcInner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
                                                     Dim task As BPMNTask
-                                                    task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                    task = subProcInner.BPMNDiagram.getTaskFromIPCode(intEventInner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
+                                                        activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
                                                         If activityIPCode = intevalIPCode Then
                                                             found = True
                                                         End If
                                                     Else
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = intevalIPCode Then
                                                             found = True
                                                         End If
                                                     End If
                                                 End If
                                             Else
-                                                If intEventIner.BPMNDiagram.IPCode = subProc.IPCode Then
-                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                If intEventInner.BPMNDiagram.IPCode = subProc.IPCode Then
+                                                    If intEventInner.IPCode = intevalIPCode Then
                                                         found = True
                                                     End If
                                                 End If
@@ -1126,35 +1126,35 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                         Else
                                             Dim task As BPMNTask = _diagram.getTaskFromIPCode(intEvent.IPCode)
                                             If Not task Is Nothing Then
-                                                Dim subProcIner As BPMNSubProcess = task.isContainedInSubProcess
-                                                If Not subProcIner Is Nothing Then
-                                                    Dim intEventes As bpmn.Collections.BPMNIntermediateEvents = subProcIner.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                                    For Each intEventIner As BPMNIntermediateEvent In intEventes
-                                                        Dim sProcessIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                        If Not sProcessIner Is Nothing Then
-                                                            If sProcessIner.IPCode = subProcIner.IPCode Then
-                                                                If intEventIner.IPCode.Length > 5 Then
+                                                Dim subProcInner As BPMNSubProcess = task.isContainedInSubProcess
+                                                If Not subProcInner Is Nothing Then
+                                                    Dim intEvents As bpmn.Collections.BPMNIntermediateEvents = subProcInner.BPMNDiagram.getAllIntermediateEventsInDiagram
+                                                    For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                        Dim sProcessInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                        If Not sProcessInner Is Nothing Then
+                                                            If sProcessInner.IPCode = subProcInner.IPCode Then
+                                                                If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                     If activityIPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
                                                             End If
                                                         Else
-                                                            If intEventIner.BPMNDiagram.IPCode = subProcIner.IPCode Then
-                                                                If intEventIner.IPCode.Length > 5 Then
+                                                            If intEventInner.BPMNDiagram.IPCode = subProcInner.IPCode Then
+                                                                If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                     If activityIPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1261,24 +1261,24 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                             If Not process Is Nothing Then
                                                 Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                                 intEvents = process.diagram.getAllIntermediateEventsInDiagram
-                                                For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                    Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
+                                                For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                    Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                                     If Not subProc Is Nothing Then
                                                         If subProc.IPCode = process.diagram.IPCode Then
-                                                            If intEventIner.IPCode = intevalIPCode Then
+                                                            If intEventInner.IPCode = intevalIPCode Then
                                                                 found = True
                                                             End If
                                                         End If
                                                     Else
-                                                        Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                        Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                         If Not task Is Nothing Then
                                                             Dim activityIPCode As String
-                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
+                                                            activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
                                                             If activityIPCode = intevalIPCode Then
                                                                 found = True
                                                             End If
                                                         Else
-                                                            If intEventIner.IPCode = intevalIPCode Then
+                                                            If intEventInner.IPCode = intevalIPCode Then
                                                                 found = True
                                                             End If
                                                         End If
@@ -1288,40 +1288,40 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                 Dim procOrSubProc As processWithoutSubProcessClass = _universe.getProcessOrSubprocessFromIPCode(intEvent.IPCode)
                                                 Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                                 intEvents = procOrSubProc.diagram.getAllIntermediateEventsInDiagram
-                                                For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                    Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                    If intEventIner.IPCode <> "" Then
+                                                For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                    Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                    If intEventInner.IPCode <> "" Then
                                                         If Not subProc Is Nothing Then
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
                                                                 If subProc.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
                                                                     Dim proc As processWithoutSubProcessClass
-                                                                    proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                                    proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                                     If Not proc Is Nothing Then
-                                                                        Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                        Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                         If Not task Is Nothing Then
 
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
+                                                                            activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
                                                                             If activityIPCode = intevalIPCode Then
                                                                                 found = True
                                                                             End If
 
                                                                         Else
-                                                                            If intEventIner.IPCode = intevalIPCode Then
+                                                                            If intEventInner.IPCode = intevalIPCode Then
                                                                                 found = True
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 End If
                                                             Else
-                                                                If intEventIner.IPCode.Length > 4 Then
+                                                                If intEventInner.IPCode.Length > 4 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                    If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                    If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
                                                                         If activityIPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
@@ -1332,34 +1332,34 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
 
-                                                                If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
+                                                                    If intEventInner.IPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
 
                                                             Else
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                                proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
-                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                     If Not task Is Nothing Then
-                                                                        If intEventIner.IPCode.Length > 4 Then
+                                                                        If intEventInner.IPCode.Length > 4 Then
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                            If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                            activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                            If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
                                                                                 If activityIPCode = intevalIPCode Then
                                                                                     found = True
                                                                                 End If
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = intevalIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1375,27 +1375,27 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                         If Not subProc Is Nothing Then
                                             Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                             intEvents = subProc.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                            For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                Dim subProcIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                If Not subProcIner Is Nothing Then
-                                                    If subProcIner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
+                                            For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                Dim subProcInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                If Not subProcInner Is Nothing Then
+                                                    If subProcInner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
                                                         Dim task As BPMNTask
-                                                        task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                        task = subProcInner.BPMNDiagram.getTaskFromIPCode(intEventInner.IPCode)
                                                         If Not task Is Nothing Then
                                                             Dim activityIPCode As String
-                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
+                                                            activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
                                                             If activityIPCode = intevalIPCode Then
                                                                 found = True
                                                             End If
                                                         Else
-                                                            If intEventIner.IPCode = intevalIPCode Then
+                                                            If intEventInner.IPCode = intevalIPCode Then
                                                                 found = True
                                                             End If
                                                         End If
                                                     End If
                                                 Else
-                                                    If intEventIner.BPMNDiagram.IPCode = subProc.IPCode Then
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                    If intEventInner.BPMNDiagram.IPCode = subProc.IPCode Then
+                                                        If intEventInner.IPCode = intevalIPCode Then
                                                             found = True
                                                         End If
                                                     End If
@@ -1409,28 +1409,28 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                             Else
                                                 Dim task As BPMNTask = _diagram.getTaskFromIPCode(intEvent.IPCode)
                                                 If Not task Is Nothing Then
-                                                    Dim subProcIner As BPMNSubProcess = task.isContainedInSubProcess
-                                                    If Not subProcIner Is Nothing Then
-                                                        Dim intEventes As bpmn.Collections.BPMNIntermediateEvents = subProcIner.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                                        For Each intEventIner As BPMNIntermediateEvent In intEventes
-                                                            Dim sProcessIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                            If Not sProcessIner Is Nothing Then
-                                                                If sProcessIner.IPCode = subProcIner.IPCode Then
+                                                    Dim subProcInner As BPMNSubProcess = task.isContainedInSubProcess
+                                                    If Not subProcInner Is Nothing Then
+                                                        Dim intEvents As bpmn.Collections.BPMNIntermediateEvents = subProcInner.BPMNDiagram.getAllIntermediateEventsInDiagram
+                                                        For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                            Dim sProcessInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                            If Not sProcessInner Is Nothing Then
+                                                                If sProcessInner.IPCode = subProcInner.IPCode Then
                                                                     ' Here codes longer than four characters are
                                                                     ' shortened. Shorter ones are not compared.
-                                                                    If intEventIner.IPCode.Length > 4 Then
+                                                                    If intEventInner.IPCode.Length > 4 Then
                                                                         Dim activityIPCode As String
-                                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                        activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                         If activityIPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 End If
                                                             Else
-                                                                If intEventIner.BPMNDiagram.IPCode = subProcIner.IPCode Then
-                                                                    If intEventIner.IPCode.Length > 4 Then
+                                                                If intEventInner.BPMNDiagram.IPCode = subProcInner.IPCode Then
+                                                                    If intEventInner.IPCode.Length > 4 Then
                                                                         Dim activityIPCode As String
-                                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
+                                                                        activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                         If activityIPCode = intevalIPCode Then
                                                                             found = True
                                                                         End If

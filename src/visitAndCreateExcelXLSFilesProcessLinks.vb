@@ -139,9 +139,9 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
             ' AutoFit runs after createHeader has set WrapText and font on all cells, so row
             ' heights follow the wrapped text.
-            Dim temp0 As Excel.Range = _worksheet.Rows
-            temp0.AutoFit()
-            generalExcelFunctions.NAR(temp0)
+            Dim rows As Excel.Range = _worksheet.Rows
+            rows.AutoFit()
+            generalExcelFunctions.NAR(rows)
 
         End If
 
@@ -223,9 +223,9 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
             generalExcelFunctions.changePageSetup(_worksheet)
 
-            Dim temp0 As Excel.Range = _worksheet.Rows
-            temp0.AutoFit()
-            generalExcelFunctions.NAR(temp0)
+            Dim rows As Excel.Range = _worksheet.Rows
+            rows.AutoFit()
+            generalExcelFunctions.NAR(rows)
 
         End If
 
@@ -400,8 +400,8 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
         mainObj(0) = bpmndiag.IPCode
         mainObj(1) = bpmndiag.name
 
-        Dim inluObjects As bpmn.Collections.BPMNIntermediateEvents
-        inluObjects = bpmndiag.getAllIntermediateEventsInDiagram
+        Dim intermediateEvents As bpmn.Collections.BPMNIntermediateEvents
+        intermediateEvents = bpmndiag.getAllIntermediateEventsInDiagram
 
         Dim numberOfColumns As Integer = 6
 
@@ -538,16 +538,16 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                 ' gives Yes.
                                 Dim found As Boolean = False
 
-                                ' intevalIPCode is where this event itself sits: the code of
+                                ' eventContainerIPCode is where this event itself sits: the code of
                                 ' its enclosing subprocess, or the diagram code when it lies
                                 ' directly in a process. The search below looks in the linked
                                 ' target for an event whose code, or its activity prefix,
                                 ' equals this value, meaning a link pointing back.
-                                Dim intevalIPCode As String
+                                Dim eventContainerIPCode As String
                                 If intEvent.isContainedInProcess Is Nothing Then
-                                    intevalIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
+                                    eventContainerIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
                                 Else
-                                    intevalIPCode = intEvent.BPMNDiagram.IPCode
+                                    eventContainerIPCode = intEvent.BPMNDiagram.IPCode
                                 End If
 
                                 ' Universe mode resolves the link target anywhere in the
@@ -570,7 +570,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                 Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                                 If Not subProc Is Nothing Then
                                                     If subProc.IPCode = process.diagram.IPCode Then
-                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     End If
@@ -583,12 +583,12 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         ' gives "abcdef". A code shorter than four
                                                         ' characters gives an empty prefix.
                                                         activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
-                                                        If activityIPCode = intevalIPCode Then
+                                                        If activityIPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     Else
 
-                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
 
@@ -622,17 +622,17 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                                             Dim activityIPCode As String
                                                                             activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
-                                                                            If activityIPCode = intevalIPCode Then
+                                                                            If activityIPCode = eventContainerIPCode Then
                                                                                 found = True
                                                                             End If
 
                                                                         Else
-                                                                            If intEventInner.IPCode = intevalIPCode Then
+                                                                            If intEventInner.IPCode = eventContainerIPCode Then
                                                                                 found = True
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
@@ -645,7 +645,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                     Dim activityIPCode As String
                                                                     activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                     If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                        If activityIPCode = intevalIPCode Then
+                                                                        If activityIPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
@@ -656,7 +656,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
 
                                                                 If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
-                                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -671,18 +671,18 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                             Dim activityIPCode As String
                                                                             activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                             If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                                If activityIPCode = intevalIPCode Then
+                                                                                If activityIPCode = eventContainerIPCode Then
                                                                                     found = True
                                                                                 End If
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -711,18 +711,18 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
                                                         activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
-                                                        If activityIPCode = intevalIPCode Then
+                                                        If activityIPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     Else
-                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     End If
                                                 End If
                                             Else
                                                 If intEventInner.BPMNDiagram.IPCode = subProc.IPCode Then
-                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                         found = True
                                                     End If
                                                 End If
@@ -751,11 +751,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                 If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
                                                                     activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
-                                                                    If activityIPCode = intevalIPCode Then
+                                                                    If activityIPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -765,11 +765,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                 If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
                                                                     activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
-                                                                    If activityIPCode = intevalIPCode Then
+                                                                    If activityIPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -905,7 +905,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
         Try
 
             Dim intEvent As BPMNIntermediateEvent
-            Dim intEventNeeded As BPMNSubProcess
+            Dim containingSubProc As BPMNSubProcess
 
             Dim beginningIntEventPosition As Integer
             Dim intEventNeededLastPosition As Integer
@@ -963,11 +963,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                 Dim found As Boolean = False
 
-                                Dim intevalIPCode As String
+                                Dim eventContainerIPCode As String
                                 If intEvent.isContainedInProcess Is Nothing Then
-                                    intevalIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
+                                    eventContainerIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
                                 Else
-                                    intevalIPCode = intEvent.BPMNDiagram.IPCode
+                                    eventContainerIPCode = intEvent.BPMNDiagram.IPCode
                                 End If
                                 If isUniverse Then
                                     If _universe.IPCodeExists(intEvent.IPCode) Then
@@ -979,7 +979,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                 Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                                 If Not subProc Is Nothing Then
                                                     If subProc.IPCode = process.diagram.IPCode Then
-                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     End If
@@ -988,12 +988,12 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
                                                         activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
-                                                        If activityIPCode = intevalIPCode Then
+                                                        If activityIPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     Else
 
-                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
 
@@ -1021,17 +1021,17 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                                         Dim activityIPCode As String
                                                                         activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
-                                                                        If activityIPCode = intevalIPCode Then
+                                                                        If activityIPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
 
                                                                     Else
-                                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1041,7 +1041,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                 Dim activityIPCode As String
                                                                 activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                 If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                    If activityIPCode = intevalIPCode Then
+                                                                    If activityIPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1052,7 +1052,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
 
                                                             If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
-                                                                If intEventInner.IPCode = intevalIPCode Then
+                                                                If intEventInner.IPCode = eventContainerIPCode Then
                                                                     found = True
                                                                 End If
                                                             End If
@@ -1067,18 +1067,18 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                         Dim activityIPCode As String
                                                                         activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                         If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                            If activityIPCode = intevalIPCode Then
+                                                                            If activityIPCode = eventContainerIPCode Then
                                                                                 found = True
                                                                             End If
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
                                                             Else
-                                                                If intEventInner.IPCode = intevalIPCode Then
+                                                                If intEventInner.IPCode = eventContainerIPCode Then
                                                                     found = True
                                                                 End If
                                                             End If
@@ -1103,18 +1103,18 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
                                                         activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
-                                                        If activityIPCode = intevalIPCode Then
+                                                        If activityIPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     Else
-                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     End If
                                                 End If
                                             Else
                                                 If intEventInner.BPMNDiagram.IPCode = subProc.IPCode Then
-                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                         found = True
                                                     End If
                                                 End If
@@ -1136,11 +1136,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                 If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
                                                                     activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
-                                                                    If activityIPCode = intevalIPCode Then
+                                                                    If activityIPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1150,11 +1150,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                 If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
                                                                     activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
-                                                                    If activityIPCode = intevalIPCode Then
+                                                                    If activityIPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1196,25 +1196,25 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                             ' chain may hold at most d-2 subprocesses because the link block
                             ' starts at 2*(d-1). A longer chain writes over the In/Out and
                             ' link columns.
-                            intEventNeeded = BPMNObject.isContainedInSubProcess
+                            containingSubProc = BPMNObject.isContainedInSubProcess
                             Dim subProcesses As New ArrayList
-                            While Not intEventNeeded Is Nothing
-                                subProcesses.Add(intEventNeeded)
-                                intEventNeeded = intEventNeeded.isContainedInSubProcess
+                            While Not containingSubProc Is Nothing
+                                subProcesses.Add(containingSubProc)
+                                containingSubProc = containingSubProc.isContainedInSubProcess
                             End While
                             subProcesses.Reverse()
 
                             ' The link columns and the whole reciprocity search are repeated
-                            ' on every pass, and none of that reads peSuProc. Each pass
+                            ' on every pass, and none of that reads enclosingSubProc. Each pass
                             ' therefore writes the same link values, and only the subprocess
                             ' pair moves two columns on.
-                            For Each peSuProc As BPMNSubProcess In subProcesses
+                            For Each enclosingSubProc As BPMNSubProcess In subProcesses
 
                                 If BPMNObject.isIntermediateEvent Then
 
-                                    row.SetValue(peSuProc.IPCode, beginningIntEventPosition)
+                                    row.SetValue(enclosingSubProc.IPCode, beginningIntEventPosition)
                                     beginningIntEventPosition += 1
-                                    row.SetValue(peSuProc.name, beginningIntEventPosition)
+                                    row.SetValue(enclosingSubProc.name, beginningIntEventPosition)
                                     beginningIntEventPosition += 1
                                     ' Fixed link-block position, independent of how many
                                     ' subprocess pairs were written.
@@ -1240,16 +1240,16 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                     Dim found As Boolean = False
 
-                                    Dim intevalIPCode As String
+                                    Dim eventContainerIPCode As String
                                     If intEvent.isContainedInProcess Is Nothing Then
-                                        intevalIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
+                                        eventContainerIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
                                     Else
                                         ' In this nested branch, an event that has a
                                         ' containing process takes its own code from that
                                         ' process's id(). The top-level branches use the
                                         ' diagram IPCode instead. Every comparison below is
                                         ' made against this string.
-                                        intevalIPCode = intEvent.isContainedInProcess.id()
+                                        eventContainerIPCode = intEvent.isContainedInProcess.id()
                                     End If
 
                                     ' The same universe-wide search as in
@@ -1265,7 +1265,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                     Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                                     If Not subProc Is Nothing Then
                                                         If subProc.IPCode = process.diagram.IPCode Then
-                                                            If intEventInner.IPCode = intevalIPCode Then
+                                                            If intEventInner.IPCode = eventContainerIPCode Then
                                                                 found = True
                                                             End If
                                                         End If
@@ -1274,11 +1274,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         If Not task Is Nothing Then
                                                             Dim activityIPCode As String
                                                             activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
-                                                            If activityIPCode = intevalIPCode Then
+                                                            If activityIPCode = eventContainerIPCode Then
                                                                 found = True
                                                             End If
                                                         Else
-                                                            If intEventInner.IPCode = intevalIPCode Then
+                                                            If intEventInner.IPCode = eventContainerIPCode Then
                                                                 found = True
                                                             End If
                                                         End If
@@ -1302,17 +1302,17 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                                             Dim activityIPCode As String
                                                                             activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
-                                                                            If activityIPCode = intevalIPCode Then
+                                                                            If activityIPCode = eventContainerIPCode Then
                                                                                 found = True
                                                                             End If
 
                                                                         Else
-                                                                            If intEventInner.IPCode = intevalIPCode Then
+                                                                            If intEventInner.IPCode = eventContainerIPCode Then
                                                                                 found = True
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
@@ -1322,7 +1322,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                     Dim activityIPCode As String
                                                                     activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                     If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                        If activityIPCode = intevalIPCode Then
+                                                                        If activityIPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
@@ -1333,7 +1333,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
 
                                                                 If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
-                                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1348,18 +1348,18 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                             Dim activityIPCode As String
                                                                             activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
                                                                             If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                                If activityIPCode = intevalIPCode Then
+                                                                                If activityIPCode = eventContainerIPCode Then
                                                                                     found = True
                                                                                 End If
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventInner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1384,18 +1384,18 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                         If Not task Is Nothing Then
                                                             Dim activityIPCode As String
                                                             activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
-                                                            If activityIPCode = intevalIPCode Then
+                                                            If activityIPCode = eventContainerIPCode Then
                                                                 found = True
                                                             End If
                                                         Else
-                                                            If intEventInner.IPCode = intevalIPCode Then
+                                                            If intEventInner.IPCode = eventContainerIPCode Then
                                                                 found = True
                                                             End If
                                                         End If
                                                     End If
                                                 Else
                                                     If intEventInner.BPMNDiagram.IPCode = subProc.IPCode Then
-                                                        If intEventInner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     End If
@@ -1421,7 +1421,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                     If intEventInner.IPCode.Length > 4 Then
                                                                         Dim activityIPCode As String
                                                                         activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
-                                                                        If activityIPCode = intevalIPCode Then
+                                                                        If activityIPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
@@ -1431,7 +1431,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                     If intEventInner.IPCode.Length > 4 Then
                                                                         Dim activityIPCode As String
                                                                         activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
-                                                                        If activityIPCode = intevalIPCode Then
+                                                                        If activityIPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If

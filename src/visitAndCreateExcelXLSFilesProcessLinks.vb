@@ -515,11 +515,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                 ' An event with entries in postSet is labelled "In" and one
                                 ' with entries in preSet "Out". Both give "In Out", and
                                 ' neither leaves the cell empty.
-                                If CType(intEvent, BPMN.BPMNFlowObject).postSetConnectedBySequenceFlows.Count > 0 Then
+                                If intEvent.postSetConnectedBySequenceFlows.Count > 0 Then
                                     inOrOut = "In"
                                 End If
 
-                                If CType(intEvent, BPMN.BPMNFlowObject).preSetConnectedBySequenceFlows.Count > 0 Then
+                                If intEvent.preSetConnectedBySequenceFlows.Count > 0 Then
                                     If inOrOut <> "" Then
                                         inOrOut = inOrOut & " "
                                     End If
@@ -545,7 +545,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                 ' equals this value, meaning a link pointing back.
                                 Dim eventContainerIPCode As String
                                 If intEvent.isContainedInProcess Is Nothing Then
-                                    eventContainerIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
+                                    eventContainerIPCode = intEvent.isContainedInSubProcess.IPCode
                                 Else
                                     eventContainerIPCode = intEvent.BPMNDiagram.IPCode
                                 End If
@@ -705,7 +705,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                         For Each intEventInner As BPMNIntermediateEvent In intEvents
                                             Dim subProcInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                             If Not subProcInner Is Nothing Then
-                                                If subProcInner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
+                                                If subProcInner.IPCode = subProc.IPCode Then
                                                     Dim task As BPMNTask
                                                     task = subProcInner.BPMNDiagram.getTaskFromIPCode(intEventInner.IPCode)
                                                     If Not task Is Nothing Then
@@ -944,11 +944,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                 ' Same link-block position as in addRowsForSubProcess.
                                 intEventNeededLastPosition = (_maxHierarchyDepth - 1) * 2 + 5
                                 Dim inOrOut As String = ""
-                                If CType(intEvent, BPMN.BPMNFlowObject).postSetConnectedBySequenceFlows.Count > 0 Then
+                                If intEvent.postSetConnectedBySequenceFlows.Count > 0 Then
                                     inOrOut = "In"
                                 End If
 
-                                If CType(intEvent, BPMN.BPMNFlowObject).preSetConnectedBySequenceFlows.Count > 0 Then
+                                If intEvent.preSetConnectedBySequenceFlows.Count > 0 Then
                                     If inOrOut <> "" Then
                                         inOrOut = inOrOut & " "
                                     End If
@@ -965,7 +965,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                 Dim eventContainerIPCode As String
                                 If intEvent.isContainedInProcess Is Nothing Then
-                                    eventContainerIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
+                                    eventContainerIPCode = intEvent.isContainedInSubProcess.IPCode
                                 Else
                                     eventContainerIPCode = intEvent.BPMNDiagram.IPCode
                                 End If
@@ -1097,7 +1097,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                         For Each intEventInner As BPMNIntermediateEvent In intEvents
                                             Dim subProcInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                             If Not subProcInner Is Nothing Then
-                                                If subProcInner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
+                                                If subProcInner.IPCode = subProc.IPCode Then
                                                     Dim task As BPMNTask
                                                     task = subProcInner.BPMNDiagram.getTaskFromIPCode(intEventInner.IPCode)
                                                     If Not task Is Nothing Then
@@ -1220,11 +1220,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                     ' subprocess pairs were written.
                                     intEventNeededLastPosition = (_maxHierarchyDepth - 1) * 2 + 5
                                     Dim inOrOut As String = ""
-                                    If CType(intEvent, BPMN.BPMNFlowObject).postSetConnectedBySequenceFlows.Count > 0 Then
+                                    If intEvent.postSetConnectedBySequenceFlows.Count > 0 Then
                                         inOrOut = "In"
                                     End If
 
-                                    If CType(intEvent, BPMN.BPMNFlowObject).preSetConnectedBySequenceFlows.Count > 0 Then
+                                    If intEvent.preSetConnectedBySequenceFlows.Count > 0 Then
                                         If inOrOut <> "" Then
                                             inOrOut = inOrOut & " "
                                         End If
@@ -1242,7 +1242,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                     Dim eventContainerIPCode As String
                                     If intEvent.isContainedInProcess Is Nothing Then
-                                        eventContainerIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
+                                        eventContainerIPCode = intEvent.isContainedInSubProcess.IPCode
                                     Else
                                         ' In this nested branch, an event that has a
                                         ' containing process takes its own code from that
@@ -1378,7 +1378,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                             For Each intEventInner As BPMNIntermediateEvent In intEvents
                                                 Dim subProcInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                                 If Not subProcInner Is Nothing Then
-                                                    If subProcInner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
+                                                    If subProcInner.IPCode = subProc.IPCode Then
                                                         Dim task As BPMNTask
                                                         task = subProcInner.BPMNDiagram.getTaskFromIPCode(intEventInner.IPCode)
                                                         If Not task Is Nothing Then

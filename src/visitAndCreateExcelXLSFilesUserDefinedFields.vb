@@ -93,7 +93,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         _workbook = excelWorkbooks.Add(XlWBATemplate.xlWBATWorksheet)
 
         ' Starts False so the first pass reuses the existing sheet. Every later pass appends one.
-        Dim isFirstTime As Boolean = False
+        Dim firstSheetUsed As Boolean = False
         Dim numberOfRuns As Integer
         If _selectedProcessType = "" And _selectedFunctionName = "" Then
             ' The estimate counts diagramParsed raises. Each process raises it once on each of the
@@ -121,7 +121,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
         For Each currentWorksheetName As String In WorksheetList
             ' The case branches below override this per sheet.
             _currentRowNumber = 1
-            If isFirstTime Then
+            If firstSheetUsed Then
                 Dim sheets As Sheets = _workbook.Sheets
                 Dim currentCount As Integer = sheets.Count
                 Dim lastSheet As Worksheet = CType(sheets.Item(currentCount), Worksheet)
@@ -136,7 +136,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                 generalExcelFunctions.NAR(sheets)
             End If
 
-            isFirstTime = True
+            firstSheetUsed = True
 
             ' The first pass gets the workbook's only sheet. Later passes get the sheet just
             ' added.
@@ -277,7 +277,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
 
         _workbook = excelWorkbooks.Add(XlWBATemplate.xlWBATWorksheet)
 
-        Dim isFirstTime As Boolean = False
+        Dim firstSheetUsed As Boolean = False
         ' One process raises diagramParsed once on each of the five sheets, so the bar maximum is
         ' exactly 5.
         Dim numberOfRuns As Integer = 5
@@ -294,7 +294,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
             _currentRowNumber = 1
             ' Same sheet handling as in visitUniverse: the first pass reuses the only sheet, and
             ' later passes append one at the end.
-            If isFirstTime Then
+            If firstSheetUsed Then
                 Dim sheets As Sheets = _workbook.Sheets
                 Dim currentCount As Integer = sheets.Count
                 Dim lastSheet As Worksheet = CType(sheets.Item(currentCount), Worksheet)
@@ -306,7 +306,7 @@ Public Class visitAndCreateExcelXLSFilesUserDefinedFields
                 generalExcelFunctions.NAR(sheets)
             End If
 
-            isFirstTime = True
+            firstSheetUsed = True
 
             _worksheet = CType(_workbook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet)
 

@@ -139,9 +139,9 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
             ' AutoFit runs after createHeader has set WrapText and font on all cells, so row
             ' heights follow the wrapped text.
-            Dim temp0 As Excel.Range = _worksheet.Rows
-            temp0.AutoFit()
-            generalExcelFunctions.NAR(temp0)
+            Dim rows As Excel.Range = _worksheet.Rows
+            rows.AutoFit()
+            generalExcelFunctions.NAR(rows)
 
         End If
 
@@ -223,9 +223,9 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
             generalExcelFunctions.changePageSetup(_worksheet)
 
-            Dim temp0 As Excel.Range = _worksheet.Rows
-            temp0.AutoFit()
-            generalExcelFunctions.NAR(temp0)
+            Dim rows As Excel.Range = _worksheet.Rows
+            rows.AutoFit()
+            generalExcelFunctions.NAR(rows)
 
         End If
 
@@ -400,8 +400,8 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
         mainObj(0) = bpmndiag.IPCode
         mainObj(1) = bpmndiag.name
 
-        Dim inluObjects As bpmn.Collections.BPMNIntermediateEvents
-        inluObjects = bpmndiag.getAllIntermediateEventsInDiagram
+        Dim intermediateEvents As bpmn.Collections.BPMNIntermediateEvents
+        intermediateEvents = bpmndiag.getAllIntermediateEventsInDiagram
 
         Dim numberOfColumns As Integer = 6
 
@@ -447,15 +447,15 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
         Dim row() As Object
 
-        Dim intermidiateEvents As bpmn.Collections.BPMNIntermediateEvents
+        Dim intermediateEvents As bpmn.Collections.BPMNIntermediateEvents
 
         If GOs.Count > 0 Then
             GOs.sort()
         End If
 
-        intermidiateEvents = GOs.getAllIntermediateEvents
+        intermediateEvents = GOs.getAllIntermediateEvents
 
-        intermidiateEvents.sort()
+        intermediateEvents.sort()
 
         Try
 
@@ -467,7 +467,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
             Dim linkFrom As String
             Dim linkTo As String
 
-            For Each BPMNObject As BPMNGraphicalObject In intermidiateEvents
+            For Each BPMNObject As BPMNGraphicalObject In intermediateEvents
 
                 If BPMNObject.isIntermediateEvent Then
 
@@ -515,11 +515,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                 ' An event with entries in postSet is labelled "In" and one
                                 ' with entries in preSet "Out". Both give "In Out", and
                                 ' neither leaves the cell empty.
-                                If CType(intEvent, BPMN.BPMNFlowObject).postSetConnectedBySequenceFlows.Count > 0 Then
+                                If intEvent.postSetConnectedBySequenceFlows.Count > 0 Then
                                     inOrOut = "In"
                                 End If
 
-                                If CType(intEvent, BPMN.BPMNFlowObject).preSetConnectedBySequenceFlows.Count > 0 Then
+                                If intEvent.preSetConnectedBySequenceFlows.Count > 0 Then
                                     If inOrOut <> "" Then
                                         inOrOut = inOrOut & " "
                                     End If
@@ -538,16 +538,16 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                 ' gives Yes.
                                 Dim found As Boolean = False
 
-                                ' intevalIPCode is where this event itself sits: the code of
+                                ' eventContainerIPCode is where this event itself sits: the code of
                                 ' its enclosing subprocess, or the diagram code when it lies
                                 ' directly in a process. The search below looks in the linked
                                 ' target for an event whose code, or its activity prefix,
                                 ' equals this value, meaning a link pointing back.
-                                Dim intevalIPCode As String
+                                Dim eventContainerIPCode As String
                                 If intEvent.isContainedInProcess Is Nothing Then
-                                    intevalIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
+                                    eventContainerIPCode = intEvent.isContainedInSubProcess.IPCode
                                 Else
-                                    intevalIPCode = intEvent.BPMNDiagram.IPCode
+                                    eventContainerIPCode = intEvent.BPMNDiagram.IPCode
                                 End If
 
                                 ' Universe mode resolves the link target anywhere in the
@@ -566,29 +566,29 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                         If Not process Is Nothing Then
                                             Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                             intEvents = process.diagram.getAllIntermediateEventsInDiagram
-                                            For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
+                                            For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                                 If Not subProc Is Nothing Then
                                                     If subProc.IPCode = process.diagram.IPCode Then
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     End If
                                                 Else
-                                                    Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                    Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
                                                         ' The activity prefix drops the last four characters
                                                         ' of the code, so a 10-character code "abcdefghij"
                                                         ' gives "abcdef". A code shorter than four
                                                         ' characters gives an empty prefix.
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
-                                                        If activityIPCode = intevalIPCode Then
+                                                        activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
+                                                        If activityIPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     Else
 
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
 
@@ -604,9 +604,9 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                 Dim procOrSubProc As processWithoutSubProcessClass = _universe.getProcessOrSubprocessFromIPCode(intEvent.IPCode)
                                                 Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                                 intEvents = procOrSubProc.diagram.getAllIntermediateEventsInDiagram
-                                                For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                    Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                    If intEventIner.IPCode <> "" Then
+                                                For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                    Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                    If intEventInner.IPCode <> "" Then
                                                         If Not subProc Is Nothing Then
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
                                                                 If subProc.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
@@ -615,24 +615,24 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                     ' two "-"-separated parts of the event code, so
                                                                     ' "x-y-z" gives "x-y". A code with no "-" has no
                                                                     ' owning process and is compared whole below.
-                                                                    proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                                    proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                                     If Not proc Is Nothing Then
-                                                                        Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                        Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                         If Not task Is Nothing Then
 
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
-                                                                            If activityIPCode = intevalIPCode Then
+                                                                            activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
+                                                                            If activityIPCode = eventContainerIPCode Then
                                                                                 found = True
                                                                             End If
 
                                                                         Else
-                                                                            If intEventIner.IPCode = intevalIPCode Then
+                                                                            If intEventInner.IPCode = eventContainerIPCode Then
                                                                                 found = True
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
@@ -641,11 +641,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                                 ' Only codes longer than five characters are
                                                                 ' shortened and compared here. Shorter codes leave
                                                                 ' found unchanged.
-                                                                If intEventIner.IPCode.Length > 5 Then
+                                                                If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                    If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                        If activityIPCode = intevalIPCode Then
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                    If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                        If activityIPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
@@ -655,34 +655,34 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
 
-                                                                If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
 
                                                             Else
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                                proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
-                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                     If Not task Is Nothing Then
-                                                                        If intEventIner.IPCode.Length > 4 Then
+                                                                        If intEventInner.IPCode.Length > 4 Then
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                            If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                                If activityIPCode = intevalIPCode Then
+                                                                            activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                            If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                                If activityIPCode = eventContainerIPCode Then
                                                                                     found = True
                                                                                 End If
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -702,27 +702,27 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                     If Not subProc Is Nothing Then
                                         Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                         intEvents = subProc.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                        For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                            Dim subProcIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                            If Not subProcIner Is Nothing Then
-                                                If subProcIner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
+                                        For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                            Dim subProcInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                            If Not subProcInner Is Nothing Then
+                                                If subProcInner.IPCode = subProc.IPCode Then
                                                     Dim task As BPMNTask
-                                                    task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                    task = subProcInner.BPMNDiagram.getTaskFromIPCode(intEventInner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
-                                                        If activityIPCode = intevalIPCode Then
+                                                        activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
+                                                        If activityIPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     Else
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     End If
                                                 End If
                                             Else
-                                                If intEventIner.BPMNDiagram.IPCode = subProc.IPCode Then
-                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                If intEventInner.BPMNDiagram.IPCode = subProc.IPCode Then
+                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                         found = True
                                                     End If
                                                 End If
@@ -741,35 +741,35 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                             ' code.
                                             Dim task As BPMNTask = _diagram.getTaskFromIPCode(intEvent.IPCode)
                                             If Not task Is Nothing Then
-                                                Dim subProcIner As BPMNSubProcess = task.isContainedInSubProcess
-                                                If Not subProcIner Is Nothing Then
-                                                    Dim intEventes As bpmn.Collections.BPMNIntermediateEvents = subProcIner.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                                    For Each intEventIner As BPMNIntermediateEvent In intEventes
-                                                        Dim sProcessIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                        If Not sProcessIner Is Nothing Then
-                                                            If sProcessIner.IPCode = subProcIner.IPCode Then
-                                                                If intEventIner.IPCode.Length > 5 Then
+                                                Dim subProcInner As BPMNSubProcess = task.isContainedInSubProcess
+                                                If Not subProcInner Is Nothing Then
+                                                    Dim intEvents As bpmn.Collections.BPMNIntermediateEvents = subProcInner.BPMNDiagram.getAllIntermediateEventsInDiagram
+                                                    For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                        Dim sProcessInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                        If Not sProcessInner Is Nothing Then
+                                                            If sProcessInner.IPCode = subProcInner.IPCode Then
+                                                                If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                    If activityIPCode = intevalIPCode Then
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                    If activityIPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
                                                             End If
                                                         Else
-                                                            If intEventIner.BPMNDiagram.IPCode = subProcIner.IPCode Then
-                                                                If intEventIner.IPCode.Length > 5 Then
+                                                            If intEventInner.BPMNDiagram.IPCode = subProcInner.IPCode Then
+                                                                If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                    If activityIPCode = intevalIPCode Then
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                    If activityIPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -892,20 +892,20 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
         Dim GOs As bpmn.Collections.BPMNGraphicalObjects = subProcess.graphicalObjects
 
-        Dim intermidiateEvents As bpmn.Collections.BPMNIntermediateEvents
+        Dim intermediateEvents As bpmn.Collections.BPMNIntermediateEvents
 
         If GOs.Count > 0 Then
             GOs.sort()
         End If
 
-        intermidiateEvents = GOs.getAllIntermediateEvents
+        intermediateEvents = GOs.getAllIntermediateEvents
 
-        intermidiateEvents.sort()
+        intermediateEvents.sort()
 
         Try
 
             Dim intEvent As BPMNIntermediateEvent
-            Dim intEventNeeded As BPMNSubProcess
+            Dim containingSubProc As BPMNSubProcess
 
             Dim beginningIntEventPosition As Integer
             Dim intEventNeededLastPosition As Integer
@@ -913,7 +913,7 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
             Dim linkFrom As String
             Dim linkTo As String
 
-            For Each BPMNObject As BPMNGraphicalObject In intermidiateEvents
+            For Each BPMNObject As BPMNGraphicalObject In intermediateEvents
 
                 If BPMNObject.isIntermediateEvent Then
 
@@ -944,11 +944,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                 ' Same link-block position as in addRowsForSubProcess.
                                 intEventNeededLastPosition = (_maxHierarchyDepth - 1) * 2 + 5
                                 Dim inOrOut As String = ""
-                                If CType(intEvent, BPMN.BPMNFlowObject).postSetConnectedBySequenceFlows.Count > 0 Then
+                                If intEvent.postSetConnectedBySequenceFlows.Count > 0 Then
                                     inOrOut = "In"
                                 End If
 
-                                If CType(intEvent, BPMN.BPMNFlowObject).preSetConnectedBySequenceFlows.Count > 0 Then
+                                If intEvent.preSetConnectedBySequenceFlows.Count > 0 Then
                                     If inOrOut <> "" Then
                                         inOrOut = inOrOut & " "
                                     End If
@@ -963,11 +963,11 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                 Dim found As Boolean = False
 
-                                Dim intevalIPCode As String
+                                Dim eventContainerIPCode As String
                                 If intEvent.isContainedInProcess Is Nothing Then
-                                    intevalIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
+                                    eventContainerIPCode = intEvent.isContainedInSubProcess.IPCode
                                 Else
-                                    intevalIPCode = intEvent.BPMNDiagram.IPCode
+                                    eventContainerIPCode = intEvent.BPMNDiagram.IPCode
                                 End If
                                 If isUniverse Then
                                     If _universe.IPCodeExists(intEvent.IPCode) Then
@@ -975,25 +975,25 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                         If Not process Is Nothing Then
                                             Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                             intEvents = process.diagram.getAllIntermediateEventsInDiagram
-                                            For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
+                                            For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                                 If Not subProc Is Nothing Then
                                                     If subProc.IPCode = process.diagram.IPCode Then
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     End If
                                                 Else
-                                                    Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                    Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
-                                                        If activityIPCode = intevalIPCode Then
+                                                        activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
+                                                        If activityIPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     Else
 
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
 
@@ -1007,41 +1007,41 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                             Dim procOrSubProc As processWithoutSubProcessClass = _universe.getProcessOrSubprocessFromIPCode(intEvent.IPCode)
                                             Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                             intEvents = procOrSubProc.diagram.getAllIntermediateEventsInDiagram
-                                            For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                If intEventIner.IPCode <> "" Then
+                                            For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                If intEventInner.IPCode <> "" Then
                                                     If Not subProc Is Nothing Then
                                                         If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
                                                             If subProc.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                                proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
-                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                     If Not task Is Nothing Then
 
                                                                         Dim activityIPCode As String
-                                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
-                                                                        If activityIPCode = intevalIPCode Then
+                                                                        activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
+                                                                        If activityIPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
 
                                                                     Else
-                                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
                                                             End If
                                                         Else
-                                                            If intEventIner.IPCode.Length > 5 Then
+                                                            If intEventInner.IPCode.Length > 5 Then
                                                                 Dim activityIPCode As String
-                                                                activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                    If activityIPCode = intevalIPCode Then
+                                                                activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                    If activityIPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1051,34 +1051,34 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                         If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
 
-                                                            If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
-                                                                If intEventIner.IPCode = intevalIPCode Then
+                                                            If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
+                                                                If intEventInner.IPCode = eventContainerIPCode Then
                                                                     found = True
                                                                 End If
                                                             End If
 
                                                         Else
                                                             Dim proc As processWithoutSubProcessClass
-                                                            proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                            proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                             If Not proc Is Nothing Then
-                                                                Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                 If Not task Is Nothing Then
-                                                                    If intEventIner.IPCode.Length > 4 Then
+                                                                    If intEventInner.IPCode.Length > 4 Then
                                                                         Dim activityIPCode As String
-                                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                        If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                            If activityIPCode = intevalIPCode Then
+                                                                        activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                        If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                            If activityIPCode = eventContainerIPCode Then
                                                                                 found = True
                                                                             End If
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
                                                             Else
-                                                                If intEventIner.IPCode = intevalIPCode Then
+                                                                If intEventInner.IPCode = eventContainerIPCode Then
                                                                     found = True
                                                                 End If
                                                             End If
@@ -1094,27 +1094,27 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                     If Not subProc Is Nothing Then
                                         Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                         intEvents = subProc.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                        For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                            Dim subProcIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                            If Not subProcIner Is Nothing Then
-                                                If subProcIner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
+                                        For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                            Dim subProcInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                            If Not subProcInner Is Nothing Then
+                                                If subProcInner.IPCode = subProc.IPCode Then
                                                     Dim task As BPMNTask
-                                                    task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                    task = subProcInner.BPMNDiagram.getTaskFromIPCode(intEventInner.IPCode)
                                                     If Not task Is Nothing Then
                                                         Dim activityIPCode As String
-                                                        activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
-                                                        If activityIPCode = intevalIPCode Then
+                                                        activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
+                                                        If activityIPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     Else
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     End If
                                                 End If
                                             Else
-                                                If intEventIner.BPMNDiagram.IPCode = subProc.IPCode Then
-                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                If intEventInner.BPMNDiagram.IPCode = subProc.IPCode Then
+                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                         found = True
                                                     End If
                                                 End If
@@ -1126,35 +1126,35 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                         Else
                                             Dim task As BPMNTask = _diagram.getTaskFromIPCode(intEvent.IPCode)
                                             If Not task Is Nothing Then
-                                                Dim subProcIner As BPMNSubProcess = task.isContainedInSubProcess
-                                                If Not subProcIner Is Nothing Then
-                                                    Dim intEventes As bpmn.Collections.BPMNIntermediateEvents = subProcIner.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                                    For Each intEventIner As BPMNIntermediateEvent In intEventes
-                                                        Dim sProcessIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                        If Not sProcessIner Is Nothing Then
-                                                            If sProcessIner.IPCode = subProcIner.IPCode Then
-                                                                If intEventIner.IPCode.Length > 5 Then
+                                                Dim subProcInner As BPMNSubProcess = task.isContainedInSubProcess
+                                                If Not subProcInner Is Nothing Then
+                                                    Dim intEvents As bpmn.Collections.BPMNIntermediateEvents = subProcInner.BPMNDiagram.getAllIntermediateEventsInDiagram
+                                                    For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                        Dim sProcessInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                        If Not sProcessInner Is Nothing Then
+                                                            If sProcessInner.IPCode = subProcInner.IPCode Then
+                                                                If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                    If activityIPCode = intevalIPCode Then
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                    If activityIPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
                                                             End If
                                                         Else
-                                                            If intEventIner.BPMNDiagram.IPCode = subProcIner.IPCode Then
-                                                                If intEventIner.IPCode.Length > 5 Then
+                                                            If intEventInner.BPMNDiagram.IPCode = subProcInner.IPCode Then
+                                                                If intEventInner.IPCode.Length > 5 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                    If activityIPCode = intevalIPCode Then
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                    If activityIPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1196,35 +1196,35 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                             ' chain may hold at most d-2 subprocesses because the link block
                             ' starts at 2*(d-1). A longer chain writes over the In/Out and
                             ' link columns.
-                            intEventNeeded = BPMNObject.isContainedInSubProcess
+                            containingSubProc = BPMNObject.isContainedInSubProcess
                             Dim subProcesses As New ArrayList
-                            While Not intEventNeeded Is Nothing
-                                subProcesses.Add(intEventNeeded)
-                                intEventNeeded = intEventNeeded.isContainedInSubProcess
+                            While Not containingSubProc Is Nothing
+                                subProcesses.Add(containingSubProc)
+                                containingSubProc = containingSubProc.isContainedInSubProcess
                             End While
                             subProcesses.Reverse()
 
                             ' The link columns and the whole reciprocity search are repeated
-                            ' on every pass, and none of that reads peSuProc. Each pass
+                            ' on every pass, and none of that reads enclosingSubProc. Each pass
                             ' therefore writes the same link values, and only the subprocess
                             ' pair moves two columns on.
-                            For Each peSuProc As BPMNSubProcess In subProcesses
+                            For Each enclosingSubProc As BPMNSubProcess In subProcesses
 
                                 If BPMNObject.isIntermediateEvent Then
 
-                                    row.SetValue(peSuProc.IPCode, beginningIntEventPosition)
+                                    row.SetValue(enclosingSubProc.IPCode, beginningIntEventPosition)
                                     beginningIntEventPosition += 1
-                                    row.SetValue(peSuProc.name, beginningIntEventPosition)
+                                    row.SetValue(enclosingSubProc.name, beginningIntEventPosition)
                                     beginningIntEventPosition += 1
                                     ' Fixed link-block position, independent of how many
                                     ' subprocess pairs were written.
                                     intEventNeededLastPosition = (_maxHierarchyDepth - 1) * 2 + 5
                                     Dim inOrOut As String = ""
-                                    If CType(intEvent, BPMN.BPMNFlowObject).postSetConnectedBySequenceFlows.Count > 0 Then
+                                    If intEvent.postSetConnectedBySequenceFlows.Count > 0 Then
                                         inOrOut = "In"
                                     End If
 
-                                    If CType(intEvent, BPMN.BPMNFlowObject).preSetConnectedBySequenceFlows.Count > 0 Then
+                                    If intEvent.preSetConnectedBySequenceFlows.Count > 0 Then
                                         If inOrOut <> "" Then
                                             inOrOut = inOrOut & " "
                                         End If
@@ -1240,16 +1240,16 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                     Dim found As Boolean = False
 
-                                    Dim intevalIPCode As String
+                                    Dim eventContainerIPCode As String
                                     If intEvent.isContainedInProcess Is Nothing Then
-                                        intevalIPCode = CType(intEvent.isContainedInSubProcess, BPMNSubProcess).IPCode
+                                        eventContainerIPCode = intEvent.isContainedInSubProcess.IPCode
                                     Else
                                         ' In this nested branch, an event that has a
                                         ' containing process takes its own code from that
                                         ' process's id(). The top-level branches use the
                                         ' diagram IPCode instead. Every comparison below is
                                         ' made against this string.
-                                        intevalIPCode = intEvent.isContainedInProcess.id()
+                                        eventContainerIPCode = intEvent.isContainedInProcess.id()
                                     End If
 
                                     ' The same universe-wide search as in
@@ -1261,24 +1261,24 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                             If Not process Is Nothing Then
                                                 Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                                 intEvents = process.diagram.getAllIntermediateEventsInDiagram
-                                                For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                    Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
+                                                For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                    Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
                                                     If Not subProc Is Nothing Then
                                                         If subProc.IPCode = process.diagram.IPCode Then
-                                                            If intEventIner.IPCode = intevalIPCode Then
+                                                            If intEventInner.IPCode = eventContainerIPCode Then
                                                                 found = True
                                                             End If
                                                         End If
                                                     Else
-                                                        Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                        Dim task As BPMNTask = process.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                         If Not task Is Nothing Then
                                                             Dim activityIPCode As String
-                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
-                                                            If activityIPCode = intevalIPCode Then
+                                                            activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
+                                                            If activityIPCode = eventContainerIPCode Then
                                                                 found = True
                                                             End If
                                                         Else
-                                                            If intEventIner.IPCode = intevalIPCode Then
+                                                            If intEventInner.IPCode = eventContainerIPCode Then
                                                                 found = True
                                                             End If
                                                         End If
@@ -1288,41 +1288,41 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                                 Dim procOrSubProc As processWithoutSubProcessClass = _universe.getProcessOrSubprocessFromIPCode(intEvent.IPCode)
                                                 Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                                 intEvents = procOrSubProc.diagram.getAllIntermediateEventsInDiagram
-                                                For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                    Dim subProc As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                    If intEventIner.IPCode <> "" Then
+                                                For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                    Dim subProc As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                    If intEventInner.IPCode <> "" Then
                                                         If Not subProc Is Nothing Then
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
                                                                 If subProc.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
                                                                     Dim proc As processWithoutSubProcessClass
-                                                                    proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                                    proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                                     If Not proc Is Nothing Then
-                                                                        Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                        Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                         If Not task Is Nothing Then
 
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
-                                                                            If activityIPCode = intevalIPCode Then
+                                                                            activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
+                                                                            If activityIPCode = eventContainerIPCode Then
                                                                                 found = True
                                                                             End If
 
                                                                         Else
-                                                                            If intEventIner.IPCode = intevalIPCode Then
+                                                                            If intEventInner.IPCode = eventContainerIPCode Then
                                                                                 found = True
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 End If
                                                             Else
-                                                                If intEventIner.IPCode.Length > 4 Then
+                                                                If intEventInner.IPCode.Length > 4 Then
                                                                     Dim activityIPCode As String
-                                                                    activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                    If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                        If activityIPCode = intevalIPCode Then
+                                                                    activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                    If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                        If activityIPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
@@ -1332,34 +1332,34 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
 
                                                             If Not procOrSubProc.diagram.currentSubProcess Is Nothing Then
 
-                                                                If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.currentSubProcess.IPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
 
                                                             Else
                                                                 Dim proc As processWithoutSubProcessClass
-                                                                proc = If(intEventIner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventIner.IPCode.Split("-")(0) & "-" & intEventIner.IPCode.Split("-")(1)), Nothing)
+                                                                proc = If(intEventInner.IPCode.Contains("-"), _universe.getProcessFromExactIPCode(intEventInner.IPCode.Split("-")(0) & "-" & intEventInner.IPCode.Split("-")(1)), Nothing)
                                                                 If Not proc Is Nothing Then
-                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                                    Dim task As BPMNTask = proc.diagram.getTaskFromIPCode(intEventInner.IPCode)
                                                                     If Not task Is Nothing Then
-                                                                        If intEventIner.IPCode.Length > 4 Then
+                                                                        If intEventInner.IPCode.Length > 4 Then
                                                                             Dim activityIPCode As String
-                                                                            activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                            If intEventIner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
-                                                                                If activityIPCode = intevalIPCode Then
+                                                                            activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                            If intEventInner.BPMNDiagram.IPCode = procOrSubProc.diagram.IPCode Then
+                                                                                If activityIPCode = eventContainerIPCode Then
                                                                                     found = True
                                                                                 End If
                                                                             End If
                                                                         End If
                                                                     Else
-                                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    If intEventIner.IPCode = intevalIPCode Then
+                                                                    If intEventInner.IPCode = eventContainerIPCode Then
                                                                         found = True
                                                                     End If
                                                                 End If
@@ -1375,27 +1375,27 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                         If Not subProc Is Nothing Then
                                             Dim intEvents As bpmn.Collections.BPMNIntermediateEvents
                                             intEvents = subProc.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                            For Each intEventIner As BPMNIntermediateEvent In intEvents
-                                                Dim subProcIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                If Not subProcIner Is Nothing Then
-                                                    If subProcIner.IPCode = CType(subProc, BPMNSubProcess).IPCode Then
+                                            For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                Dim subProcInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                If Not subProcInner Is Nothing Then
+                                                    If subProcInner.IPCode = subProc.IPCode Then
                                                         Dim task As BPMNTask
-                                                        task = subProcIner.BPMNDiagram.getTaskFromIPCode(intEventIner.IPCode)
+                                                        task = subProcInner.BPMNDiagram.getTaskFromIPCode(intEventInner.IPCode)
                                                         If Not task Is Nothing Then
                                                             Dim activityIPCode As String
-                                                            activityIPCode = intEventIner.IPCode.Substring(0, Math.Max(0, intEventIner.IPCode.Length - 4))
-                                                            If activityIPCode = intevalIPCode Then
+                                                            activityIPCode = intEventInner.IPCode.Substring(0, Math.Max(0, intEventInner.IPCode.Length - 4))
+                                                            If activityIPCode = eventContainerIPCode Then
                                                                 found = True
                                                             End If
                                                         Else
-                                                            If intEventIner.IPCode = intevalIPCode Then
+                                                            If intEventInner.IPCode = eventContainerIPCode Then
                                                                 found = True
                                                             End If
                                                         End If
                                                     End If
                                                 Else
-                                                    If intEventIner.BPMNDiagram.IPCode = subProc.IPCode Then
-                                                        If intEventIner.IPCode = intevalIPCode Then
+                                                    If intEventInner.BPMNDiagram.IPCode = subProc.IPCode Then
+                                                        If intEventInner.IPCode = eventContainerIPCode Then
                                                             found = True
                                                         End If
                                                     End If
@@ -1409,29 +1409,29 @@ Public Class visitAndCreateExcelXLSFilesProcessLinks
                                             Else
                                                 Dim task As BPMNTask = _diagram.getTaskFromIPCode(intEvent.IPCode)
                                                 If Not task Is Nothing Then
-                                                    Dim subProcIner As BPMNSubProcess = task.isContainedInSubProcess
-                                                    If Not subProcIner Is Nothing Then
-                                                        Dim intEventes As bpmn.Collections.BPMNIntermediateEvents = subProcIner.BPMNDiagram.getAllIntermediateEventsInDiagram
-                                                        For Each intEventIner As BPMNIntermediateEvent In intEventes
-                                                            Dim sProcessIner As BPMNSubProcess = intEventIner.isContainedInSubProcess
-                                                            If Not sProcessIner Is Nothing Then
-                                                                If sProcessIner.IPCode = subProcIner.IPCode Then
+                                                    Dim subProcInner As BPMNSubProcess = task.isContainedInSubProcess
+                                                    If Not subProcInner Is Nothing Then
+                                                        Dim intEvents As bpmn.Collections.BPMNIntermediateEvents = subProcInner.BPMNDiagram.getAllIntermediateEventsInDiagram
+                                                        For Each intEventInner As BPMNIntermediateEvent In intEvents
+                                                            Dim sProcessInner As BPMNSubProcess = intEventInner.isContainedInSubProcess
+                                                            If Not sProcessInner Is Nothing Then
+                                                                If sProcessInner.IPCode = subProcInner.IPCode Then
                                                                     ' Here codes longer than four characters are
                                                                     ' shortened. Shorter ones are not compared.
-                                                                    If intEventIner.IPCode.Length > 4 Then
+                                                                    If intEventInner.IPCode.Length > 4 Then
                                                                         Dim activityIPCode As String
-                                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                        If activityIPCode = intevalIPCode Then
+                                                                        activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                        If activityIPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If
                                                                 End If
                                                             Else
-                                                                If intEventIner.BPMNDiagram.IPCode = subProcIner.IPCode Then
-                                                                    If intEventIner.IPCode.Length > 4 Then
+                                                                If intEventInner.BPMNDiagram.IPCode = subProcInner.IPCode Then
+                                                                    If intEventInner.IPCode.Length > 4 Then
                                                                         Dim activityIPCode As String
-                                                                        activityIPCode = intEventIner.IPCode.Substring(0, intEventIner.IPCode.Length - 4)
-                                                                        If activityIPCode = intevalIPCode Then
+                                                                        activityIPCode = intEventInner.IPCode.Substring(0, intEventInner.IPCode.Length - 4)
+                                                                        If activityIPCode = eventContainerIPCode Then
                                                                             found = True
                                                                         End If
                                                                     End If

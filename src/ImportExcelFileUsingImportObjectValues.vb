@@ -23,7 +23,7 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
     Private lastRowIndexUsedForAddUpdate_ As Int32 = -1
 
     ''' <summary>
-    ''' These signatures match ExecuteRow and ExecuteColumn. Each row is run through Invoke.
+    ''' The signatures of a row's load (ExecuteRow) and of one value set's load.
     ''' </summary>
     Public Delegate Sub ExecuteRowHandler(ByVal row As Int32, ByVal range As Microsoft.Office.Interop.Excel.Range, ByVal valueSets As IProcessImportValueSet())
     Public Delegate Sub ExecuteColumnHandler(ByVal row As Int32, ByVal range As Microsoft.Office.Interop.Excel.Range, ByVal valueSet As IProcessImportValueSet)
@@ -44,7 +44,7 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
 
 #End Region
 
-#Region "Spawnable and Callback Handlers"
+#Region "Row Handler"
     ''' <summary>
     ''' Loads every non-null value set for one row, in array order. If a set's key is invalid
     ''' and that set has ExitOnInvalidKey, the sets after it are not loaded for this row. The
@@ -68,23 +68,6 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
             End If
 
         Next
-    End Sub
-
-    Private Sub RowCallback(ByVal asyncResult As IAsyncResult)
-        ' AsyncState is the handler passed as the last BeginInvoke argument. EndInvoke must be
-        ' called once for each BeginInvoke. It rethrows any exception ExecuteRow raised, on
-        ' the callback thread.
-        Dim handler As ExecuteRowHandler = CType(asyncResult.AsyncState(), ExecuteRowHandler)
-        handler.EndInvoke(asyncResult)
-    End Sub
-
-    Private Sub ColumnCallback(ByVal asyncResult As IAsyncResult)
-        Dim handler As ExecuteColumnHandler = CType(asyncResult.AsyncState(), ExecuteColumnHandler)
-        handler.EndInvoke(asyncResult)
-    End Sub
-
-    Private Sub ExecuteColumn(ByVal row As Int32, ByVal range As Microsoft.Office.Interop.Excel.Range, ByVal valueSet As IProcessImportValueSet)
-        valueSet.LoadFromImportRow(row, range)
     End Sub
 
 #End Region
@@ -124,9 +107,6 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
             'Loop through each row in the worksheet
             currentRowNumber = 2
 
-            'This handler runs the value sets of each row
-            Dim executeValueSet As ExecuteRowHandler = New ExecuteRowHandler(AddressOf ExecuteRow)
-
             ' The loop ends before the row count is reached, or earlier at the first empty
             ' cell in column A. Rows after a blank first cell are never read.
             While currentRowNumber < rows.Count
@@ -146,7 +126,7 @@ Public MustInherit Class ImportExcelFileUsingImportObjectValues
                     generalExcelFunctions.NAR(currentCell)
 
                     ' Each row is complete before the next one is read.
-                    executeValueSet.Invoke(currentRowNumber, range, importValueSets_)
+                    ExecuteRow(currentRowNumber, range, importValueSets_)
 
                     Me.incrementRowsProcessed()
 
